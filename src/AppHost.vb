@@ -1,0 +1,48 @@
+Module AppHost
+    Public _mainContext As TrayListenerContext
+
+    Public _cipher As New RijndaelCipher
+    Public _settings As New AppSettings
+    Public _services As New AppDataPaths
+    Public _registry As New RegistryStore
+    Public _networkHub As New LicenseValidator
+    Public _logger As New ReservedMarker
+    Public _dataCache As New UpnpGateway
+    Public _groupDirectory As New GroupDirectory
+    Public _sessionTimer As New SessionTimer
+
+    Public _isStarted As Boolean = False
+
+    ' The main entry point for the application.
+    Public Sub StartMainContext()
+        _isStarted = True
+
+        _mainContext = New TrayListenerContext
+        Application.Run(_mainContext)
+    End Sub
+
+    Public Sub StartByMode()
+        Select Case _settings.GetClientType()
+            Case 1
+                Dim session As New ChatSession(_settings.GetServerHost())
+                Application.Run(session)
+            Case 2
+                Dim groupClient As New ChatClientContext(_settings.GetServerHost())
+                Application.Run(groupClient)
+            Case Else
+
+                ' Create the chat form with the given receiver name
+                Dim client As New frmChat(_settings.GetServerHost(), _settings.GetNickname())
+                Application.Run(client)
+        End Select
+    End Sub
+
+    Public Sub CloseOpenForms()
+        On Error Resume Next
+        Dim iForm As Object
+
+        For Each iForm In My.Application.OpenForms
+            iForm.Close()
+        Next iForm
+    End Sub
+End Module

@@ -1,0 +1,610 @@
+Imports System.ComponentModel
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Threading
+
+Public NotInheritable Class ChatClientContext
+    Inherits ApplicationContext
+
+    ' Server IP
+    Private ipAddress As String = String.Empty
+
+    ' Network
+    Public _client As TcpClient = Nothing
+    Private networker As SocketHelper.HostEndpoint
+    Private keepAlive As Boolean = True
+    Private isConnected As Boolean = True
+
+    Private readyToChat As Boolean = False
+
+    Private WithEvents BackgroundWorker1 As New BackgroundWorker
+    Private WithEvents frmGChat As New frmGroupChat
+
+    ' Encryption
+    Private keypair As Keypair
+    Private userPublickey As String = String.Empty
+    Private encryptionBit As Integer = 2048
+
+    ' Rijndael
+    Private rijndaelKeySize As Integer = 44
+    Private rijndaelSalt As String = StringLookup.GetString(-930268462)
+    Private rijndaelInitVector As String = StringLookup.GetString(-930268519)
+    Private rijndaelIterations As Integer = 1000
+
+    ' Data Storage
+    Private currentEncryptionKey As String = String.Empty
+    Private lastEncryptionKey As String = String.Empty
+
+    Public _nickname As String = String.Empty
+
+    ' Room Authentication
+    Private authMode As String = String.Empty
+
+    ' Room
+    Private groupList As New List(Of String)
+    Private currentRoom As String = String.Empty
+
+    Public Sub New(ByVal ipAddress As String)
+        MyBase.New()
+
+        Me.ipAddress = ipAddress
+
+        BackgroundWorker1.WorkerReportsProgress = True
+        BackgroundWorker1.RunWorkerAsync()
+    End Sub
+
+#Region "Networking"
+    Private Sub requestGServerDetails(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
+        Try
+            ' If we're not already connected
+            If IsNothing(_client) Then
+                Try
+                    ' Generate a new public / private keypair
+                    keypair = Keypair.CreateNewKeys()
+                    _client = New TcpClient()
+
+                    ' Connect on the configured port
+                    _client.Connect(ipAddress, AppHost._settings.GetServerPort())
+                Catch ex As Exception
+                    keepAlive = False
+
+                    BackgroundWorker1.ReportProgress(-2)
+                End Try
+
+                ' If the client is connected
+                If Not IsNothing(_client) AndAlso _client.Connected Then
+                    BackgroundWorker1.ReportProgress(1)
+
+                    ' Remote endpoint
+                    networker = SocketHelper.GetRemoteEndpoint(_client)
+                    isConnected = True
+
+                    ' Incoming buffers
+                    Dim iReceiveBuffer(1024) As Byte
+                    Dim iBufferOverflowMessage As String = String.Empty
+
+                    ' Used to hold packet deconstruction information
+                    Dim iLength As Integer
+                    Dim iSpacerIndex As Integer
+
+                    Dim iMessage As String
+                    Dim iMessageCode As ChatUtilities.MessageCodes
+                    Dim iPacket As String
+                    Dim iPacketArray() As String
+
+                    Dim iFrom As String
+                    Dim iData As String
+
+                    ' Read from the stream until told to stop
+                    While keepAlive
+                        Try
+                            ' Read tells us how many bytes were read
+                            iLength = _client.GetStream.Read(iReceiveBuffer, 0, iReceiveBuffer.Length)
+
+                            If iLength > 0 Then
+                                ' Add bytes read to BufferOverflowMessage, convert to string then check buffer
+                                iBufferOverflowMessage &= Encoding.ASCII.GetString(iReceiveBuffer, 0, iLength)
+                                iSpacerIndex = iBufferOverflowMessage.IndexOf(ChatUtilities.DefaultLogName)
+
+                                ' Begin processing packets, loop until spacer Is Not found (-1)
+                                While (iSpacerIndex <> -1)
+                                    ' Get a sub string from 0 -> the spacer
+                                    iMessage = iBufferOverflowMessage.Substring(0, iSpacerIndex)
+
+                                    ' Split the packet into the message code and the data
+                                    iPacketArray = iMessage.Split(ChatUtilities.DefaultSettingsName)
+                                    iPacket = iPacketArray(0)
+                                    iData = iPacketArray(1)
+
+                                    ' Determine message type (shorter to read below)
+                                    iMessageCode = CType([Enum].Parse(GetType(ChatUtilities.MessageCodes), iPacket.ToUpper), ChatUtilities.MessageCodes)
+                                    Select Case iMessageCode
+                                        Case ChatUtilities.MessageCodes.GREETING
+                                            Dim _From As String = iPacketArray(1)
+                                            Dim _EncryptionBitMax As Integer = CInt(iPacketArray(2))
+
+                                            ' Store their public key
+                                            Me.userPublickey = _From
+                                            Me.encryptionBit = _EncryptionBitMax
+
+                                            ' Store the key size
+                                            Try
+                                                Dim _MaxConcurrentUsers As String = iPacketArray(3)
+                                                Int32.TryParse(_MaxConcurrentUsers, Me.rijndaelKeySize)
+                                            Catch ex As Exception
+                                                Me.rijndaelKeySize = 44
+                                            End Try
+
+                                            Dim iGreeting As String = keypair.Publickey & ChatUtilities.DefaultSettingsName & _
+                                                                    AppHost._settings.GetClientVersion() & ChatUtilities.DefaultSettingsName & _
+                                                                    65 & ChatUtilities.DefaultSettingsName & _
+                                                                    2
+
+                                            Me.sendData(ChatUtilities.MessageCodes.GREETINGRESPONSE, iGreeting)
+
+
+                                        Case ChatUtilities.MessageCodes.NICKNAMESET
+                                            Me.readyToChat = True
+
+                                            Dim iEncryptedNickname As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
+
+                                            Me._nickname = iEncryptedNickname.GetText()
+
+                                            Dim iNicknameSet As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.GetNickname(), Me.userPublickey)
+                                            Me.sendData(ChatUtilities.MessageCodes.NICKNAMESETRESPONSE, iNicknameSet.GetBase64())
+
+                                            ' Set status (if appropriate)
+                                            If AppHost._settings.GetStatus() <> String.Empty Then
+                                                Dim iSetStatus As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.GetStatus(), Me.userPublickey)
+                                                Me.sendData(ChatUtilities.MessageCodes.STATUSCHANGE, iSetStatus.GetBase64)
+                                            End If
+
+                                            ' Now we are connected, send a new session key
+                                            GenerateSessionKey()
+
+                                        Case ChatUtilities.MessageCodes.PUBLICKEYSET
+                                            Me.userPublickey = iData
+
+                                        Case ChatUtilities.MessageCodes.LASTENCRYPTIONKEY
+                                            Dim iEncryptionKey As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
+
+                                            Me.lastEncryptionKey = iEncryptionKey.GetText()
+
+                                        Case ChatUtilities.MessageCodes.RIJNDAELINITVECTOR
+                                            Dim iIV As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
+
+                                            Me.rijndaelInitVector = iIV.GetText()
+
+                                        Case ChatUtilities.MessageCodes.RIJNDAELSALT
+                                            Dim iSalt As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
+
+                                            Me.rijndaelSalt = iSalt.GetText()
+
+                                        Case ChatUtilities.MessageCodes.RIJNDAELITERATIONS
+                                            Dim iIterations As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
+
+                                            Dim iSplit As String() = iIterations.GetText().Split(";"c)
+
+                                            If Not Int32.TryParse(iSplit(0), Me.rijndaelIterations) Then
+                                                Int32.TryParse(iIterations.GetText(), Me.rijndaelIterations)
+                                            End If
+
+
+                                        Case ChatUtilities.MessageCodes.AUTHREQUEST
+                                            Select Case iData
+                                                Case StringLookup.GetString(-930268576)
+
+                                                    Me.authMode = StringLookup.GetString(-930268576)
+
+                                                    ' Room password required
+                                                    If AppHost._settings.GetRoomPassword() = String.Empty Then
+                                                        MsgBox("The server requires a password to connect, please update the CONFIG file and supply a password.", MsgBoxStyle.Exclamation)
+                                                        Application.Exit()
+                                                    End If
+
+                                                    ' Encrypt password with publickey to generate AUTH
+                                                    Dim iMyPassword As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.GetRoomPassword(), Me.userPublickey)
+
+                                                    ' send authencate response
+                                                    Me.sendData(ChatUtilities.MessageCodes.AUTHRESPONSE, iMyPassword.GetBase64)
+
+
+                                                Case StringLookup.GetString(-930268644)
+
+                                                    Me.authMode = StringLookup.GetString(-930268644)
+
+                                                    ' Room password required
+                                                    If AppHost._settings.GetRoomPassword() = String.Empty Then
+                                                        MsgBox("The server requires a migrated keypair to connect with, please use the ADMIN console to generate and import a migrated keypair into the config file.", MsgBoxStyle.Exclamation)
+                                                        Application.Exit()
+                                                    End If
+
+                                                    Dim _ChallengeChain As String = AppHost._settings.GetNickname() & ChatUtilities.DefaultSettingsName & AppHost._settings.GetRoomPassword()
+
+                                                    ' Encrypt password with publickey to generate AUTH
+                                                    Dim iMyPassword As EncryptedPayload = RsaCrypto.EncryptText(_ChallengeChain, Me.userPublickey)
+
+                                                    ' send authencate response
+                                                    Me.sendData(ChatUtilities.MessageCodes.AUTHRESPONSE, iMyPassword.GetBase64)
+
+                                                Case Else
+
+                                                    ' Show login failed!
+                                                    MsgBox("You supplied a incorrect login!", MsgBoxStyle.Critical)
+                                                    sendData(ChatUtilities.MessageCodes.DISCONNECTED, StringLookup.GetString(-930272727))
+                                            End Select
+
+                                        Case ChatUtilities.MessageCodes.GROUPCHATREQUESTRESPONSE
+
+                                            ' Test if we are online, requesting a group list is enough to check connectivity
+                                            Select Case iData
+                                                Case StringLookup.GetString(-930270117)
+
+                                                    ' We are online! Request the group list, the response
+                                                    ' will show the room join dialog
+
+                                                    ' request group list
+                                                    sendData(ChatUtilities.MessageCodes.GROUPLISTGETREQUEST, String.Empty)
+
+                                                Case StringLookup.GetString(-930270135)
+
+                                                    ' This should not really happen, but we should let the user know..
+                                                    MsgBox("The server denied our permission to join rooms." & vbCrLf & vbCrLf & _
+                                                           "This connection will be dropped.", MsgBoxStyle.Exclamation)
+                                            End Select
+
+
+                                        Case ChatUtilities.MessageCodes.GROUPLISTGETRESPONSE
+                                            Dim _sData As String = encData(iData)
+
+                                            Dim _RoomArray() As String = _sData.Split(ChatUtilities.DefaultSettingsName)
+
+                                            Me.groupList.Clear()
+
+                                            ' add public rooms to the list
+                                            For Each room As String In _RoomArray
+                                                If room.Trim() <> String.Empty Then
+                                                    Me.groupList.Add(room)
+                                                End If
+                                            Next
+
+                                            ' Show the room join dialog box
+                                            showJoinChatRoomDlg(String.Empty)
+
+
+                                        Case ChatUtilities.MessageCodes.GROUPJOINREQUESTRESPONSE
+                                            Select Case iData
+                                                Case StringLookup.GetString(-930267716)
+
+                                                    ' All joined up, wait in chat and wait for incoming packets / messages
+                                                    BackgroundWorker1.ReportProgress(8)
+
+                                                    ' Request names in group - all messages after this should be group related chat messages
+                                                    sendData(ChatUtilities.MessageCodes.GROUPMEMBERLISTGETREQUEST, String.Empty)
+
+                                                Case StringLookup.GetString(-930270164)
+                                                    ' Re-show the join room dlg
+                                                    showJoinChatRoomDlg(StringLookup.GetString(-930281969))
+
+                                                Case StringLookup.GetString(-930269706)
+                                                    ' Re-show the join room dlg
+                                                    showJoinChatRoomDlg(StringLookup.GetString(-930281488))
+
+                                                Case StringLookup.GetString(-930269734)
+                                                    Select Case Me.authMode
+                                                        Case StringLookup.GetString(-930268576)
+                                                            MsgBox(StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)
+                                                            keepAlive = False
+                                                            Disconnect()
+                                                            Application.ExitThread()
+                                                        Case StringLookup.GetString(-930268644)
+                                                            MsgBox(StringLookup.GetString(-930281610), MsgBoxStyle.Exclamation)
+                                                            keepAlive = False
+                                                            Disconnect()
+                                                            Application.ExitThread()
+                                                        Case String.Empty
+                                                            MsgBox(StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)
+                                                            keepAlive = False
+                                                            Disconnect()
+                                                            Application.ExitThread()
+                                                    End Select
+                                                Case Else
+                                                    MsgBox(StringLookup.GetString(-930283306), MsgBoxStyle.Exclamation)
+                                                    keepAlive = False
+                                                    Disconnect()
+                                                    Application.ExitThread()
+                                            End Select
+
+
+                                        Case ChatUtilities.MessageCodes.GROUPMEMBERLISTGETREQUESTRESPONSE
+                                            Dim sData As String = encData(iData)
+
+                                            ' Get names in room
+                                            Dim _NamesArray() As String = sData.Split(ChatUtilities.DefaultSettingsName)
+
+                                            Dim inRoom As String = String.Empty
+                                            For Each _Name As String In _NamesArray
+                                                If _Name.Trim <> String.Empty Then
+                                                    If inRoom = String.Empty Then
+                                                        inRoom = StringLookup.GetString(-930283331) & _Name
+                                                    Else
+                                                        inRoom &= StringLookup.GetString(-930283429) & _Name
+                                                    End If
+                                                End If
+                                            Next
+
+                                            If inRoom <> String.Empty Then
+                                                inRoom &= StringLookup.GetString(-930271177)
+
+                                                ' Display group user list to incoming box
+                                                frmGChat.DisplayMessage(System.Drawing.Color.Orange, inRoom)
+                                            Else
+                                                frmGChat.DisplayMessage(System.Drawing.Color.Orange, StringLookup.GetString(-930283444))
+                                            End If
+
+
+                                        Case ChatUtilities.MessageCodes.DISCONNECTED
+                                            ' Display reason
+                                            If iData <> String.Empty Then
+                                                MsgBox(StringLookup.GetString(-930283490) & iData, MsgBoxStyle.Exclamation)
+                                            Else
+                                                MsgBox(StringLookup.GetString(-930283475), MsgBoxStyle.Exclamation)
+                                            End If
+
+                                            Me.isConnected = False
+
+                                            ' We are being disconnected, so close the chat window
+                                            If Me.readyToChat Then
+                                                Me.frmGChat.Close()
+                                            Else
+                                                keepAlive = False
+                                                Disconnect()
+                                                Application.ExitThread()
+                                            End If
+
+
+                                        Case ChatUtilities.MessageCodes.GROUPCHATMESSAGE
+                                            Dim _GMSGEncrypted As String = encData(iData)
+
+                                            iFrom = _GMSGEncrypted.Split(ChatUtilities.DefaultSettingsName)(0)
+                                            Dim iText As String = _GMSGEncrypted.Split(ChatUtilities.DefaultSettingsName)(1)
+
+                                            Dim iChatLine As String = iFrom & StringLookup.GetString(-930270809) & iText
+
+                                            ' Display group message to incoming message box
+                                            frmGChat.DisplayMessage(System.Drawing.Color.Green, iChatLine)
+
+                                    End Select
+
+                                    BackgroundWorker1.ReportProgress(0, iMessage)
+
+                                    'Remove processed packet from buffer
+                                    iBufferOverflowMessage = iBufferOverflowMessage.Remove(0, iSpacerIndex + 1)
+                                    iSpacerIndex = iBufferOverflowMessage.IndexOf(ChatUtilities.DefaultLogName)
+                                End While
+                            End If
+                        Catch ex As Exception
+                            ' Stop reading
+                            keepAlive = False
+
+                            ChatUtilities.AppendLogEntry(StringLookup.GetString(-930268496), StringLookup.GetString(-930283024) & ex.Message)
+                        End Try
+                    End While
+                End If
+            End If
+        Catch ex As Exception
+            ' Stop reading
+            keepAlive = False
+
+            ' Send progress changed
+            BackgroundWorker1.ReportProgress(-2)
+        End Try
+    End Sub
+
+    Private Sub onGServerDetailsReceived(ByVal Sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
+        Select Case e.ProgressPercentage
+            Case 8
+                frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
+
+                frmGChat.Show()
+
+            Case -2
+                MsgBox(StringLookup.GetString(-930283132) & ipAddress & StringLookup.GetString(-930283080), MsgBoxStyle.Exclamation)
+                Application.ExitThread()
+
+            Case 0
+                Dim iSplit As String() = CStr(e.UserState).Split(ChatUtilities.DefaultSettingsName)
+                Dim iCode As String = iSplit(0)
+                Dim iData As String = iSplit(1)
+
+                Dim iMessageCode As ChatUtilities.MessageCodes = CType([Enum].Parse(GetType(ChatUtilities.MessageCodes), iCode.ToUpper), ChatUtilities.MessageCodes)
+
+                ' Determine message type (shorter to read below)
+                Select Case iMessageCode
+                    Case ChatUtilities.MessageCodes.PUBLICKEYAUTHCHALLENGE
+
+                        ' Convert the incoming message data from base64
+                        Dim iBase64BufferEncrypted As Byte() = Convert.FromBase64String(iSplit(1))
+                        Dim iBase64DecryptedString As String = String.Empty
+                        Dim iCurrentPrivateKey As String = String.Empty
+                        Dim iStartFromConfig As Boolean = False
+
+                        ' Grab private key if stored in Config
+                        If AppHost._settings.GetPrivateKeyPath() <> String.Empty AndAlso System.IO.File.Exists(AppHost._settings.GetPrivateKeyPath()) Then
+                            iCurrentPrivateKey = My.Computer.FileSystem.ReadAllText(AppHost._settings.GetPrivateKeyPath())
+                            iStartFromConfig = True
+                        End If
+
+look:
+                        ' If we need the private key from the user
+                        If Not iStartFromConfig Then
+                            Dim iPKISelector As New frmPublicKeyAuth()
+                            iPKISelector.StartPosition = FormStartPosition.CenterScreen
+
+                            If iPKISelector.ShowDialog() = DialogResult.OK Then
+                                ' Get the private key
+                                iCurrentPrivateKey = iPKISelector.tbPrivateKey.Text
+                                iStartFromConfig = True
+                            Else
+                                ' Decline access
+                                Dim iDecline As EncryptedPayload = RsaCrypto.EncryptText(StringLookup.GetString(-930271225), keypair.Publickey)
+                                sendData(ChatUtilities.MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, iDecline.GetBase64)
+
+                                ' Dont proceed, disconnect
+                                Disconnect()
+                                keepAlive = False
+                            End If
+                        End If
+
+                        If iStartFromConfig Then
+                            Try
+                                Dim iDecrypter As EncryptedPayload = RsaCrypto.DecryptData(iBase64BufferEncrypted, iCurrentPrivateKey)
+                                iBase64DecryptedString = iDecrypter.GetText
+
+                                Dim iEncrypter As EncryptedPayload = RsaCrypto.EncryptText(iBase64DecryptedString, Me.userPublickey)
+                                sendData(ChatUtilities.MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, iEncrypter.GetBase64)
+                            Catch ex As Exception
+                                MsgBox(StringLookup.GetString(-930272613), MsgBoxStyle.Exclamation)
+                                iStartFromConfig = False
+                                GoTo look
+                            End Try
+                        End If
+                End Select
+        End Select
+    End Sub
+
+    Private Sub showJoinChatRoomDlg(ByVal sServerDisplayMessage As String)
+        ' Create room join dialog box
+        Dim iRoomJoinDlgBox As New frmRoomJoin()
+
+        ' Show a custom message
+        If sServerDisplayMessage <> String.Empty Then
+            iRoomJoinDlgBox.Height += (iRoomJoinDlgBox.tbServerDisplay.Height + 3)
+            iRoomJoinDlgBox.tbServerDisplay.Text = sServerDisplayMessage
+        End If
+
+        ' add public rooms to the list
+        iRoomJoinDlgBox.GetCmbGroup.Items.AddRange(groupList.ToArray())
+        iRoomJoinDlgBox.Text = StringLookup.GetString(-930283245) & ipAddress
+
+        Dim iDlgBoxResult As DialogResult = iRoomJoinDlgBox.ShowDialog()
+
+        Select Case iDlgBoxResult
+            Case DialogResult.OK
+                Me.currentRoom = iRoomJoinDlgBox.GetCmbGroup.Text
+
+                Dim iJoinRoom As String = iRoomJoinDlgBox.GetCmbGroup.Text & ChatUtilities.DefaultSettingsName & iRoomJoinDlgBox.GetTxtPassword.Text
+                Dim iEncryptJoinRoomAndPassword As EncryptedPayload = RsaCrypto.EncryptText(iJoinRoom, Me.userPublickey)
+
+                ' join room
+                sendData(ChatUtilities.MessageCodes.GROUPJOINREQUEST, iEncryptJoinRoomAndPassword.GetBase64)
+
+            Case Else
+                ' disconnect
+                sendData(ChatUtilities.MessageCodes.DISCONNECTED, String.Empty)
+
+                keepAlive = False
+                Disconnect()
+                Application.ExitThread()
+        End Select
+    End Sub
+
+    ' Decrypts data received from the server
+    Private Function encData(ByVal sResponseFromServer As String) As String
+        ' Decrypt the incoming message
+        Return AppHost._cipher.DecryptString(sResponseFromServer, Me.lastEncryptionKey, Me.rijndaelSalt, _
+                                                                        256, _
+                                                                        Me.rijndaelIterations, _
+                                                                        Me.rijndaelInitVector, _
+                                                                        StringLookup.GetString(-930270088))
+    End Function
+
+    Private Function sendData(ByVal pCode As ChatUtilities.MessageCodes, ByVal data As String) As Boolean
+        Try
+
+            Dim iPacket As Byte() = Encoding.ASCII.GetBytes(pCode.ToString & ChatUtilities.DefaultSettingsName & data & ChatUtilities.DefaultLogName)
+            _client.GetStream.BeginWrite(iPacket, 0, iPacket.Length, New AsyncCallback(AddressOf packetSendComplete), _client.GetStream)
+
+            Return True
+        Catch ex As Exception
+        End Try
+
+        Return False
+    End Function
+
+    Private Sub packetSendComplete(ByVal iAR As IAsyncResult)
+        Try
+            DirectCast(iAR.AsyncState, NetworkStream).EndWrite(iAR)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Public Sub Disconnect()
+        Try
+            If Not IsNothing(_client) AndAlso _client.Connected Then _client.Close()
+        Catch ex As Exception
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Helpers"
+
+    Public Function GenerateSessionKey() As String
+        ' Create a random key
+        Dim newKey As String = ChatUtilities.BuildSeedString(0, encryptionBit)
+
+        ' Send the data
+        Dim encKeyEncrypted As EncryptedPayload = RsaCrypto.EncryptText(newKey, Me.userPublickey)
+        sendData(ChatUtilities.MessageCodes.LASTENCRYPTIONKEY, encKeyEncrypted.GetBase64)
+
+        Thread.Sleep(150)
+
+        ' Store the new key , and return the newly generated key
+        currentEncryptionKey = newKey
+
+        Return newKey
+    End Function
+
+    Public Function EncryptGroupMessage(ByVal sData As String) As String
+        ' Create new keypair
+        keypair = Keypair.CreateNewKeys()
+
+        ' Send the public key to the server
+        sendData(ChatUtilities.MessageCodes.PUBLICKEYSET, keypair.Publickey)
+
+        ' Wait for the server to accept
+        Thread.Sleep(150)
+
+        ' Generate a new session key and send it to the server
+        Dim newKey As String = GenerateSessionKey()
+
+        ' Encrypt
+        Return AppHost._cipher.Encrypt(sData, newKey, rijndaelSalt, 256, rijndaelIterations, rijndaelInitVector, StringLookup.GetString(-930270088))
+    End Function
+#End Region
+
+#Region "Processing"
+
+    Private Sub closeChat(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles frmGChat.FormClosing
+        If isConnected Then
+            sendData(ChatUtilities.MessageCodes.DISCONNECTED, StringLookup.GetString(-930283253))
+        End If
+
+        Disconnect()
+        keepAlive = False
+        Application.ExitThread()
+    End Sub
+
+    Private Sub sendPrivMessage(ByVal sText As String) Handles frmGChat.SendMessage
+        ' Encrypt and send the message
+        frmGChat.SendButton.Enabled = False
+        Dim iPacket As String = EncryptGroupMessage(sText)
+        sendData(ChatUtilities.MessageCodes.GROUPCHATMESSAGESENDREQUEST, iPacket)
+        frmGChat.MessageTextBox.Text = String.Empty
+        frmGChat.SendButton.Enabled = True
+    End Sub
+
+#End Region
+
+End Class

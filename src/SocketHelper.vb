@@ -1,0 +1,33 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+
+Public NotInheritable Class SocketHelper
+
+    Public Shared Function GetRemoteEndpoint(ByVal tcp As TcpClient) As HostEndpoint
+        Dim socketProperty As PropertyInfo = tcp.GetStream().GetType().GetProperty("Socket", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Dim parts() As String
+        Dim remote As EndPoint
+        Dim result As HostEndpoint
+        Dim remoteSocket As Socket = CType(socketProperty.GetValue(tcp.GetStream(), Nothing), Socket)
+        remote = remoteSocket.RemoteEndPoint
+        parts = remote.ToString().Split(":"c)
+        result = New HostEndpoint(parts(0), parts(1))
+        Return result
+    End Function
+
+    Public NotInheritable Class HostEndpoint
+        Private _address As String
+        Private _port As String
+
+        Public Sub New()
+            _address = String.Empty
+            _port = String.Empty
+        End Sub
+
+        Public Sub New(ByVal address As String, ByVal port As String)
+            _address = address
+            _port = port
+        End Sub
+    End Class
+End Class

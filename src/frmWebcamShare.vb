@@ -1,0 +1,91 @@
+Public Class frmWebcamShare
+  Public ownr As frmChat
+
+  Private Sub frmWebcamShare_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    WebcamStop()
+  End Sub
+
+
+  ''' <summary>
+  ''' Opens the camera first, because the preview passes hCam both as the capture window's name and
+  ''' as the message argument.
+  ''' </summary>
+  Private Sub frmWebcamShare_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
+
+    hCam = AppHost._settings.OpenCam()
+
+    WebcamStart()
+  End Sub
+
+  Private Sub WebcamStart()
+    On Error Resume Next
+
+    Dim l_Height, l_Width As Integer
+    l_Height = pview.Height
+    l_Width = pview.Width
+
+    hVideo = CaptureApi.capCreateCaptureWindowA(CStr(hCam), &H50000000, _
+                                0, 0, 640, 480, _
+                                pview.Handle.ToInt32, 0)
+
+    ' Only a nonzero reply to this first message leads to the rest of the set-up and the resize.
+    ' Otherwise the capture window is destroyed and the preview box is left blank and black.
+    If CaptureApi.SendMessage(hVideo, 1034, hCam, 0) <> 0 Then
+      CaptureApi.SendMessage(hVideo, 1077, -1, 0)
+      CaptureApi.SendMessage(hVideo, 1076, 66, 0)
+      CaptureApi.SendMessage(hVideo, 1074, -1, 0)
+      CaptureApi.SetWindowPos(hVideo, 1, 0, 0, pview.Width, pview.Height, 6)
+
+    Else
+      CaptureApi.DestroyWindow(hVideo)
+      pview.Image = Nothing
+      pview.SizeMode = PictureBoxSizeMode.StretchImage
+      pview.BackColor = Color.Black
+      pview.BackgroundImage = Nothing
+      pview.BackgroundImageLayout = ImageLayout.None
+      pview.Refresh()
+
+    End If
+
+  End Sub
+
+  ''' <summary>
+  ''' Errors are ignored, so this also runs quietly after a failed start.
+  ''' </summary>
+  Private Sub WebcamStop()
+    On Error Resume Next
+    CaptureApi.SendMessage(hVideo, 1035, hCam, 0)
+    CaptureApi.DestroyWindow(hVideo)
+    pview.Image = Nothing
+    pview.SizeMode = PictureBoxSizeMode.StretchImage
+    pview.BackColor = Color.Black
+    pview.BackgroundImage = Nothing
+    pview.BackgroundImageLayout = ImageLayout.None
+    pview.Refresh()
+
+  End Sub
+
+  Public Function GetWebcamImage() As Image
+    On Error Resume Next
+    Dim retimg As Image = Nothing
+
+    Dim ClipImage As System.Windows.Forms.IDataObject
+
+    ' The frame is read back through the clipboard. Nothing is returned when no bitmap is there.
+    CaptureApi.SendMessage(hVideo, 1054, 0, 0)
+
+    ClipImage = Clipboard.GetDataObject
+
+
+    If (ClipImage.GetDataPresent(GetType(System.Drawing.Bitmap))) Then
+
+      retimg = ClipImage.GetData(GetType(System.Drawing.Bitmap))
+
+    End If
+
+    ClipImage = Nothing
+    Return retimg
+  End Function
+
+End Class
