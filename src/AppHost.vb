@@ -22,17 +22,17 @@ Module AppHost
     End Sub
 
     Public Sub StartByMode()
-        Select Case _settings.GetClientType()
+        Select Case _settings.SelectedConnectionMode()
             Case 1
-                Dim session As New ChatSession(_settings.GetServerHost())
+                Dim session As New ChatSession(_settings.RemoteHostname())
                 Application.Run(session)
             Case 2
-                Dim groupClient As New ChatClientContext(_settings.GetServerHost())
+                Dim groupClient As New ChatClientContext(_settings.RemoteHostname())
                 Application.Run(groupClient)
             Case Else
 
                 ' Create the chat form with the given receiver name
-                Dim client As New frmChat(_settings.GetServerHost(), _settings.GetNickname())
+                Dim client As New frmChat(_settings.RemoteHostname(), _settings.NickName())
                 Application.Run(client)
         End Select
     End Sub
@@ -42,7 +42,7 @@ Module AppHost
         Dim iForm As Object
 
         For Each iForm In My.Application.OpenForms
-            iForm.Close()
+            iForm.NewStatusCallback()
         Next iForm
     End Sub
 End Module

@@ -64,7 +64,7 @@ Public NotInheritable Class ChatClientContext
                     _client = New TcpClient()
 
                     ' Connect on the configured port
-                    _client.Connect(ipAddress, AppHost._settings.GetServerPort())
+                    _client.Connect(ipAddress, AppHost._settings.PortNumber())
                 Catch ex As Exception
                     keepAlive = False
 
@@ -150,12 +150,12 @@ Public NotInheritable Class ChatClientContext
 
                                             Me._nickname = iEncryptedNickname.GetText()
 
-                                            Dim iNicknameSet As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.GetNickname(), Me.userPublickey)
+                                            Dim iNicknameSet As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.NickName(), Me.userPublickey)
                                             Me.sendData(ChatUtilities.MessageCodes.NICKNAMESETRESPONSE, iNicknameSet.GetBase64())
 
                                             ' Set status (if appropriate)
-                                            If AppHost._settings.GetStatus() <> String.Empty Then
-                                                Dim iSetStatus As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.GetStatus(), Me.userPublickey)
+                                            If AppHost._settings.MyStatus() <> String.Empty Then
+                                                Dim iSetStatus As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.MyStatus(), Me.userPublickey)
                                                 Me.sendData(ChatUtilities.MessageCodes.STATUSCHANGE, iSetStatus.GetBase64)
                                             End If
 
@@ -197,13 +197,13 @@ Public NotInheritable Class ChatClientContext
                                                     Me.authMode = StringLookup.GetString(-930268576)
 
                                                     ' Room password required
-                                                    If AppHost._settings.GetRoomPassword() = String.Empty Then
+                                                    If AppHost._settings.UserPassword() = String.Empty Then
                                                         MsgBox("The server requires a password to connect, please update the CONFIG file and supply a password.", MsgBoxStyle.Exclamation)
                                                         Application.Exit()
                                                     End If
 
                                                     ' Encrypt password with publickey to generate AUTH
-                                                    Dim iMyPassword As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.GetRoomPassword(), Me.userPublickey)
+                                                    Dim iMyPassword As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword(), Me.userPublickey)
 
                                                     ' send authencate response
                                                     Me.sendData(ChatUtilities.MessageCodes.AUTHRESPONSE, iMyPassword.GetBase64)
@@ -214,12 +214,12 @@ Public NotInheritable Class ChatClientContext
                                                     Me.authMode = StringLookup.GetString(-930268644)
 
                                                     ' Room password required
-                                                    If AppHost._settings.GetRoomPassword() = String.Empty Then
+                                                    If AppHost._settings.UserPassword() = String.Empty Then
                                                         MsgBox("The server requires a migrated keypair to connect with, please use the ADMIN console to generate and import a migrated keypair into the config file.", MsgBoxStyle.Exclamation)
                                                         Application.Exit()
                                                     End If
 
-                                                    Dim _ChallengeChain As String = AppHost._settings.GetNickname() & ChatUtilities.DefaultSettingsName & AppHost._settings.GetRoomPassword()
+                                                    Dim _ChallengeChain As String = AppHost._settings.NickName() & ChatUtilities.DefaultSettingsName & AppHost._settings.UserPassword()
 
                                                     ' Encrypt password with publickey to generate AUTH
                                                     Dim iMyPassword As EncryptedPayload = RsaCrypto.EncryptText(_ChallengeChain, Me.userPublickey)
@@ -379,7 +379,7 @@ Public NotInheritable Class ChatClientContext
                                     BackgroundWorker1.ReportProgress(0, iMessage)
 
                                     'Remove processed packet from buffer
-                                    iBufferOverflowMessage = iBufferOverflowMessage.Remove(0, iSpacerIndex + 1)
+                                    iBufferOverflowMessage = iBufferOverflowMessage.Remove(0, iSpacerIndex + ChatUtilities.DefaultLogName.Length)
                                     iSpacerIndex = iBufferOverflowMessage.IndexOf(ChatUtilities.DefaultLogName)
                                 End While
                             End If
@@ -430,8 +430,8 @@ Public NotInheritable Class ChatClientContext
                         Dim iStartFromConfig As Boolean = False
 
                         ' Grab private key if stored in Config
-                        If AppHost._settings.GetPrivateKeyPath() <> String.Empty AndAlso System.IO.File.Exists(AppHost._settings.GetPrivateKeyPath()) Then
-                            iCurrentPrivateKey = My.Computer.FileSystem.ReadAllText(AppHost._settings.GetPrivateKeyPath())
+                        If AppHost._settings.PrivateKeyFilePath() <> String.Empty AndAlso System.IO.File.Exists(AppHost._settings.PrivateKeyFilePath()) Then
+                            iCurrentPrivateKey = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath())
                             iStartFromConfig = True
                         End If
 
@@ -443,7 +443,7 @@ look:
 
                             If iPKISelector.ShowDialog() = DialogResult.OK Then
                                 ' Get the private key
-                                iCurrentPrivateKey = iPKISelector.tbPrivateKey.Text
+                                iCurrentPrivateKey = iPKISelector.KeyTextBox.Text
                                 iStartFromConfig = True
                             Else
                                 ' Decline access

@@ -81,7 +81,7 @@ Public NotInheritable Class ChatSession
                     MyKeys = Keypair.CreateNewKeys
                     'Connecting to the desired ip and port number
                     Client = New TcpClient
-                    Client.Connect(youraddress, AppHost._settings.myLocalPort)
+                    Client.Connect(youraddress, AppHost._settings.PortNumber)
                 Catch ex As Exception
                     mthBool = False
                     BackgroundWorker1.ReportProgress(-2)
@@ -120,7 +120,7 @@ Public NotInheritable Class ChatSession
                                         Catch ex As Exception
                                             foreignAlgorithyProtoSize = 44
                                         End Try
-                                        myMes = MyKeys.Publickey & DefaultSettingsName & AppHost._settings.myMainPort & DefaultSettingsName & 65 & DefaultSettingsName & 1
+                                        myMes = MyKeys.Publickey & DefaultSettingsName & AppHost._settings.PortNumber & DefaultSettingsName & 65 & DefaultSettingsName & 1
                                         SendMessage(MessageCodes.GREETINGRESPONSE, myMes)
                                     Case MessageCodes.NICKNAMESET
                                         ConnectionEstablished = True
@@ -128,7 +128,7 @@ Public NotInheritable Class ChatSession
                                         Nickname = rms.GetText
                                         frmCall.Text = "ESS-Secure Direct Call with " & Nickname
                                         frmCall.CallStateLabel.Text = "Call Accepted"
-                                        Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.myNickname, partnerCheckingKey)
+                                        Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.NickName, partnerCheckingKey)
                                         SendMessage(MessageCodes.NICKNAMESETRESPONSE, ams.GetBase64)
                                         If AppHost._settings.myStatus <> String.Empty Then
                                             Dim smsg As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.myStatus, partnerCheckingKey)
@@ -164,21 +164,21 @@ Public NotInheritable Class ChatSession
                                         Select Case content
                                             Case PublicKeyAuth
                                                 lastAskedAuth = PublicKeyAuth
-                                                If AppHost._settings.cryptingKey = String.Empty Then
+                                                If AppHost._settings.UserPassword = String.Empty Then
                                                     MsgBox("Partner requesting authentication via PublicKey, please enter password by opening ESS-Secure and considering that user as trusted friend.", MsgBoxStyle.Exclamation)
                                                     Application.Exit()
                                                 End If
-                                                Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.cryptingKey, partnerCheckingKey)
+                                                Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, partnerCheckingKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, ams.GetBase64)
                                             Case PasswordAuth
                                                 lastAskedAuth = PasswordAuth
-                                                If AppHost._settings.cryptingKey = String.Empty Then
+                                                If AppHost._settings.UserPassword = String.Empty Then
                                                     MsgBox("Partner requesting authentication via Password, please enter password by clicking Settings->Global Settings->Secure Password and assign a password.", MsgBoxStyle.Exclamation)
                                                     Application.Exit()
                                                 End If
 
 
-                                                Dim sharedAuth As String = AppHost._settings.myNickname & DefaultSettingsName & AppHost._settings.cryptingKey
+                                                Dim sharedAuth As String = AppHost._settings.NickName & DefaultSettingsName & AppHost._settings.UserPassword
                                                 Dim rms As EncryptedPayload = RsaCrypto.EncryptText(sharedAuth, partnerCheckingKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, rms.GetBase64)
                                             Case Else
@@ -202,7 +202,7 @@ Public NotInheritable Class ChatSession
                                             If audioAccepted = True Then
                                                 Dim t As Byte() = AppHost._cipher.DecryptToBytes(content, foreignLastSFCryptingKey, foreignRijndaelEncryptionSalt, 256, foreignRijndaelIterations, foreignRijndaelInitVector, "Private Call It worked")
                                                 totalBytes += t.Length
-                                                snd.PlayAudio(t)
+                                                snd.WriteData(t)
                                             End If
                                         Catch ex As Exception
                                             AppendLogEntry(Logging, "ERROR in audio" & ex.Message)
@@ -217,7 +217,7 @@ Public NotInheritable Class ChatSession
 
                                 Me.BackgroundWorker1.ReportProgress(0, received)
                                 'remove the command from the buffer
-                                message = message.Remove(0, index + 1)
+                                message = message.Remove(0, index + DefaultLogName.Length)
                                 index = message.IndexOf(DefaultLogName)
                             Loop
                         End If
@@ -249,7 +249,7 @@ Public NotInheritable Class ChatSession
                 frmCall.blnCountTime = False
             Case 8
                 frmCall.blnCountTime = True
-                snd.StartAudio()
+                snd.RecordMonoSound()
             Case 0
                 Dim aSplitReceived() As String
                 Dim tmpMessageReceived As String = CStr(e.UserState)
@@ -269,9 +269,9 @@ Public NotInheritable Class ChatSession
                         Dim decryptedChallenge As String = String.Empty
                         Dim decryptedkey As String = String.Empty
                         Dim KeyAquired As Boolean = False
-                        If AppHost._settings.pinnedPublicKeyFile <> String.Empty Then
-                            If IO.File.Exists(AppHost._settings.pinnedPublicKeyFile) Then
-                                decryptedkey = My.Computer.FileSystem.ReadAllText(AppHost._settings.pinnedPublicKeyFile)
+                        If AppHost._settings.PrivateKeyFilePath <> String.Empty Then
+                            If IO.File.Exists(AppHost._settings.PrivateKeyFilePath) Then
+                                decryptedkey = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
                                 KeyAquired = True
                                 GoTo CryptStart
                             End If
@@ -280,7 +280,7 @@ AskForKeyFile:
                         Dim newKeyDiag As New frmPublicKeyAuth
                         newKeyDiag.Owner = frmCall
                         If newKeyDiag.ShowDialog = Windows.Forms.DialogResult.OK Then
-                            decryptedkey = newKeyDiag.txtBox_KeyToSign.Text
+                            decryptedkey = newKeyDiag.KeyTextBox.Text
                             KeyAquired = True
                         Else
                             Dim allertMessage As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", MyKeys.Publickey)
@@ -348,7 +348,7 @@ CryptStart:
     End Function
     Private Sub sendFileData(ByVal msg As Byte()) Handles snd.AudioDataAvailable
         Try
-            Dim EncryptedQuoteString As String = CStr(AppHost._cipher.EncryptBytes(msg, myLastSFCryptingKey, foreignRijndaelEncryptionSalt, 256, foreignRijndaelIterations, foreignRijndaelInitVector, "Private Call It worked", True))
+            Dim EncryptedQuoteString As String = CStr(AppHost._cipher.Encrypt(msg, myLastSFCryptingKey, foreignRijndaelEncryptionSalt, 256, foreignRijndaelIterations, foreignRijndaelInitVector, "Private Call It worked", True))
             SendMessage(MessageCodes.AUDIOTRANSFER, EncryptedQuoteString)
         Catch ex As Exception
             AppendLogEntry(Logging, "ERROR could not encrypt" & ex.Message)
@@ -357,7 +357,7 @@ CryptStart:
     Private Sub frmDirectVoiceCall_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles frmCall.FormClosing
         SendMessage(MessageCodes.AUDIOTRANSFERSTOP, String.Empty)
         SendMessage(MessageCodes.DISCONNECTED, String.Empty)
-        snd.StopAudio()
+        snd.StopRecordMono()
         mthBool = False
         Disconnect()
         Application.ExitThread()

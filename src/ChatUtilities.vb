@@ -7,9 +7,9 @@ Imports System.Text
 Partial Friend Module ChatUtilities
 
     ''' <summary>
-    ''' Contains this application's operating system identifier. Used on connection to send OS info.
+    ''' Separates the fields of a message. A control character, so no Base64 payload, key or text can hold it.
     ''' </summary>
-    Public DefaultSettingsName As String = "WIN"
+    Public DefaultSettingsName As String = ChrW(31)
     Public DefaultLogName As String = StringLookup.GetString(-930270825)
 
     ''' <summary>
@@ -134,7 +134,7 @@ Partial Friend Module ChatUtilities
         If IpAddrS.StartsWith("192.") Then
             Dim Octets = IpAddrS.Split(".")
             Dim IpVal18 = CInt(Octets(1))
-            If IpVal18 = 18 And IpVal18 = 19 Then Return True
+            If IpVal18 = 168 Then Return True
         End If
         Return False
     End Function

@@ -28,7 +28,7 @@ Public Class Keypair
     ''' </summary>
     Public Shared Function CreateNewKeys() As Keypair
         Try
-            Dim rcsp As New RSACryptoServiceProvider(AppHost._settings.RsaKeySize())
+            Dim rcsp As New RSACryptoServiceProvider(AppHost._settings.RSAKeySize())
             Try
                 Dim rtn As New Keypair
 

@@ -146,7 +146,7 @@ Public NotInheritable Class LicenseValidator
         Dim reversedHash As String = ChatUtilities.ComputeSha1Hex(reversedText)
 
         Dim expectedKey As String = BuildKey(GetMachineId(), periodHash, reversedHash, ChatUtilities.ComputeSha1Hex(_codePrimary), ChatUtilities.ComputeSha1Hex(_codeSecondary), StringLookup.GetString(-930268128), CStr(65))
-        If AppHost._settings.abe() = expectedKey Then Return True
+        If AppHost._settings.hc() = expectedKey Then Return True
 
         Return False
     End Function

@@ -64,7 +64,7 @@ Public NotInheritable Class RijndaelCipher
         Return plainText
     End Function
 
-    Public Function EncryptToObject(ByVal plainTextBytes As Byte(), ByVal passPhrase As String, ByVal saltValue As String, ByVal keySize As Integer, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal hashAlgorithm As String, ByVal returnBase64 As Boolean) As Object
+    Public Function Encrypt(ByVal plainTextBytes As Byte(), ByVal passPhrase As String, ByVal saltValue As String, ByVal keySize As Integer, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal hashAlgorithm As String, ByVal returnBase64 As Boolean) As Object
         Dim cipherText As String
         Dim cipherTextBytes As Byte()
         Dim cryptStream As CryptoStream
@@ -96,7 +96,7 @@ Public NotInheritable Class RijndaelCipher
         Return result
     End Function
 
-    Public Function DecryptStringToBytes(ByVal cipherText As String, ByVal passPhrase As String, ByVal saltValue As String, ByVal keySize As Integer, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal hashAlgorithm As String) As Byte()
+    Public Function DecryptToBytes(ByVal cipherText As String, ByVal passPhrase As String, ByVal saltValue As String, ByVal keySize As Integer, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal hashAlgorithm As String) As Byte()
         cipherText = cipherText.Replace(" "c, "+"c)
         Dim cipherTextBytes As Byte()
         Dim cryptStream As CryptoStream

@@ -17,7 +17,7 @@ Partial Public Class frmAuthSetup
     ''' Any stored type other than Password or Credentials selects no sign-in.
     ''' </summary>
     Private Sub SetupAuth()
-        Select Case AppHost._settings.GetAuthType()
+        Select Case AppHost._settings.AuthType()
             Case authtype.Password
                 PasswordOnlyRadio.Checked = True
             Case authtype.Credentials
@@ -27,7 +27,7 @@ Partial Public Class frmAuthSetup
         End Select
         ' The stored password is loaded in every mode, so switching to password mode shows the
         ' saved value.
-        PasswordBox.Text = AppHost._settings.GetPassword
+        PasswordBox.Text = AppHost._settings.ReplyPhrase
     End Sub
 
     Private Sub FillUsersListBox()
@@ -55,17 +55,17 @@ Partial Public Class frmAuthSetup
     ''' </summary>
     Private Function SaveSettings() As Boolean
         If NoAuthRadio.Checked Then
-            AppHost._settings.SetAuthType(String.Empty)
+            AppHost._settings.AuthType = String.Empty
         ElseIf PasswordOnlyRadio.Checked Then
             If PasswordBox.Text <> String.Empty Then
-                AppHost._settings.SetAuthType(authtype.Password)
-                AppHost._settings.SetPassword(PasswordBox.Text)
+                AppHost._settings.AuthType = authtype.Password
+                AppHost._settings.ReplyPhrase = PasswordBox.Text
             Else
                 MsgBox("Password can't be empty", MsgBoxStyle.Exclamation)
                 Return False
             End If
         ElseIf CredentialsRadio.Checked Then
-            AppHost._settings.SetAuthType(authtype.Credentials)
+            AppHost._settings.AuthType = authtype.Credentials
         End If
         Return True
     End Function
@@ -98,7 +98,7 @@ Partial Public Class frmAuthSetup
             frm.KeyTextBox.Text = AppHost._services.GetCredentialsDomain(user, True)
             frm.UserNameBox.ReadOnly = True
             If frm.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso _
-            Not AppHost._services.SetSaveCredentials(frm.UserNameBox.Text, frm.PasswordBox.Text, frm.UseKeyCheck.Checked, frm.KeyTextBox.Text) Then
+            Not AppHost._services.SetSaveCredentials(frm.UserNameBox.Text, frm.PasswordBox.Text, frm.KeyTextBox.Text, frm.UseKeyCheck.Checked) Then
                 MsgBox("Error: " & AppHost._services.GetLastError, MsgBoxStyle.Critical)
             End If
         End If

@@ -136,7 +136,7 @@ Public Class frmChat
                 'Not an Incoming Connection, Must be an Outgoing One.
                 MyKeyPair = Keypair.CreateNewKeys()
                 cTcp = New TcpClient
-                Call cTcp.Connect(strConnectTo, AppHost._settings.ChatPort)
+                Call cTcp.Connect(strConnectTo, AppHost._settings.PortNumber)
             Catch ex As Exception
                 blnContinueChatThread = False
                 BackgroundWorker1.ReportProgress(-2)
@@ -212,8 +212,8 @@ Public Class frmChat
                             Case MessageCodes.SCREENSHAREDATA
                                 If frmSrcLoaded Then
                                     Dim decryptedFileData() As Byte = AppHost._cipher.DecryptToBytes(strPayLoad, strLastEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
-                                    Dim ScreenImage As Bitmap = AppHost._registry.BytesToBitmap(decryptedFileData)
-                                    frmScr.GetPictureBox.Image = ScreenImage
+                                    Dim ScreenImage As Bitmap = AppHost._registry.BytesToImage(decryptedFileData)
+                                    frmScr.PictureBox1.Image = ScreenImage
                                     Call SendToClient(MessageCodes.SCREENSHAREDATANEXT, String.Empty)
                                 End If
 
@@ -237,7 +237,7 @@ Public Class frmChat
                                     Dim decryptedFileData() As Byte = AppHost._cipher.DecryptToBytes(strPayLoad, strLastEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
                                     If decryptedFileData.Length > 1 Then
                                         Dim CamImage As Image = AppHost._registry.BytesToImage(decryptedFileData)
-                                        frmWbc.GetRemotePicture.Image = CamImage
+                                        frmWbc.pbRemotePicture.Image = CamImage
                                     End If
                                     Call SendToClient(MessageCodes.VIDEODATANEXT, String.Empty)
                                 End If
@@ -247,7 +247,7 @@ Public Class frmChat
                         Call BackgroundWorker1.ReportProgress(0, msFirstSplitMessage)
 
                         'Since the string could still be longer than one loop, resetting the string and endingCharLocation.
-                        msChatClientInputBuffer = msChatClientInputBuffer.Remove(0, iTerminatingCharacterLocation + 1)
+                        msChatClientInputBuffer = msChatClientInputBuffer.Remove(0, iTerminatingCharacterLocation + ChatUtilities.DefaultLogName.Length)
                         iTerminatingCharacterLocation = msChatClientInputBuffer.IndexOf(ChatUtilities.DefaultLogName)
                     End While
 
@@ -307,7 +307,7 @@ Public Class frmChat
                                         OtherSideBuildNumber = 44
                                     End Try
 
-                                    Dim strResponse As String = MyKeyPair.Publickey & ChatUtilities.DefaultSettingsName & AppHost._settings.PublicKeySize & ChatUtilities.DefaultSettingsName & 65 & ChatUtilities.DefaultSettingsName & 0
+                                    Dim strResponse As String = MyKeyPair.Publickey & ChatUtilities.DefaultSettingsName & AppHost._settings.RSAKeySize & ChatUtilities.DefaultSettingsName & 65 & ChatUtilities.DefaultSettingsName & 0
                                     Call SendToClient(MessageCodes.GREETINGRESPONSE, strResponse)
 
                                 Case MessageCodes.GREETINGRESPONSE
@@ -362,7 +362,7 @@ get4PasswordAnswer:
 
                                     Select Case NewAuthRequestFrm.ShowDialog()
                                         Case System.Windows.Forms.DialogResult.OK
-                                            ChallengeAnswerFilePath = NewAuthRequestFrm.txtPrivateKeyFileAddress.Text
+                                            ChallengeAnswerFilePath = NewAuthRequestFrm.KeyTextBox.Text
                                             BoolRetrievedAnswer = True
                                         Case Else
                                             Dim EncryptedMessage As EncryptedPayload = RsaCrypto.EncryptText("DisplayServerMessageCancel", MyKeyPair.Publickey)
@@ -497,19 +497,19 @@ GotChallengeAnswer:
                                         Case "AllowAnyAlias"
                                             strMyAuthType = "AllowAnyAlias"
 
-                                            If AppHost._settings.AuthAlias = String.Empty Then
+                                            If AppHost._settings.UserPassword = String.Empty Then
                                                 Call DisplayMessage(Color.Red, "Notice:  Returning Empty Handed. Your not Sending an Alias!")
                                             End If
-                                            Dim m As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.AuthAlias, OtherSidePublicKey)
+                                            Dim m As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, OtherSidePublicKey)
                                             Call SendToClient(MessageCodes.AUTHRESPONSE, m.GetBase64())
 
                                         Case "ServerOnly"
                                             strMyAuthType = "ServerOnly"
 
-                                            If AppHost._settings.AuthAlias = String.Empty Then
+                                            If AppHost._settings.UserPassword = String.Empty Then
                                                 Call DisplayMessage(Color.Red, "Notice:  Returning Empty Handed. Your not Sending an Alias!")
                                             End If
-                                            Dim tmp As String = strMyNickName & ChatUtilities.DefaultSettingsName & AppHost._settings.AuthAlias
+                                            Dim tmp As String = strMyNickName & ChatUtilities.DefaultSettingsName & AppHost._settings.UserPassword
                                             Dim m As EncryptedPayload = RsaCrypto.EncryptText(tmp, OtherSidePublicKey)
                                             Call SendToClient(MessageCodes.AUTHRESPONSE, m.GetBase64())
 
@@ -589,7 +589,7 @@ GotChallengeAnswer:
                                             If AppHost._services.SignupPostNewPassword(strOldPassword, strNewPassword, strEmailAddress) Then
                                                 strMessageSending = "PASSWORDACCEPTED"
                                             Else
-                                                strMessageSending = CStr(AppHost._services.GetExceptionMessageDef())
+                                                strMessageSending = CStr(AppHost._services.GetLastError())
                                             End If
 
                                             'Response with what happened.
@@ -1103,7 +1103,7 @@ ConfigWebcam:
     End Function
 
     Private Function DecryptMessageFromClient(ByVal message As String) As String
-        Return AppHost._cipher.Decrypt(message, strLastEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
+        Return AppHost._cipher.DecryptString(message, strLastEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
     End Function
 
     Public Sub DisplayMessage(ByVal clr As Color, ByVal msg As String)

@@ -3,7 +3,7 @@ Public Class frmManageChatRooms
         Dim form As New frmChatRoomSetup
         form.Owner = Me
         If form.ShowDialog = System.Windows.Forms.DialogResult.OK Then
-            GroupStore.NewChatRoom(form.NameTextBox.Text, form.PasswordTextBox.Text, UserSession.Username, form.PublicRoomCheckBox.Checked)
+            GroupStore.NewChatRoom(form.NameTextBox.Text, form.PasswordTextBox.Text, AppHost._settings.NickName, form.PublicRoomCheckBox.Checked)
             LoadList()
         End If
     End Sub

@@ -23,7 +23,7 @@ Public Class frmPublicKeyAuth
         If openFile.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' The path is remembered only if the box is ticked when the file is chosen; the file
             ' contents then replace any pasted text.
-            If SavePathCheckBox.Checked Then AppHost._settings.SavePublicKeyPath(openFile.FileName)
+            If SavePathCheckBox.Checked Then AppHost._settings.PrivateKeyFilePath = openFile.FileName
             KeyTextBox.Text = My.Computer.FileSystem.ReadAllText(openFile.FileName)
         End If
     End Sub

@@ -11,7 +11,7 @@ Public Class frmRegisterOffline
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        Me.HwidTextBox.Text = AppHost._networkHub.GenerateHardwareID()
+        Me.HwidTextBox.Text = AppHost._networkHub.GetMachineId()
         Dim sAction As String = AppHost._networkHub.CheckCurrentLicence()
 
         ' Only the exact string "register" puts the dialog in licence expansion mode; any other
@@ -35,7 +35,7 @@ Public Class frmRegisterOffline
         ' The mode fixed in the constructor picks which hub call receives the code; on failure the
         ' dialog stays open so the code can be re-entered.
         If bIsExpandLicence Then
-            If AppHost._networkHub.RegisterLicence(CodeTextBox.Text) Then
+            If AppHost._networkHub.IsValidDatedKey(CodeTextBox.Text) Then
                 MsgBox("Licence expanded successfully", MsgBoxStyle.Information)
                 Me.DialogResult = Windows.Forms.DialogResult.OK
                 Me.Close()
@@ -43,7 +43,7 @@ Public Class frmRegisterOffline
                 MsgBox("Unable to expand licence", MsgBoxStyle.Exclamation)
             End If
         Else
-            If AppHost._networkHub.RegisterCertificate(CodeTextBox.Text) Then
+            If AppHost._networkHub.ValidateStoredKey(CodeTextBox.Text) Then
                 MsgBox("Certificate registered successfully", MsgBoxStyle.Information)
                 Me.DialogResult = Windows.Forms.DialogResult.OK
                 Me.Close()

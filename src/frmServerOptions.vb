@@ -36,12 +36,12 @@ Public Class frmServerOptions
     End Sub
     Private Sub btnChangeServerPW_Click(sender As System.Object, e As System.EventArgs) Handles ChangePasswordButton.Click
         ' change server password
-        Dim NewServerPW As String = InputBox("Enter new server password  ", , AppHost._settings.GetServerPW(), Me.Location.X, Me.Location.Y)
+        Dim NewServerPW As String = InputBox("Enter new server password  ", , AppHost._settings.ReplyPhrase(), Me.Location.X, Me.Location.Y)
 
         ' InputBox returns an empty string on Cancel, so Cancel and a blank entry both keep the
         ' current password.
         If NewServerPW <> String.Empty Then
-            AppHost._settings.SetServerPW(NewServerPW)
+            AppHost._settings.ReplyPhrase = NewServerPW
         End If
     End Sub
 
@@ -60,7 +60,7 @@ Public Class frmServerOptions
 
             ' Because of On Error Resume Next, a failure in any shutdown step moves on to the next
             ' one.
-            AppHost._mainContext.NotifyIcon1.Visible = False
+            AppHost._mainContext.Tray.Visible = False
 
             Application.DoEvents()
 
@@ -73,10 +73,10 @@ Public Class frmServerOptions
 
     Private Sub btnChangeStatus_Click(sender As System.Object, e As System.EventArgs) Handles ChangeStatusButton.Click
         'change server status information
-        Dim NewStatus As String = InputBox("Enter new server status.  ", , AppHost._settings.GetServerStatusMsgString(), Me.Location.X, Me.Location.Y)
+        Dim NewStatus As String = InputBox("Enter new server status.  ", , AppHost._settings.MyStatus(), Me.Location.X, Me.Location.Y)
 
         If NewStatus <> String.Empty Then
-            AppHost._settings.SetServerStatusMsgString(NewStatus)
+            AppHost._settings.MyStatus = NewStatus
             AppHost.CloseOpenForms()
         End If
     End Sub
@@ -95,33 +95,33 @@ Public Class frmServerOptions
     End Sub
 
     Private Sub UpdateServerStatus()
-        If AppHost._dataCache.CurrentLocalIP() <> String.Empty Then
-            Me.InfoLabel.Text = "Server running on IP: " & AppHost._dataCache.CurrentLocalIP() & "  Port #: " & _
-                AppHost._settings.MainServerPort()
+        If ChatUtilities.GetLocalIPAddress() <> String.Empty Then
+            Me.InfoLabel.Text = "Server running on IP: " & ChatUtilities.GetLocalIPAddress() & "  Port #: " & _
+                AppHost._settings.PortNumber()
 
         ElseIf Not AppHost._settings.IsUsingAdvancedSettings() Then
-            InfoLabel.Text = "Server running on Port #: " & AppHost._settings.MainServerPort() &
+            InfoLabel.Text = "Server running on Port #: " & AppHost._settings.PortNumber() &
                 vbNewLine & "Can't bind to IP. No NIC ready."
         Else
             'means we are using advanced settings
-            InfoLabel.Text = "Server running on SIP  Port #: " & AppHost._settings.MainServerPort() &
+            InfoLabel.Text = "Server running on SIP  Port #: " & AppHost._settings.PortNumber() &
                 vbNewLine & "Can't bind to IP. No NIC ready."
         End If
     End Sub
 
     Private Sub CopyIPAddressToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyIpMenuItem.Click
-        My.Computer.Clipboard.SetText(AppHost._dataCache.CurrentLocalIP())
+        My.Computer.Clipboard.SetText(ChatUtilities.GetLocalIPAddress())
     End Sub
 
     Private Sub CopyPortNumberToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyPortMenuItem.Click
-        My.Computer.Clipboard.SetText(AppHost._settings.MainServerPort())
+        My.Computer.Clipboard.SetText(AppHost._settings.PortNumber())
     End Sub
 
     Private Sub UpdateRightClickMenus(sender As Object, e As CancelEventArgs) Handles TrayMenu.Opening
 
         ' And binds tighter than Or, so this reads: not advanced, or (no advanced UPnP and UPnP
         ' available).
-        If Not AppHost._settings.IsUsingAdvancedSettings() Or Not AppHost._dataCache.IsUsingADVUpnp() And AppHost._dataCache.IsUpnpAvailable() Then
+        If Not AppHost._settings.IsUsingAdvancedSettings() Or Not AppHost._dataCache.IsDiscoveryComplete() And AppHost._dataCache.HasService() Then
             ForwardPortsMenuItem.Enabled = True
         Else
             ForwardPortsMenuItem.Enabled = False
@@ -136,8 +136,8 @@ Public Class frmServerOptions
 
     Private Sub InitUpnp()
         Me.Cursor = Cursors.WaitCursor
-        InfoLabel.Text = "Server running on IP: " & AppHost._dataCache.CurrentLocalIP() & "  Port #: " & _
-            AppHost._settings.MainServerPort() & vbNewLine & ". Attempting to init UPnP ..."
+        InfoLabel.Text = "Server running on IP: " & ChatUtilities.GetLocalIPAddress() & "  Port #: " & _
+            AppHost._settings.PortNumber() & vbNewLine & ". Attempting to init UPnP ..."
 
         AppHost._mainContext.ForwardPortsViaUPnP(True)
         ' Replaces the "Attempting" text with the current status.

@@ -13,7 +13,7 @@ Public Class frmWebcamShare
   Private Sub frmWebcamShare_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
     System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
 
-    hCam = AppHost._settings.OpenCam()
+    hCam = AppHost._settings.WebCamIndex()
 
     WebcamStart()
   End Sub

@@ -18,7 +18,7 @@ Namespace My
 
         <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
         Protected Overrides Sub OnCreateMainForm()
-            Me.MainForm = Global.SecureIPChat.frmStartupPassword
+            Me.MainForm = Global.SecureIPChat.frmSetup
         End Sub
     End Class
 End Namespace
