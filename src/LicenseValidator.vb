@@ -175,6 +175,16 @@ Public NotInheritable Class LicenseValidator
         Return StringLookup.GetString(-930278265)
     End Function
 
+    ''' <summary>
+    ''' "register" once one of the three editions is stored, else String.Empty.
+    ''' </summary>
+    Public Function CheckCurrentLicence() As String
+        Dim activationType As String = GetActivationType()
+        If activationType = StringLookup.GetString(-930251244) Or activationType = StringLookup.GetString(-930251234) Or activationType = StringLookup.GetString(-930251264) Then Return "register"
+
+        Return String.Empty
+    End Function
+
     Public Function GetMachineId() As String
 
         ' The ID is cached once it is not empty, so a hardware change during the run is not seen.

@@ -29,5 +29,9 @@ Public NotInheritable Class SocketHelper
             _address = address
             _port = port
         End Sub
+
+        Public Function ToDisplayString() As String
+            Return _address & ":" & _port
+        End Function
     End Class
 End Class

@@ -1,5 +1,7 @@
 Public Class frmWebcamShare
   Public ownr As frmChat
+  Private hCam As Integer
+  Private hVideo As Integer
 
   Private Sub frmWebcamShare_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
     WebcamStop()
