@@ -8,6 +8,9 @@ Public Class frmGroupChat
 
     Private _currentGroup As Group = Nothing
 
+    Private isShown As Boolean = False
+    Private pendingLines As New List(Of KeyValuePair(Of Color, String))
+
     Public Sub New()
         ' This call is required by the designer.
         InitializeComponent()
@@ -48,11 +51,20 @@ Public Class frmGroupChat
                 Exit Sub
             End If
 
-            ConversationBox.SelectionStart = ConversationBox.TextLength
-            ConversationBox.SelectionLength = 0
+            ' Lines that come before the window is first shown wait for it (Mono drops the colour
+            ' of text added to a box that has not been shown yet).
+            If Not isShown Then
+                pendingLines.Add(New KeyValuePair(Of Color, String)(clr, msg))
+                Exit Sub
+            End If
+
+            ' The line is added first and then coloured, which works the same on an empty box.
+            Dim line As String = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
+            Dim start As Integer = ConversationBox.TextLength
+            ConversationBox.AppendText(line)
+            ConversationBox.Select(start, ConversationBox.TextLength - start)
             ConversationBox.SelectionColor = clr
-            ConversationBox.SelectedText = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
-            ConversationBox.SelectionStart = ConversationBox.TextLength
+            ConversationBox.Select(ConversationBox.TextLength, 0)
             ConversationBox.ScrollToCaret()
         Catch ex As Exception
             ' The window is closing or gone.
@@ -90,6 +102,15 @@ Public Class frmGroupChat
             RaiseEvent SendMessage(MessageTextBox.Text)
         End If
         MessageTextBox.Focus()
+    End Sub
+
+    Private Sub frmGroupChat_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+        isShown = True
+        For Each pending As KeyValuePair(Of Color, String) In pendingLines
+            DisplayMessage(pending.Key, pending.Value)
+        Next
+        pendingLines.Clear()
+        MessageTextBox.Select()
     End Sub
 
     Private Sub frmGroupChat_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed

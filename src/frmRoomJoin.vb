@@ -1,0 +1,30 @@
+Public Class frmRoomJoin
+
+    ''' <summary>
+    ''' The server's message is shown only when the caller set tbServerDisplay.Text (it then also
+    ''' made the window taller by tbServerDisplay.Height + 3): the box takes the top and the rest
+    ''' moves down into the added height.
+    ''' </summary>
+    Private Sub frmRoomJoin_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If tbServerDisplay.Text <> String.Empty Then
+            Dim shift As Integer = tbServerDisplay.Height + 3
+            For Each ctl As Control In Me.Controls
+                If ctl IsNot tbServerDisplay Then ctl.Top += shift
+            Next
+            tbServerDisplay.Visible = True
+        End If
+        If GetCmbGroup.Items.Count > 0 AndAlso GetCmbGroup.Text = String.Empty Then GetCmbGroup.SelectedIndex = 0
+        GetCmbGroup.Select()
+    End Sub
+
+    ' The room may be picked from the list or typed.
+    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
+        If GetCmbGroup.Text.Trim = String.Empty Then
+            MsgBox("Please choose or type the name of a chat room.", MsgBoxStyle.Exclamation)
+            Exit Sub
+        End If
+
+        Me.DialogResult = Windows.Forms.DialogResult.OK
+        Me.Close()
+    End Sub
+End Class
