@@ -66,6 +66,7 @@ Partial Class frmChangeMyPassword
         'OkButton
         '
         Me.OkButton.Location = New System.Drawing.Point(144, 68)
+        Me.OkButton.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.OkButton.Name = "OkButton"
         Me.OkButton.Size = New System.Drawing.Size(75, 23)
         Me.OkButton.TabIndex = 2

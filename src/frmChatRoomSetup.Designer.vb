@@ -77,6 +77,7 @@ Partial Class frmChatRoomSetup
         'OkButton
         '
         Me.OkButton.Location = New System.Drawing.Point(134, 94)
+        Me.OkButton.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.OkButton.Name = "OkButton"
         Me.OkButton.Size = New System.Drawing.Size(75, 23)
         Me.OkButton.TabIndex = 3

@@ -8,9 +8,6 @@ Public Class frmGroupChat
 
     Private _currentGroup As Group = Nothing
 
-    Private isShown As Boolean = False
-    Private pendingLines As New List(Of KeyValuePair(Of Color, String))
-
     Public Sub New()
         ' This call is required by the designer.
         InitializeComponent()
@@ -48,13 +45,6 @@ Public Class frmGroupChat
         Try
             If Me.InvokeRequired Then
                 Me.Invoke(New Action(Of Color, String)(AddressOf DisplayMessage), clr, msg)
-                Exit Sub
-            End If
-
-            ' Lines that come before the window is first shown wait for it (Mono drops the colour
-            ' of text added to a box that has not been shown yet).
-            If Not isShown Then
-                pendingLines.Add(New KeyValuePair(Of Color, String)(clr, msg))
                 Exit Sub
             End If
 
@@ -102,15 +92,6 @@ Public Class frmGroupChat
             RaiseEvent SendMessage(MessageTextBox.Text)
         End If
         MessageTextBox.Focus()
-    End Sub
-
-    Private Sub frmGroupChat_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
-        isShown = True
-        For Each pending As KeyValuePair(Of Color, String) In pendingLines
-            DisplayMessage(pending.Key, pending.Value)
-        Next
-        pendingLines.Clear()
-        MessageTextBox.Select()
     End Sub
 
     Private Sub frmGroupChat_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed

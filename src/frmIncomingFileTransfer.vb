@@ -25,12 +25,7 @@ Public Class frmIncomingFileTransfer
     End Sub
 
     Private Sub AcceptFileButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AcceptFileButton.Click
-        Dim folder As String = SaveFolderTextBox.Text.Trim
-        If folder = String.Empty OrElse Not IO.Directory.Exists(folder) Then
-            MsgBox("Please choose an existing folder to save the file in.", MsgBoxStyle.Exclamation)
-            Exit Sub
-        End If
-
+        Dim folder As String = SaveFolderTextBox.Text
         If Not folder.EndsWith(IO.Path.DirectorySeparatorChar) Then folder &= IO.Path.DirectorySeparatorChar
         strSaveDirectory = folder
         Me.DialogResult = Windows.Forms.DialogResult.OK

@@ -17,14 +17,4 @@ Public Class frmRoomJoin
         GetCmbGroup.Select()
     End Sub
 
-    ' The room may be picked from the list or typed.
-    Private Sub OkButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OkButton.Click
-        If GetCmbGroup.Text.Trim = String.Empty Then
-            MsgBox("Please choose or type the name of a chat room.", MsgBoxStyle.Exclamation)
-            Exit Sub
-        End If
-
-        Me.DialogResult = Windows.Forms.DialogResult.OK
-        Me.Close()
-    End Sub
 End Class

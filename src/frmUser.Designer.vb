@@ -97,6 +97,7 @@ Partial Class frmUser
         'OkButton
         '
         Me.OkButton.Location = New System.Drawing.Point(204, 240)
+        Me.OkButton.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.OkButton.Name = "OkButton"
         Me.OkButton.Size = New System.Drawing.Size(75, 23)
         Me.OkButton.TabIndex = 4
