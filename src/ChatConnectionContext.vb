@@ -31,7 +31,7 @@ Public NotInheritable Class ChatConnectionContext
     Private _challenge As String = String.Empty
     Private _group As Group
     Private _writeLock As New Object
-    Private _threadControl As Control
+    Private _threadForm As Form
 
     Public Sub New()
         BackgroundWorker1.WorkerReportsProgress = True
@@ -43,10 +43,10 @@ Public NotInheritable Class ChatConnectionContext
         BackgroundWorker1.RunWorkerAsync()
         frmCall = New SecureIPChat.frmDirectVoiceCall()
         ' Under Mono every WindowsFormsSynchronizationContext posts to the program's first UI thread, and
-        ' ExitThread ends this thread's Application.Run only when called on this thread: this control's
-        ' handle belongs to this thread, so EndConnection posts the end through it.
-        _threadControl = New Control()
-        _threadControl.CreateControl()
+        ' ExitThread ends this thread's Application.Run only when called on this thread with a MainForm
+        ' made on this thread: this hidden form's handle is made here, and CloseContext runs through it.
+        _threadForm = New Form()
+        Dim handle As IntPtr = _threadForm.Handle
     End Sub
 
     ''' <summary>
@@ -224,6 +224,7 @@ Public NotInheritable Class ChatConnectionContext
                 If ring.ShowDialog() = DialogResult.OK Then
                     SendData(MessageCodes.AUDIOREQUESTRESPONSE, "ACCEPT")
                     _inCall = True
+                    frmCall = New SecureIPChat.frmDirectVoiceCall()
                     frmCall.Text = "Direct Call with " & _nickname
                     frmCall.CallStateLabel.Text = "Call Accepted"
                     frmCall.blnCountTime = True
@@ -311,11 +312,12 @@ Public NotInheritable Class ChatConnectionContext
         snd.StopRecordMono()
         If _group IsNot Nothing Then _group.Members.DeleteMember(_nickname)
         _client.Close()
-        _threadControl.BeginInvoke(New MethodInvoker(AddressOf CloseContext))
+        _threadForm.BeginInvoke(New MethodInvoker(AddressOf CloseContext))
     End Sub
 
     Private Sub CloseContext()
         frmCall.Close()
+        MainForm = _threadForm
         ExitThread()
     End Sub
 End Class

@@ -4,15 +4,16 @@ Imports System.Threading
 
 Partial Public NotInheritable Class TrayListenerContext
 
-    Private _portMapped As Boolean = False
+    Private _mappedPort As Integer = 0
+    Private _serverWindow As frmServerOptions
 
     Private Sub InitializeTrayContext()
-        Dim serverWindow As New frmServerOptions()
-        serverWindow.Show()
+        _serverWindow = New frmServerOptions()
+        _serverWindow.Show()
 
-        Tray.Icon = serverWindow.Icon
+        Tray.Icon = _serverWindow.Icon
         Tray.Text = My.Application.Info.ProductName
-        Tray.ContextMenuStrip = serverWindow.TrayMenu
+        Tray.ContextMenuStrip = _serverWindow.TrayMenu
         Tray.ContextMenuStrip.Items.Add("Register...", Nothing, AddressOf RegisterItem_Click)
         Tray.Visible = True
 
@@ -51,7 +52,7 @@ Partial Public NotInheritable Class TrayListenerContext
     Public Sub ForwardPortsViaUPnP(ByVal showResult As Boolean)
         AppHost._dataCache.DiscoverServices()
         Dim mapped As Boolean = AppHost._dataCache.AddPortMapping(AppHost._settings.PortNumber, "TCP", My.Application.Info.ProductName)
-        If mapped Then _portMapped = True
+        If mapped Then _mappedPort = AppHost._settings.PortNumber
 
         If showResult Then
             If mapped Then
@@ -70,7 +71,9 @@ Partial Public NotInheritable Class TrayListenerContext
     Protected Overrides Sub ExitThreadCore()
         tcpListener.Stop()
         Tray.Visible = False
-        If _portMapped Then AppHost._dataCache.DeletePortMapping(AppHost._settings.PortNumber, "TCP")
+        If _mappedPort <> 0 Then AppHost._dataCache.DeletePortMapping(_mappedPort, "TCP")
+        ' Mono ends this thread's Application.Run only through a MainForm made on this thread.
+        MainForm = _serverWindow
         MyBase.ExitThreadCore()
     End Sub
 
