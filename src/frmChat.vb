@@ -987,7 +987,7 @@ ConfigWebcam:
                 frmTD.DisplayMessage("SENDING:" & messageCode.ToString & ": " & value)
             End If
             Dim byteData() As Byte = System.Text.Encoding.ASCII.GetBytes(messageCode.ToString & ChatUtilities.DefaultSettingsName & value & ChatUtilities.DefaultLogName)
-            cTcp.GetStream.BeginWrite(byteData, 0, byteData.Length, AddressOf MyWriteCallBack, cTcp.GetStream) 'Must use Async for message to get there.
+            cTcp.GetStream.BeginWrite(byteData, 0, byteData.Length, AddressOf MyWriteCallBack, cTcp.GetStream).AsyncWaitHandle.WaitOne() 'Waits until written, so a notice sent before closing gets there.
 
             Return True
         Catch ex As Exception
