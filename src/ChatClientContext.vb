@@ -404,9 +404,13 @@ Public NotInheritable Class ChatClientContext
     Private Sub onGServerDetailsReceived(ByVal Sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
         Select Case e.ProgressPercentage
             Case 8
-                frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
+                ' Under Mono progress arrives on the program's first UI thread (My\MyApplication.vb):
+                ' the chat window is shown on the thread that made it, or showing it there never returns.
+                frmGChat.BeginInvoke(New MethodInvoker(Sub()
+                                                           frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
 
-                frmGChat.Show()
+                                                           frmGChat.Show()
+                                                       End Sub))
 
             Case -2
                 MsgBox(StringLookup.GetString(-930283132) & ipAddress & StringLookup.GetString(-930283080), MsgBoxStyle.Exclamation)

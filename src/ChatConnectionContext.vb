@@ -316,7 +316,13 @@ Public NotInheritable Class ChatConnectionContext
     End Sub
 
     Private Sub CloseContext()
-        frmCall.Close()
+        ' Under Mono the call window is made on the program's first UI thread (progress reports run
+        ' there): closed from here, its timer would be removed from that thread's list under it.
+        If frmCall.InvokeRequired Then
+            frmCall.BeginInvoke(New MethodInvoker(AddressOf frmCall.Close))
+        Else
+            frmCall.Close()
+        End If
         MainForm = _threadForm
         ExitThread()
     End Sub

@@ -12,6 +12,8 @@ Partial Friend Module ChatUtilities
     Public DefaultSettingsName As String = ChrW(31)
     Public DefaultLogName As String = StringLookup.GetString(-930270825)
 
+    Private ReadOnly LogLock As New Object
+
     ''' <summary>
     ''' Writes a message to the Error Log file in the program directory.
     ''' </summary>
@@ -19,16 +21,20 @@ Partial Friend Module ChatUtilities
     ''' <param name="Body">The full explanation (such as an exception message).</param>
     Public Sub AppendLogEntry(ByVal Subject As Object, ByVal Body As Object)
         Try
-            Dim DirLog = GetExecutablePath()
-            Dim LogFileS As String = DirLog & "Error Logs\"
-            Dim LogFileName As String = LogFileS & Subject & "-" & Now.Day & "-" & Now.Month & "-" & Now.Year & StringLookup.GetString(-930270837)
-            If IO.Directory.Exists(LogFileS) = False Then IO.Directory.CreateDirectory(LogFileS)
-            If IO.File.Exists(LogFileName) Then
-                Body = vbCrLf & "=====" & Now & vbCrLf & Body
-            Else
-                Body = Now & vbCrLf & Body
-            End If
-            My.Computer.FileSystem.WriteAllText(LogFileName, Body, True)
+            ' Windows on several threads log at once (two chats that drop together); a second
+            ' writer to the same file would fail with a sharing violation.
+            SyncLock LogLock
+                Dim DirLog = GetExecutablePath()
+                Dim LogFileS As String = DirLog & "Error Logs\"
+                Dim LogFileName As String = LogFileS & Subject & "-" & Now.Day & "-" & Now.Month & "-" & Now.Year & StringLookup.GetString(-930270837)
+                If IO.Directory.Exists(LogFileS) = False Then IO.Directory.CreateDirectory(LogFileS)
+                If IO.File.Exists(LogFileName) Then
+                    Body = vbCrLf & "=====" & Now & vbCrLf & Body
+                Else
+                    Body = Now & vbCrLf & Body
+                End If
+                My.Computer.FileSystem.WriteAllText(LogFileName, Body, True)
+            End SyncLock
         Catch ex As Exception
             MsgBox("Error writing to log: " & Body, MsgBoxStyle.Critical)
         End Try

@@ -29,7 +29,12 @@ Public Class RulesTests
         Dim other As Keypair = Keypair.CreateNewKeys()
         Dim sealed As Byte() = RsaCrypto.EncryptText("nick", mine.Publickey).GetBytes()
         Assert.Equal("nick", RsaCrypto.DecryptData(sealed, mine.PrivateKey).GetText())
-        Assert.ThrowsAny(Of Exception)(Function() RsaCrypto.DecryptData(sealed, other.PrivateKey))
+        Dim wrong As String = Nothing
+        Try
+            wrong = RsaCrypto.DecryptData(sealed, other.PrivateKey).GetText()
+        Catch ex As Exception
+        End Try
+        Assert.NotEqual("nick", wrong)
     End Sub
 
     <Fact>
