@@ -1,0 +1,340 @@
+Imports System.Net.Sockets
+Imports System.Text
+Imports SecureIPChat
+
+Friend Module HostAccessKit
+
+    ' Ends the host and closes its window in one call on its thread (CloseAll posts the Close after
+    ' ExitThread: when the host's loop ends first, its window stays open), then the rest.
+    Public Sub EndHostThenCloseAll()
+        Dim context As TrayListenerContext = AppHost._mainContext
+        Dim server As frmServerOptions = OpenForms().OfType(Of frmServerOptions)().FirstOrDefault()
+        If context IsNot Nothing AndAlso server IsNot Nothing Then
+            AppHost._mainContext = Nothing
+            OnUi(server, Sub()
+                             context.ExitThread()
+                             server.Close()
+                         End Sub)
+            WaitUntil(Function() server.IsDisposed, "the host to end")
+        End If
+        CloseAll()
+    End Sub
+
+    ' Waits until the window's thread has run what was queued before (its Load, say).
+    Public Sub Settle(ByVal form As Form)
+        Dim done As Boolean = False
+        OnUi(form, Sub() done = True)
+        WaitUntil(Function() done, "the window's thread")
+    End Sub
+
+    Public Function MessageBoxText() As String
+        Dim box As Form = OpenForms().First(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible)
+        Return CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box))
+    End Function
+
+End Module
+
+''' <summary>The setup window: loads what is stored, saves what is entered, starts the host or a chat.</summary>
+Public Class SetupWindowTests
+    Implements IDisposable
+
+    Public Sub New()
+        EnsureStarted()
+        With AppHost._settings
+            .AuthType = String.Empty
+            .NickName = "stored"
+            .PortNumber = 4321
+            .RSAKeySize = 4096
+            .RemoteHostname = "stored.example"
+            .UserPassword = "storedpw"
+            .SelectedConnectionMode = 2
+            .UPnP = True
+        End With
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        EndHostThenCloseAll()
+    End Sub
+
+    <Fact>
+    Public Sub SetupLoadsSavesAndStartsHostThenJoiner()
+        Dim setup As frmSetup = OpenForm(Function() New frmSetup())
+        Settle(setup)
+        Assert.Equal({"stored", "4321", "4096", "stored.example", "storedpw", "2", "True"},
+                     {setup.NickNameBox.Text, CStr(setup.PortNumberBox.Value), setup.KeySizeBox.Text, setup.RemoteHostBox.Text,
+                      setup.PasswordBox.Text, CStr(setup.ConnectionModeBox.SelectedIndex), CStr(setup.UpnpCheckBox.Checked)})
+
+        Dim port As Integer = FreePort()
+        SetText(setup.NickNameBox, "host")
+        OnUi(setup, Sub()
+                        setup.PortNumberBox.Value = port
+                        setup.KeySizeBox.SelectedIndex = 0
+                        setup.HostRadio.Checked = True
+                        setup.UpnpCheckBox.Checked = False
+                    End Sub)
+        Settle(setup)
+        Click(setup.OkButton)
+        WaitForForm(Of frmServerOptions)()
+        WaitUntil(Function()
+                      Using probe As New TcpClient("127.0.0.1", port)
+                          Return True
+                      End Using
+                  End Function, "the host to listen on the entered port")
+        With AppHost._settings ' the host path keeps the stored join values
+            Assert.Equal({"host", CStr(port), "1024", "False", "stored.example", "2"}, {.NickName, CStr(.PortNumber), CStr(.RSAKeySize), CStr(.UPnP), .RemoteHostname, CStr(.SelectedConnectionMode)})
+        End With
+
+        setup = OpenForm(Function() New frmSetup())
+        Settle(setup)
+        SetText(setup.NickNameBox, "guest")
+        SetText(setup.RemoteHostBox, "127.0.0.1")
+        SetText(setup.PasswordBox, "")
+        OnUi(setup, Sub()
+                        setup.JoinRadio.Checked = True
+                        setup.ConnectionModeBox.SelectedIndex = 0
+                    End Sub)
+        Settle(setup)
+        Click(setup.OkButton)
+        ' Both sides read the one NickName setting, now "guest".
+        WaitUntil(Function() OpenForms().OfType(Of frmChat)().Count(Function(f) f.Text = "Chat with: guest") = 2, "both chat windows")
+
+        Global.SecureIPChat.My.Settings.Reload()
+        With AppHost._settings
+            Assert.Equal({"guest", CStr(port), "127.0.0.1", "", "0"}, {.NickName, CStr(.PortNumber), .RemoteHostname, .UserPassword, CStr(.SelectedConnectionMode)})
+        End With
+    End Sub
+
+End Class
+
+''' <summary>A joiner's chat window against the host in each sign-in mode.</summary>
+Public Class HostAuthTests
+    Implements IDisposable
+
+    Public Sub New()
+        With AppHost._settings
+            .RSAKeySize = 1024
+            .NickName = "host"
+        End With
+        StartHost()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        EndHostThenCloseAll()
+    End Sub
+
+    Private Shared Function AuthLog() As String
+        Dim path As String = ChatUtilities.GetExecutablePath() & "Error Logs\AuthenticationLog-" & Now.Day & "-" & Now.Month & "-" & Now.Year & StringLookup.GetString(-930270837)
+        If Not IO.File.Exists(path) Then Return String.Empty
+        Using reader As New IO.StreamReader(New IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
+            Return reader.ReadToEnd() ' shared, so the host can go on writing
+        End Using
+    End Function
+
+    ' Joins as nick: True when both sides know each other, False when the host refused and logged why.
+    Private Shared Function Join(ByVal nick As String, ByVal refusal As String) As Boolean
+        Dim before As Integer = AuthLog().Length
+        Dim guest As frmChat = OpenForm(Function() New frmChat("127.0.0.1", nick))
+        WaitUntil(Function() guest.Text = "Chat with: host" OrElse guest.Text.EndsWith("(Disconnected)"), "the host to answer " & nick)
+        Dim joined As Boolean = guest.Text = "Chat with: host"
+        If joined Then
+            WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: " & nick)
+        Else
+            WaitUntil(Function() AuthLog().Substring(before).Contains(refusal), "the refusal in the log")
+            Assert.Single(OpenForms().OfType(Of frmChat)())
+        End If
+        For Each chat As frmChat In OpenForms().OfType(Of frmChat)()
+            OnUi(chat, Sub() chat.Close())
+        Next
+        WaitUntil(Function() Not OpenForms().OfType(Of frmChat)().Any(), "the chat windows to close")
+        Return joined
+    End Function
+
+    <Fact>
+    Public Sub PasswordModeRefusesWrongPasswordAcceptsRight()
+        AppHost._settings.AuthType = authtype.Password
+        AppHost._settings.ReplyPhrase = "secret"
+        AppHost._settings.UserPassword = "wrong"
+        Assert.False(Join("guest", "Presented an Incorrect Challenge Phrase."))
+        AppHost._settings.UserPassword = "secret"
+        Assert.True(Join("guest", Nothing))
+    End Sub
+
+    <Fact>
+    Public Sub CredentialsModeAcceptsAccountRefusesUnknownUser()
+        AppHost._settings.AuthType = authtype.Credentials
+        Assert.True(AppHost._services.SetSaveCredentials("guest", "pw", String.Empty, False))
+        AppHost._settings.UserPassword = "pw"
+        Assert.True(Join("guest", Nothing))
+        Assert.False(Join("nobody", "Presented an Incorrect Server Password: nobody"))
+    End Sub
+
+    <Fact>
+    Public Sub PublicKeyChallengeAnsweredFromKeyFile()
+        AppHost._settings.AuthType = authtype.Credentials
+        Dim keys As Keypair = Keypair.CreateNewKeys()
+        Assert.True(AppHost._services.SetSaveCredentials("keyed", "pw", keys.Publickey, True))
+        AppHost._settings.UserPassword = "pw"
+        AppHost._settings.PrivateKeyFilePath = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(AppHost._settings.PrivateKeyFilePath, keys.PrivateKey)
+        Assert.True(Join("keyed", Nothing))
+    End Sub
+
+    ' Each connection logs from its own thread: entries written at once must all be kept.
+    <Fact>
+    Public Sub LogEntriesWrittenAtOnceAreAllKept()
+        Dim before As Integer = AuthLog().Length
+        StartSta(Sub() Threading.Tasks.Parallel.For(0, 200, Sub(n) ChatUtilities.AppendLogEntry("AuthenticationLog", "[" & n & "]")))
+        WaitUntil(Function() Enumerable.Range(0, 200).All(Function(n) AuthLog().Substring(before).Contains("[" & n & "]")), "every entry in the log")
+    End Sub
+
+End Class
+
+''' <summary>The host's accounts: kept from the Authentication setup window, changed by a user from a chat.</summary>
+Public Class AccountTests
+    Implements IDisposable
+
+    Public Sub New()
+        With AppHost._settings
+            .RSAKeySize = 1024
+            .NickName = "host"
+            .AuthType = authtype.Credentials
+        End With
+        EnsureStarted()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        EndHostThenCloseAll()
+    End Sub
+
+    ' Selects the user (if any) and presses the button; returns the account dialog it opens.
+    Private Shared Function Press(ByVal auth As frmAuthSetup, ByVal button As Button, ByVal user As String) As frmUser
+        If user IsNot Nothing Then
+            OnUi(auth, Sub() auth.UserListBox.SelectedItem = user)
+            WaitUntil(Function() auth.UserListBox.SelectedItems.Count = 1, "the user to be selected")
+        End If
+        Click(button)
+        If button Is auth.DeleteButton Then Return Nothing
+        Dim dialog As frmUser = WaitForForm(Of frmUser)(Function(f) f.NewUser = (user Is Nothing))
+        Settle(dialog)
+        Return dialog
+    End Function
+
+    <Fact>
+    Public Sub CreateEditAndDeleteAccountsFromAuthSetup()
+        Dim auth As frmAuthSetup = OpenForm(Function() New frmAuthSetup())
+        Dim dialog As frmUser = Press(auth, auth.CreateButton, Nothing)
+        SetText(dialog.UserNameBox, "alice")
+        SetText(dialog.PasswordBox, "pw1")
+        Click(dialog.OkButton)
+        WaitUntil(Function() auth.UserListBox.Items.Contains("alice"), "alice in the list")
+        Assert.True(New AppDataPaths().SignupVerifyMatch("alice", "pw1"))
+
+        Dim key As String = Keypair.CreateNewKeys().Publickey
+        dialog = Press(auth, auth.ChangePasswordButton, "alice")
+        Assert.Equal({"alice", "True", "False", ""}, {dialog.UserNameBox.Text, CStr(dialog.UserNameBox.ReadOnly), CStr(dialog.UseKeyCheck.Checked), dialog.KeyTextBox.Text})
+        SetText(dialog.PasswordBox, "pw2")
+        SetText(dialog.KeyTextBox, key)
+        OnUi(dialog, Sub() dialog.UseKeyCheck.Checked = True)
+        Settle(dialog)
+        Click(dialog.OkButton)
+        Dim reloaded As New AppDataPaths() ' reads the same file
+        WaitUntil(Function() reloaded.GetCredentialsAdminFlag("alice", True), "the key flag to be stored")
+        Assert.Equal(key, reloaded.GetCredentialsDomain("alice", True))
+        Assert.True(reloaded.SignupVerifyMatch("alice", "pw2"))
+        Assert.False(reloaded.SignupVerifyMatch("alice", "pw1"))
+
+        Press(auth, auth.DeleteButton, "alice")
+        AnswerMessageBox("No")
+        Settle(auth)
+        Assert.Contains("alice", New AppDataPaths().GetUserList())
+        Click(auth.DeleteButton)
+        AnswerMessageBox("Yes")
+        WaitUntil(Function() auth.UserListBox.Items.Count = 0, "alice to leave the list")
+        Assert.DoesNotContain("alice", New AppDataPaths().GetUserList())
+    End Sub
+
+    <Fact>
+    Public Sub UserChangesOwnPasswordFromChat()
+        Assert.True(AppHost._services.SetSaveCredentials("guest", "old", String.Empty, False))
+        AppHost._settings.UserPassword = "old"
+        StartHost()
+        Dim guest As frmChat = ChatTests.Connect()(0)
+        OnUi(guest, Sub() guest.ChangePasswordItem.PerformClick())
+        Dim change As frmChangeMyPassword = WaitForForm(Of frmChangeMyPassword)()
+        SetText(change.txtChangeSignupPassword, "new")
+        SetText(change.txtChangeSignupEmailAddress, "guest@example.org")
+        Click(change.OkButton)
+        WaitUntil(Function() MessageBoxText() = "Server Password was Accepted and Changed.", "the host's answer")
+        AnswerMessageBox("OK")
+        Assert.True(AppHost._services.SignupVerifyMatch("guest", "new"))
+        Assert.False(AppHost._services.SignupVerifyMatch("guest", "old"))
+    End Sub
+
+End Class
+
+''' <summary>The host's reader takes messages however the bytes arrive.</summary>
+Public Class FramingTests
+    Implements IDisposable
+
+    Private ReadOnly sep As String = ChatUtilities.DefaultSettingsName, fin As String = ChatUtilities.DefaultLogName
+    Private pending As String = String.Empty
+
+    Public Sub New()
+        With AppHost._settings
+            .RSAKeySize = 1024
+            .NickName = "host"
+            .AuthType = String.Empty
+        End With
+        StartHost()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        EndHostThenCloseAll()
+    End Sub
+
+    Private Function Receive(ByVal stream As NetworkStream) As String()
+        Dim buffer(4095) As Byte
+        stream.ReadTimeout = 20000
+        While pending.IndexOf(fin) = -1
+            Dim count As Integer = stream.Read(buffer, 0, buffer.Length)
+            If count = 0 Then Throw New IO.EndOfStreamException()
+            pending &= Encoding.ASCII.GetString(buffer, 0, count)
+        End While
+        Dim message As String = pending.Substring(0, pending.IndexOf(fin))
+        pending = pending.Substring(message.Length + fin.Length)
+        Return message.Split(sep)
+    End Function
+
+    Private Shared Sub Write(ByVal stream As NetworkStream, ByVal text As String)
+        stream.Write(Encoding.ASCII.GetBytes(text), 0, text.Length)
+    End Sub
+
+    <Fact>
+    Public Sub HostReadsSplitAndJoinedMessages()
+        Dim mine As Keypair = Keypair.CreateNewKeys()
+        Dim greetingResponse As String = String.Join(sep, {ChatUtilities.MessageCodes.GREETINGRESPONSE.ToString(), mine.Publickey, "1024", "65", "1"}) & fin
+        Dim cut As Integer = greetingResponse.Length - fin.Length \ 2 ' inside the end marker
+        Using client As New TcpClient("127.0.0.1", AppHost._settings.PortNumber)
+            Dim greeting As String() = Receive(client.GetStream())
+            Assert.Equal({"GREETING", "1024", "65"}, {greeting(0), greeting(2), greeting(3)})
+            Write(client.GetStream(), greetingResponse.Substring(0, cut))
+            Threading.Thread.Sleep(500)
+            Write(client.GetStream(), greetingResponse.Substring(cut))
+            Dim nick As String() = Receive(client.GetStream())
+            Assert.Equal("NICKNAMESET", nick(0))
+            Assert.Equal("host", RsaCrypto.DecryptData(Convert.FromBase64String(nick(1)), mine.PrivateKey).GetText())
+        End Using
+
+        AppHost._settings.AuthType = authtype.Password
+        AppHost._settings.ReplyPhrase = "pw"
+        pending = String.Empty
+        Using client As New TcpClient("127.0.0.1", AppHost._settings.PortNumber)
+            Dim hostKey As String = Receive(client.GetStream())(1)
+            Dim answer As String = ChatUtilities.MessageCodes.AUTHRESPONSE.ToString() & sep & RsaCrypto.EncryptText("pw", hostKey).GetBase64() & fin
+            Write(client.GetStream(), greetingResponse & answer) ' two messages in one write
+            Assert.Equal({"AUTHREQUEST", authtype.Password}, Receive(client.GetStream()))
+            Assert.Equal("NICKNAMESET", Receive(client.GetStream())(0))
+        End Using
+    End Sub
+
+End Class

@@ -1,0 +1,309 @@
+Imports System.Reflection
+Imports SecureIPChat
+
+Friend NotInheritable Class HostServicesKit
+
+    Public Shared Sub Start(ByVal nick As String, Optional ByVal host As Boolean = True)
+        With AppHost._settings
+            .RSAKeySize = 1024 : .AuthType = String.Empty : .NickName = nick : .MyStatus = String.Empty : .UPnP = False
+        End With
+        If host Then StartHost() Else EnsureStarted()
+    End Sub
+
+    ''' <summary>CloseAll, but the host's window closes in the step that ends its loop, after the rest.</summary>
+    Public Shared Sub EndHost()
+        Dim context As TrayListenerContext = AppHost._mainContext
+        Dim server As frmServerOptions = OpenForms().OfType(Of frmServerOptions)().LastOrDefault(Function(f) f.Visible)
+        For Each f As Form In OpenForms().Where(Function(w) w.Visible AndAlso w.IsHandleCreated AndAlso w IsNot server)
+            OnUi(f, Sub() f.Close())
+        Next
+        WaitUntil(Function() Not OpenForms().Any(Function(w) w.Visible AndAlso w IsNot server), "windows to close")
+        AppHost._mainContext = Nothing
+        If context IsNot Nothing AndAlso server IsNot Nothing Then
+            OnUi(server, Sub()
+                             context.ExitThread()
+                             server.Close()
+                         End Sub)
+        End If
+        CloseAll()
+    End Sub
+
+    ''' <summary>AnswerMessageBox, returning the box's message.</summary>
+    Public Shared Function Answer(ByVal button As String) As String
+        Dim box As Form = Nothing
+        WaitUntil(Function()
+                      box = OpenForms().FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible)
+                      Return box IsNot Nothing
+                  End Function, "a message box")
+        Dim text As String = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
+        AnswerMessageBox(button)
+        WaitUntil(Function() Not box.Visible, "the box to close")
+        Return text
+    End Function
+
+End Class
+
+''' <summary>A voice call client (ChatSession, mode 1) calling the host.</summary>
+Public Class VoiceCallTests
+    Implements IDisposable
+
+    Public Sub New()
+        HostServicesKit.Start("caller")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        HostServicesKit.EndHost()
+    End Sub
+
+    Private session As ChatSession, caller As frmDirectVoiceCall, ring As frmIncomingCall
+
+    ''' <summary>Starts a call as StartByMode does for mode 1.</summary>
+    Private Sub Dial()
+        StartSta(Sub()
+                     session = New ChatSession("127.0.0.1")
+                     Application.Run(session)
+                 End Sub)
+        caller = WaitForForm(Of frmDirectVoiceCall)(Function(f) f.Text.StartsWith("Direct Call - 127.0.0.1"))
+        ring = WaitForForm(Of frmIncomingCall)()
+        Assert.StartsWith("[caller] is calling", ring.CallerLabel.Text)
+    End Sub
+
+    <Fact>
+    Public Sub AcceptedCallCountsCarriesAudioBothWaysAndHangUpEndsIt()
+        Dial()
+        Click(ring.AcceptCallButton)
+        Dim host As frmDirectVoiceCall = WaitForForm(Of frmDirectVoiceCall)(Function(f) f IsNot caller)
+        WaitUntil(Function() caller.CallStateLabel.Text = "Call Accepted" AndAlso caller.CallTimeLabel.Text <> "00:00" AndAlso host.CallTimeLabel.Text <> "00:00", "both call times")
+
+        ' One speaker: the caller counts what it played, the rest is the host's.
+        Dim heard As Func(Of Integer) = Function() CInt(GetType(ChatSession).GetField("totalBytes", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(session))
+        Dim played0 As Integer = AudioPlayer.Played.Length, heard0 As Integer = heard()
+        WaitUntil(Function() heard() - heard0 > 8000 AndAlso AudioPlayer.Played.Length - played0 - (heard() - heard0) > 8000, "audio both ways")
+
+        OnUi(caller, Sub() caller.Close())
+        WaitUntil(Function() Not host.Visible AndAlso Not caller.Visible, "the call to end")
+        Threading.Thread.Sleep(500)
+        Dim played1 As Integer = AudioPlayer.Played.Length
+        Threading.Thread.Sleep(1000)
+        Assert.Equal(played1, AudioPlayer.Played.Length)
+    End Sub
+
+    <Fact>
+    Public Sub DeclinedCallIsToldToTheCallerAndCarriesNoAudio()
+        Dial()
+        Dim played0 As Integer = AudioPlayer.Played.Length
+        Click(ring.DeclineButton)
+        WaitUntil(Function() caller.CallStateLabel.Text = "caller denied your request.", "the refusal")
+        Threading.Thread.Sleep(1000)
+        Assert.True(caller.CallTimeLabel.Text = "00:00" AndAlso AudioPlayer.Played.Length = played0)
+        Assert.Single(OpenForms().OfType(Of frmDirectVoiceCall)().Where(Function(f) f.Visible))
+    End Sub
+
+End Class
+
+''' <summary>The host's chat rooms and room clients (ChatClientContext, mode 2).</summary>
+Public Class ChatRoomTests
+    Implements IDisposable
+
+    Public Sub New()
+        HostServicesKit.Start("host")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        HostServicesKit.EndHost()
+    End Sub
+
+    Private Shared Function OpenRooms() As frmManageChatRooms
+        Click(WaitForForm(Of frmServerOptions)().ManageRoomsButton)
+        Return WaitForForm(Of frmManageChatRooms)()
+    End Function
+
+    Private Shared Sub FillSetup(ByVal name As String, ByVal password As String, ByVal isPublic As Boolean)
+        Dim setup As frmChatRoomSetup = WaitForForm(Of frmChatRoomSetup)()
+        If name <> String.Empty Then SetText(setup.NameTextBox, name)
+        SetText(setup.PasswordTextBox, password)
+        OnUi(setup, Sub() setup.PublicRoomCheckBox.Checked = isPublic)
+        Click(setup.OkButton)
+        WaitUntil(Function() Not setup.Visible, "the setup to close")
+    End Sub
+
+    Private Shared Sub Pick(ByVal rooms As frmManageChatRooms, ByVal name As String, ByVal button As Button)
+        OnUi(rooms, Sub() rooms.ListBox1.SelectedItem = name)
+        Click(button)
+    End Sub
+
+    Private Shared Sub Shut(ByVal form As Form)
+        OnUi(form, Sub() form.Close())
+        WaitUntil(Function() Not form.Visible, form.Text & " to close")
+    End Sub
+
+    <Fact>
+    Public Sub RoomsAreCreatedEditedDeletedAndSurviveAReload()
+        Dim rooms As frmManageChatRooms = OpenRooms()
+        For Each room As String In {"lobby", "secret", "tmp"}
+            Click(rooms.btnNew)
+            FillSetup(room, room & "1", room <> "secret")
+            WaitUntil(Function() rooms.ListBox1.Items.Contains(room), room & " listed")
+        Next
+
+        Pick(rooms, "secret", rooms.btnEdit)
+        Dim edit As frmChatRoomSetup = WaitForForm(Of frmChatRoomSetup)()
+        Assert.True(edit.NameTextBox.Text = "secret" AndAlso edit.NameTextBox.ReadOnly AndAlso edit.PasswordTextBox.Text = "secret1" AndAlso Not edit.PublicRoomCheckBox.Checked)
+        FillSetup(String.Empty, "s2", True)
+        Pick(rooms, "tmp", rooms.btnDelete)
+        WaitUntil(Function() Not rooms.ListBox1.Items.Contains("tmp"), "tmp to go")
+        Shut(rooms)
+
+        Dim lines As String() = IO.File.ReadAllLines(IO.Path.Combine(AppHost._services.DataFolder, "rooms.txt"))
+        Assert.Contains(String.Join(vbTab, "lobby", "lobby1", "host", "True"), lines)
+        Assert.Contains(String.Join(vbTab, "secret", "s2", "host", "True"), lines)
+        Assert.DoesNotContain(lines, Function(l) l.StartsWith("tmp"))
+
+        ' A fresh read of the file, as a new run of the host makes.
+        GetType(GroupStore).GetField("_groups", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+        rooms = OpenRooms()
+        WaitUntil(Function() rooms.ListBox1.Items.Contains("lobby") AndAlso rooms.ListBox1.Items.Contains("secret"), "the reloaded list")
+        Dim secret As Group = GroupStore.GetGroups().Find(Function(g) g.Name = "secret")
+        Assert.True(secret.Password = "s2" AndAlso secret.PublicGroup AndAlso Not rooms.ListBox1.Items.Contains("tmp"))
+    End Sub
+
+    ''' <summary>Focus off text boxes first: Mono's one caret, used by two threads, can crash.</summary>
+    Private Shared Sub Calm(ByVal button As Button)
+        OnUi(button, Sub() button.Focus())
+        Threading.Thread.Sleep(300)
+    End Sub
+
+    ''' <summary>Starts a room client as StartByMode does for mode 2.</summary>
+    Private Shared Function StartClient(ByVal nick As String, Optional ByVal other As frmGroupChat = Nothing) As frmRoomJoin
+        AppHost._settings.NickName = nick
+        If other IsNot Nothing Then Calm(other.SendButton)
+        StartSta(Sub() Application.Run(New ChatClientContext("127.0.0.1")))
+        Return WaitForForm(Of frmRoomJoin)()
+    End Function
+
+    Private Shared Function Join(ByVal dialog As frmRoomJoin, ByVal password As String, Optional ByVal joins As Boolean = True) As frmGroupChat
+        SetText(dialog.GetCmbGroup, "hall")
+        SetText(dialog.GetTxtPassword, password)
+        Dim before As frmGroupChat() = OpenForms().OfType(Of frmGroupChat)().ToArray()
+        Calm(dialog.OkButton)
+        Click(dialog.OkButton)
+        WaitUntil(Function() Not dialog.Visible, "the dialog to close")
+        If Not joins Then Return Nothing
+        Dim chat As frmGroupChat = WaitForForm(Of frmGroupChat)(Function(f) Not before.Contains(f))
+        OnUi(chat, Sub() chat.Height = 900)
+        Return chat
+    End Function
+
+    Private Shared Sub Say(ByVal chat As frmGroupChat, ByVal text As String)
+        SetText(chat.MessageTextBox, text)
+        Click(chat.SendButton)
+    End Sub
+
+    Private Shared Function Shows(ByVal text As String, ByVal ParamArray chats As frmGroupChat()) As Boolean
+        Return chats.All(Function(c) c.ConversationBox.Text.Contains(text))
+    End Function
+
+    <Fact>
+    Public Sub RoomClientsJoinChatWithTheHostAndAreToldWhoLeaves()
+        GroupStore.NewChatRoom("hall", "open", "host", True)
+        GroupStore.NewChatRoom("vault", "v", "host", False)
+
+        Dim dialog As frmRoomJoin = StartClient("ann")
+        Assert.True(dialog.GetCmbGroup.Items.Contains("hall") AndAlso Not dialog.GetCmbGroup.Items.Contains("vault"))
+        Join(dialog, "wrong", False)
+        Dim again As frmRoomJoin = WaitForForm(Of frmRoomJoin)(Function(f) f IsNot dialog)
+        WaitUntil(Function() again.tbServerDisplay.Visible AndAlso again.tbServerDisplay.Text = StringLookup.GetString(-930281488), "the refusal")
+        Dim ann As frmGroupChat = Join(again, "open")
+        WaitUntil(Function() Shows("ann", ann), "members at ann")
+
+        Dim bob As frmGroupChat = Join(StartClient("bob", ann), "open")
+        WaitUntil(Function() Shows("ann", bob) AndAlso Shows("bob", bob) AndAlso Shows("[bob] has connected!", ann), "bob's arrival")
+        Say(bob, "hi all")
+        WaitUntil(Function() Shows("hi all", ann, bob), "bob's message")
+
+        AppHost._settings.NickName = "host"
+        Dim rooms As frmManageChatRooms = OpenRooms()
+        Pick(rooms, "hall", rooms.btnViewChat)
+        Dim view As frmGroupChat = WaitForForm(Of frmGroupChat)(Function(f) f.CurrentGroup IsNot Nothing)
+        OnUi(view, Sub() view.Height = 900)
+        Assert.Contains("bob: hi all", view.ConversationBox.Text)
+        Say(view, "welcome")
+        WaitUntil(Function() Shows("welcome", ann, bob) AndAlso Shows("host: welcome", view), "the host's message")
+
+        Shut(rooms) ' while a modal window is open, Mono leaves other windows' Close undone
+        OnUi(bob, Sub() bob.Close())
+        WaitUntil(Function() Shows("[bob] has disconnected!", ann, view), "bob's leaving")
+    End Sub
+
+End Class
+
+''' <summary>The host's tray tools: UPnP port forwarding and the licence window.</summary>
+Public Class HostToolsTests
+    Implements IDisposable
+
+    Public Sub New()
+        HostServicesKit.Start("host", False)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        HostServicesKit.EndHost()
+    End Sub
+
+    Private Shared Function Mapped(ByVal port As Integer) As Boolean
+        Return ManagedUPnP.Service.PortMappings.ContainsKey("TCP " & port)
+    End Function
+
+    Private Shared Sub Forward()
+        Dim server As frmServerOptions = WaitForForm(Of frmServerOptions)()
+        OnUi(server, Sub() server.ForwardPortsMenuItem.PerformClick())
+    End Sub
+
+    <Fact>
+    Public Sub TrayMenuAndSettingForwardThePortUntilTheHostEnds()
+        StartHost()
+        Dim port As Integer = AppHost._settings.PortNumber, server As frmServerOptions = WaitForForm(Of frmServerOptions)()
+        WaitUntil(Function() server.InfoLabel.Text.Contains("Port #: " & port), "the port shown")
+        If ChatUtilities.GetLocalIPAddress() <> String.Empty Then Assert.Contains("IP: " & ChatUtilities.GetLocalIPAddress(), server.InfoLabel.Text)
+        Assert.False(Mapped(port))
+
+        Forward()
+        Assert.Equal("Port " & port & " (TCP) was forwarded via UPnP.", HostServicesKit.Answer("OK"))
+        Assert.EndsWith(":" & port & " SecureIPChat", ManagedUPnP.Service.PortMappings("TCP " & port))
+        HostServicesKit.EndHost()
+        Assert.False(Mapped(port))
+
+        AppHost._settings.UPnP = True
+        StartHost()
+        port = AppHost._settings.PortNumber
+        WaitUntil(Function() Mapped(port), "the mapping at start")
+        Assert.DoesNotContain(OpenForms(), Function(f) f.GetType().Name = "MessageBoxForm")
+        HostServicesKit.EndHost()
+        Assert.False(Mapped(port))
+    End Sub
+
+    <Fact>
+    Public Sub RefusedForwardingIsToldAndLeavesTheGatewayAlone()
+        StartHost()
+        Dim port As Integer = AppHost._settings.PortNumber ' another machine holds it on the gateway:
+        ManagedUPnP.Discovery.FindServices("urn:schemas-upnp-org:service:WANIPConnection:1")(0).InvokeAction("AddPortMapping", New Object() {String.Empty, port, "TCP", port, "10.99.99.99", True, "other", 0})
+        Forward()
+        Assert.Matches("^Port forwarding via UPnP failed: .*Error 718", HostServicesKit.Answer("OK"))
+        HostServicesKit.EndHost()
+        Assert.Equal("10.99.99.99:" & port & " other", ManagedUPnP.Service.PortMappings("TCP " & port))
+    End Sub
+
+    <Fact>
+    Public Sub RegisterWindowShowsTheHardwareIdAndRefusesAMadeUpCode()
+        StartHost()
+        Dim server As frmServerOptions = WaitForForm(Of frmServerOptions)()
+        OnUi(server, Sub() server.TrayMenu.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Register...").PerformClick())
+        Dim register As frmRegisterOffline = WaitForForm(Of frmRegisterOffline)()
+        Assert.True(register.HwidTextBox.Text <> String.Empty AndAlso register.HwidTextBox.Text = AppHost._networkHub.GetMachineId() AndAlso register.Text = "Register Product")
+
+        SetText(register.CodeTextBox, "ABCDE-12345-FGHIJ-67890")
+        Click(register.RegisterButton)
+        Assert.Equal("Unable to register certificate. Certificate not valid.", HostServicesKit.Answer("OK"))
+        Assert.True(register.Visible AndAlso AppHost._settings.hd() = String.Empty AndAlso AppHost._settings.hc() = String.Empty AndAlso Not AppHost._networkHub.IsActivated())
+    End Sub
+
+End Class
