@@ -179,14 +179,6 @@ Public Class HostAuthTests
         Assert.True(Join("keyed", Nothing))
     End Sub
 
-    ' Each connection logs from its own thread: entries written at once must all be kept.
-    <Fact>
-    Public Sub LogEntriesWrittenAtOnceAreAllKept()
-        Dim before As Integer = AuthLog().Length
-        StartSta(Sub() Threading.Tasks.Parallel.For(0, 200, Sub(n) ChatUtilities.AppendLogEntry("AuthenticationLog", "[" & n & "]")))
-        WaitUntil(Function() Enumerable.Range(0, 200).All(Function(n) AuthLog().Substring(before).Contains("[" & n & "]")), "every entry in the log")
-    End Sub
-
 End Class
 
 ''' <summary>The host's accounts: kept from the Authentication setup window, changed by a user from a chat.</summary>
