@@ -2,7 +2,7 @@
 # Builds the program and its tests, runs them under Mono (in Xvfb when there is no display)
 # and ends with the line "N passed, N failed". Run from the project root.
 # Each test class runs in a process of its own with its own HOME, as each copy of the program
-# has; a class whose process dies (Mono's X11 driver is not thread-safe) is run again, up to three times.
+# has; a class whose process dies (Mono's X11 driver is not thread-safe) is run again, up to four times.
 set -eo pipefail
 root=$(cd "$(dirname "$0")/.." && pwd)
 cd "$root"
@@ -13,7 +13,7 @@ results="$root/tests/results"
 rm -rf "$results" && mkdir -p "$results"
 classes=${TEST_CLASSES:-$(grep -ho "^Public Class [A-Za-z]*Tests" tests/SecureIPChat.Tests/*.vb | awk '{print $3}')}
 for class in $classes; do
-    for attempt in 1 2 3; do
+    for attempt in 1 2 3 4; do
         rm -f "$results/$class.xml"
         HOME=$(mktemp -d) timeout 300 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$dll" -nologo -noshadow -parallel none \
             -class "SecureIPChat.Tests.$class" -xml "$results/$class.xml" "$@" 2>/dev/null | grep -v "^\s*$" || true

@@ -132,7 +132,11 @@ Friend Module TestKit
             Dim context As TrayListenerContext = AppHost._mainContext
             AppHost._mainContext = Nothing
             Dim server As Form = OpenForms().OfType(Of frmServerOptions)().FirstOrDefault()
-            If server IsNot Nothing Then OnUi(server, Sub() context.ExitThread())
+            ' The window first, on the host's own thread: once the host's loop ends, nothing could close it.
+            If server IsNot Nothing Then OnUi(server, Sub()
+                                                         server.Close()
+                                                         context.ExitThread()
+                                                     End Sub)
         End If
         For Each f As Form In OpenForms().Where(Function(w) w.Visible AndAlso w.IsHandleCreated)
             OnUi(f, Sub() f.Close())
