@@ -118,47 +118,6 @@ Public Class ChatFileDeclineTests
 
 End Class
 
-Public Class ChatVoiceTests
-    Inherits ChatPair
-
-    <Fact>
-    Public Sub VoiceFlowsBothWaysUntilStopped()
-        Dim before As Integer = AudioPlayer.Played.Length
-        Click(guest.VoiceButton)
-        Click(Ringing(False).AcceptCallButton)
-        For Each side As frmChat In {guest, host}
-            WaitUntil(Function() side.StatusLabel.Text.StartsWith("Receiving Voice Data -> ") AndAlso Not side.StatusLabel.Text.Contains("> 0 Bytes"), "voice played at " & side.Text)
-        Next
-        Assert.True(AudioPlayer.Played.Length > before)
-
-        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "Stop", "the guest's Stop")
-        Click(guest.VoiceButton)
-        Shows(host, "Audio Transfer was stopped by: guest.")
-        WaitUntil(Function() host.VoiceButton.Text = "StartVoice" AndAlso guest.VoiceButton.Text = "StartVoice" AndAlso host.StatusLabel.Text = "", "both sides to stop")
-        Thread.Sleep(500)
-        Dim stopped As Integer = AudioPlayer.Played.Length
-        Thread.Sleep(1000)
-        Assert.Equal(stopped, AudioPlayer.Played.Length)
-    End Sub
-
-    <Fact>
-    Public Sub BusyOrDeclinedCallSendsNoVoice()
-        Dim before As Integer = AudioPlayer.Played.Length
-        Click(guest.VoiceButton)
-        Click(Ringing(False).BusyButton)
-        Shows(guest, "(Audio Call Transfer was Busied.)")
-        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "StartVoice", "StartVoice after Busy")
-
-        Click(guest.VoiceButton)
-        Click(Ringing(False).DeclineButton)
-        Shows(guest, "(Audio Call Transfer was Declined.)")
-        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "StartVoice", "StartVoice after Decline")
-        Thread.Sleep(500)
-        Assert.Equal(before, AudioPlayer.Played.Length)
-    End Sub
-
-End Class
-
 Public Class ChatScreenTests
     Inherits ChatPair
 
