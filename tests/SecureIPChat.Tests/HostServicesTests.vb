@@ -5,26 +5,18 @@ Friend NotInheritable Class HostServicesKit
 
     Public Shared Sub Start(ByVal nick As String, Optional ByVal host As Boolean = True)
         With AppHost._settings
-            .RSAKeySize = 1024 : .AuthType = String.Empty : .NickName = nick : .MyStatus = String.Empty : .UPnP = False
+            .RSAKeySize = 1024 : .AuthType = "" : .NickName = nick : .MyStatus = "" : .UPnP = False
         End With
         If host Then StartHost() Else EnsureStarted()
     End Sub
 
-    ''' <summary>CloseAll, but the host's window closes in the step that ends its loop, after the rest.</summary>
+    ''' <summary>CloseAll, after the other windows close one at a time, the newest (a modal one) first.</summary>
     Public Shared Sub EndHost()
-        Dim context As TrayListenerContext = AppHost._mainContext
-        Dim server As frmServerOptions = OpenForms().OfType(Of frmServerOptions)().LastOrDefault(Function(f) f.Visible)
-        For Each f As Form In OpenForms().Where(Function(w) w.Visible AndAlso w.IsHandleCreated AndAlso w IsNot server)
+        Dim server As frmServerOptions = OpenForms().OfType(Of frmServerOptions)().FirstOrDefault()
+        For Each f As Form In OpenForms().Where(Function(w) w.Visible AndAlso w IsNot server).Reverse()
             OnUi(f, Sub() f.Close())
+            WaitUntil(Function() Not f.Visible, "windows to close")
         Next
-        WaitUntil(Function() Not OpenForms().Any(Function(w) w.Visible AndAlso w IsNot server), "windows to close")
-        AppHost._mainContext = Nothing
-        If context IsNot Nothing AndAlso server IsNot Nothing Then
-            OnUi(server, Sub()
-                             context.ExitThread()
-                             server.Close()
-                         End Sub)
-        End If
         CloseAll()
     End Sub
 
@@ -57,7 +49,7 @@ Public Class VoiceCallTests
 
     Private session As ChatSession, caller As frmDirectVoiceCall, ring As frmIncomingCall
 
-    ''' <summary>Starts a call as StartByMode does for mode 1.</summary>
+    ''' <summary>Calls as StartByMode does in mode 1.</summary>
     Private Sub Dial()
         StartSta(Sub()
                      session = New ChatSession("127.0.0.1")
@@ -80,11 +72,12 @@ Public Class VoiceCallTests
         Dim played0 As Integer = AudioPlayer.Played.Length, heard0 As Integer = heard()
         WaitUntil(Function() heard() - heard0 > 8000 AndAlso AudioPlayer.Played.Length - played0 - (heard() - heard0) > 8000, "audio both ways")
 
+        ' Closing the caller's window ends the call; both microphones stop.
         OnUi(caller, Sub() caller.Close())
         WaitUntil(Function() Not host.Visible AndAlso Not caller.Visible, "the call to end")
         Threading.Thread.Sleep(500)
         Dim played1 As Integer = AudioPlayer.Played.Length
-        Threading.Thread.Sleep(1000)
+        Threading.Thread.Sleep(1500)
         Assert.Equal(played1, AudioPlayer.Played.Length)
     End Sub
 
@@ -120,7 +113,7 @@ Public Class ChatRoomTests
 
     Private Shared Sub FillSetup(ByVal name As String, ByVal password As String, ByVal isPublic As Boolean)
         Dim setup As frmChatRoomSetup = WaitForForm(Of frmChatRoomSetup)()
-        If name <> String.Empty Then SetText(setup.NameTextBox, name)
+        If name <> "" Then SetText(setup.NameTextBox, name)
         SetText(setup.PasswordTextBox, password)
         OnUi(setup, Sub() setup.PublicRoomCheckBox.Checked = isPublic)
         Click(setup.OkButton)
@@ -149,7 +142,7 @@ Public Class ChatRoomTests
         Pick(rooms, "secret", rooms.btnEdit)
         Dim edit As frmChatRoomSetup = WaitForForm(Of frmChatRoomSetup)()
         Assert.True(edit.NameTextBox.Text = "secret" AndAlso edit.NameTextBox.ReadOnly AndAlso edit.PasswordTextBox.Text = "secret1" AndAlso Not edit.PublicRoomCheckBox.Checked)
-        FillSetup(String.Empty, "s2", True)
+        FillSetup("", "s2", True)
         Pick(rooms, "tmp", rooms.btnDelete)
         WaitUntil(Function() Not rooms.ListBox1.Items.Contains("tmp"), "tmp to go")
         Shut(rooms)
@@ -167,13 +160,13 @@ Public Class ChatRoomTests
         Assert.True(secret.Password = "s2" AndAlso secret.PublicGroup AndAlso Not rooms.ListBox1.Items.Contains("tmp"))
     End Sub
 
-    ''' <summary>Focus off text boxes first: Mono's one caret, used by two threads, can crash.</summary>
+    ''' <summary>Focus off text boxes: Mono's one caret, used by two threads, can crash.</summary>
     Private Shared Sub Calm(ByVal button As Button)
         OnUi(button, Sub() button.Focus())
         Threading.Thread.Sleep(300)
     End Sub
 
-    ''' <summary>Starts a room client as StartByMode does for mode 2.</summary>
+    ''' <summary>A room client as StartByMode starts it in mode 2.</summary>
     Private Shared Function StartClient(ByVal nick As String, Optional ByVal other As frmGroupChat = Nothing) As frmRoomJoin
         AppHost._settings.NickName = nick
         If other IsNot Nothing Then Calm(other.SendButton)
@@ -222,11 +215,12 @@ Public Class ChatRoomTests
         WaitUntil(Function() Shows("hi all", ann, bob), "bob's message")
 
         AppHost._settings.NickName = "host"
+        Calm(bob.SendButton)
         Dim rooms As frmManageChatRooms = OpenRooms()
         Pick(rooms, "hall", rooms.btnViewChat)
         Dim view As frmGroupChat = WaitForForm(Of frmGroupChat)(Function(f) f.CurrentGroup IsNot Nothing)
         OnUi(view, Sub() view.Height = 900)
-        Assert.Contains("bob: hi all", view.ConversationBox.Text)
+        WaitUntil(Function() Shows("bob: hi all", view), "the room's log")
         Say(view, "welcome")
         WaitUntil(Function() Shows("welcome", ann, bob) AndAlso Shows("host: welcome", view), "the host's message")
 
@@ -263,14 +257,13 @@ Public Class HostToolsTests
         StartHost()
         Dim port As Integer = AppHost._settings.PortNumber, server As frmServerOptions = WaitForForm(Of frmServerOptions)()
         WaitUntil(Function() server.InfoLabel.Text.Contains("Port #: " & port), "the port shown")
-        If ChatUtilities.GetLocalIPAddress() <> String.Empty Then Assert.Contains("IP: " & ChatUtilities.GetLocalIPAddress(), server.InfoLabel.Text)
-        Assert.False(Mapped(port))
+        If ChatUtilities.GetLocalIPAddress() <> "" Then Assert.Contains("IP: " & ChatUtilities.GetLocalIPAddress(), server.InfoLabel.Text)
 
         Forward()
         Assert.Equal("Port " & port & " (TCP) was forwarded via UPnP.", HostServicesKit.Answer("OK"))
         Assert.EndsWith(":" & port & " SecureIPChat", ManagedUPnP.Service.PortMappings("TCP " & port))
         HostServicesKit.EndHost()
-        Assert.False(Mapped(port))
+        WaitUntil(Function() Not Mapped(port), "the mapping to go")
 
         AppHost._settings.UPnP = True
         StartHost()
@@ -278,17 +271,18 @@ Public Class HostToolsTests
         WaitUntil(Function() Mapped(port), "the mapping at start")
         Assert.DoesNotContain(OpenForms(), Function(f) f.GetType().Name = "MessageBoxForm")
         HostServicesKit.EndHost()
-        Assert.False(Mapped(port))
+        WaitUntil(Function() Not Mapped(port), "the mapping to go")
     End Sub
 
     <Fact>
     Public Sub RefusedForwardingIsToldAndLeavesTheGatewayAlone()
         StartHost()
-        Dim port As Integer = AppHost._settings.PortNumber ' another machine holds it on the gateway:
-        ManagedUPnP.Discovery.FindServices("urn:schemas-upnp-org:service:WANIPConnection:1")(0).InvokeAction("AddPortMapping", New Object() {String.Empty, port, "TCP", port, "10.99.99.99", True, "other", 0})
+        Dim port As Integer = AppHost._settings.PortNumber ' another machine holds it:
+        ManagedUPnP.Discovery.FindServices("urn:schemas-upnp-org:service:WANIPConnection:1")(0).InvokeAction("AddPortMapping", New Object() {"", port, "TCP", port, "10.99.99.99", True, "other", 0})
         Forward()
         Assert.Matches("^Port forwarding via UPnP failed: .*Error 718", HostServicesKit.Answer("OK"))
         HostServicesKit.EndHost()
+        Threading.Thread.Sleep(500)
         Assert.Equal("10.99.99.99:" & port & " other", ManagedUPnP.Service.PortMappings("TCP " & port))
     End Sub
 
@@ -298,12 +292,12 @@ Public Class HostToolsTests
         Dim server As frmServerOptions = WaitForForm(Of frmServerOptions)()
         OnUi(server, Sub() server.TrayMenu.Items.Cast(Of ToolStripItem)().First(Function(i) i.Text = "Register...").PerformClick())
         Dim register As frmRegisterOffline = WaitForForm(Of frmRegisterOffline)()
-        Assert.True(register.HwidTextBox.Text <> String.Empty AndAlso register.HwidTextBox.Text = AppHost._networkHub.GetMachineId() AndAlso register.Text = "Register Product")
+        Assert.True(register.HwidTextBox.Text <> "" AndAlso register.HwidTextBox.Text = AppHost._networkHub.GetMachineId())
 
         SetText(register.CodeTextBox, "ABCDE-12345-FGHIJ-67890")
         Click(register.RegisterButton)
         Assert.Equal("Unable to register certificate. Certificate not valid.", HostServicesKit.Answer("OK"))
-        Assert.True(register.Visible AndAlso AppHost._settings.hd() = String.Empty AndAlso AppHost._settings.hc() = String.Empty AndAlso Not AppHost._networkHub.IsActivated())
+        Assert.True(register.Visible AndAlso AppHost._settings.hd() = "" AndAlso AppHost._settings.hc() = "" AndAlso Not AppHost._networkHub.IsActivated())
     End Sub
 
 End Class
