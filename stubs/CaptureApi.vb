@@ -1,9 +1,9 @@
 ' Stand-in for the webcam API of avicap32.dll (capCreateCaptureWindowA, capGetDriverDescriptionA)
 ' and the user32.dll calls made on its capture window (SendMessage, SetWindowPos, DestroyWindow).
 ' There is no camera here: driver 0 is a stand-in camera that draws a changing test picture (a
-' moving bar and a frame counter). While it previews, the picture is shown in the parent control
-' (found by the handle passed as hWndParent); WM_CAP_EDIT_COPY puts the current frame on the
-' Clipboard as a Bitmap.
+' moving bar and the frame number in black and white cells). While it previews, the picture is
+' shown in the parent control (found by the handle passed as hWndParent); WM_CAP_EDIT_COPY puts the
+' current frame on the Clipboard as a Bitmap.
 Imports System.Threading
 
 Public NotInheritable Class CaptureApi
@@ -21,6 +21,10 @@ Public NotInheritable Class CaptureApi
 
     Private Shared ReadOnly _windows As New Dictionary(Of Integer, CaptureWindow)
     Private Shared _lastHandle As Integer = &H7C00
+
+    ' The thread that last copied a frame to the Clipboard (it reads the frame back next).
+    Private Shared ReadOnly _clipboardLock As New Object()
+    Private Shared _clipboardUser As Thread
 
     Private Sub New()
     End Sub
@@ -93,6 +97,7 @@ Public NotInheritable Class CaptureApi
                 If Not window.Connected Then Return 0
                 ' Under Mono's X11 clipboard only a DataObject made from the bitmap (format
                 ' "System.Drawing.Bitmap") reads back through GetData(GetType(Bitmap)).
+                TakeClipboard()
                 Clipboard.SetDataObject(New DataObject(NextFrame(window)), True)
                 Return 1
             Case Else
@@ -120,6 +125,24 @@ Public NotInheritable Class CaptureApi
         window.Connected = False
         Return True
     End Function
+
+    ' The Clipboard has one user at a time, as OpenClipboard makes it on Windows; Mono's clipboard
+    ' state is shared by the whole process and breaks when two threads read it at once (as two
+    ' copies of the program in one test process do). A copy waits until the thread of the previous
+    ' copy has ended, at most 5 seconds.
+    Private Shared Sub TakeClipboard()
+        Dim deadline As Date = Date.Now.AddSeconds(5)
+        Do
+            SyncLock _clipboardLock
+                Dim user As Thread = _clipboardUser
+                If user Is Nothing OrElse user Is Thread.CurrentThread OrElse Not user.IsAlive OrElse Date.Now > deadline Then
+                    _clipboardUser = Thread.CurrentThread
+                    Return
+                End If
+            End SyncLock
+            Thread.Sleep(10)
+        Loop
+    End Sub
 
     Private Shared Function Find(ByVal hWnd As Integer) As CaptureWindow
         SyncLock _windows
@@ -183,7 +206,9 @@ Public NotInheritable Class CaptureApi
         If previous IsNot Nothing AndAlso previous.Tag Is window Then previous.Dispose()
     End Sub
 
-    ' The test picture: colour bars, a white bar moving across them, the frame number and the time.
+    ' The test picture: colour bars, a white bar moving across them and the frame number as a row of
+    ' 16 cells (white = 1). No text: frames are drawn on timer and caller threads, and under Mono text
+    ' drawn off the UI threads (libgdiplus through pango) corrupts memory when windows draw theirs.
     Private Shared Function NextFrame(ByVal window As CaptureWindow) As Bitmap
         Dim number As Integer = Interlocked.Increment(window.Frame)
         Dim w As Integer = window.FrameWidth
@@ -198,11 +223,10 @@ Public NotInheritable Class CaptureApi
             Next
             Dim barWidth As Integer = Math.Max(2, w \ 16)
             g.FillRectangle(Brushes.White, (number * barWidth \ 2) Mod (w + barWidth) - barWidth, 0, barWidth, h)
-            Dim fontSize As Single = Math.Max(6.0F, h / 12.0F)
-            Using font As New Font(FontFamily.GenericMonospace, fontSize, FontStyle.Bold, GraphicsUnit.Pixel)
-                g.FillRectangle(Brushes.Black, 0, h - fontSize * 1.6F, w, fontSize * 1.6F)
-                g.DrawString("frame " & number & "  " & Date.Now.ToString("HH:mm:ss.f"), font, Brushes.White, 2.0F, h - fontSize * 1.4F)
-            End Using
+            Dim cell As Integer = Math.Max(2, w \ 32)
+            For bit As Integer = 0 To 15
+                g.FillRectangle(If(((number >> bit) And 1) = 1, Brushes.White, Brushes.Black), bit * cell, h - 2 * cell, cell, 2 * cell)
+            Next
         End Using
         Return frame
     End Function

@@ -1,6 +1,9 @@
 Imports System.IO
 Imports System.Threading
 Imports SecureIPChat
+' One test per class, and one file dialog per test: each class runs in a process of its own, and
+' under Mono a second chat joined in one process, or a second file dialog, can crash it (the
+' text caret left behind by the first one's windows is freed twice).
 
 ''' <summary>A host and a joiner ("guest") in a 1:1 chat, joined as ChatTests joins them, with "Flash" ticked.</summary>
 Public MustInherit Class ChatPair
@@ -30,9 +33,8 @@ Public MustInherit Class ChatPair
         Finally
             Try
                 CloseAll()
-            Catch
-                IO.File.AppendAllText("/tmp/t2/scratch/left.txt", Me.GetType().Name & " LEFT: " & String.Join(", ", OpenForms().Where(Function(w) w.Visible).Select(Function(w) w.GetType().Name & "/" & w.Text)) & vbLf)
-                Throw
+            Catch ex As InvalidOperationException ' a window (the host's) went away while CloseAll was at it
+                CloseAll()
             End Try
         End Try
     End Sub
@@ -58,11 +60,11 @@ End Class
 Public Class ChatFileTests
     Inherits ChatPair
 
-    ''' <summary>Answers the open-file dialog of SendFileXThread (Mono shows it as a CommonDialog+DialogForm).</summary>
-    Friend Shared Sub AnswerFileDialog(ByVal path As String)
+    ''' <summary>Chooses the file in SendFileXThread's open-file dialog (Mono shows it as a CommonDialog+DialogForm).</summary>
+    Friend Shared Sub ChooseFile(ByVal path As String)
         Dim dialog As Form = WaitForForm(Of Form)(Function(f) f.GetType().Name = "DialogForm")
-        If path IsNot Nothing Then SetText(dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown), path)
-        Press(dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = If(path Is Nothing, "Cancel", "Open")))
+        SetText(dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown), path)
+        Press(dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open"))
     End Sub
 
     ''' <summary>A new folder of its own (the file dialog then lists only what is put there).</summary>
@@ -78,7 +80,7 @@ Public Class ChatFileTests
         File.WriteAllBytes(source, data)
 
         Click(guest.SendFileButton)
-        AnswerFileDialog(source)
+        ChooseFile(source)
         Dim incoming As frmIncomingFileTransfer = WaitForForm(Of frmIncomingFileTransfer)()
         Assert.Equal("[guest] is sending you a File!", incoming.GetInfoLabel.Text)
         Assert.Equal("Size: 19.53 KB", incoming.FileSizeLabel.Text)
@@ -100,20 +102,62 @@ Public Class ChatFileDeclineTests
     Inherits ChatPair
 
     <Fact>
-    Public Sub CancelledDialogAsksNothingAndDeclinedFileIsNotSent()
-        Click(guest.SendFileButton)
-        ChatFileTests.AnswerFileDialog(Nothing)
-        WaitUntil(Function() guest.SendFileButton.Enabled, "Send File to be usable after Cancel")
-        Assert.DoesNotContain("requesting to send", guest.ConversationBox.Text)
-
+    Public Sub DeclinedFileIsNotSent()
         Dim source As String = Path.Combine(ChatFileTests.NewFolder(), "unwanted.txt")
         File.WriteAllText(source, "not wanted")
         Click(guest.SendFileButton)
-        ChatFileTests.AnswerFileDialog(source)
+        ChatFileTests.ChooseFile(source)
         Press(WaitForForm(Of frmIncomingFileTransfer)().DeclineButton)
         Shows(guest, "host didn't accept the file transfer.")
         Shows(host, "Your Declined the Transfer of File: unwanted.txt")
         WaitUntil(Function() guest.SendFileButton.Enabled AndAlso host.SendFileButton.Enabled, "Send File to be usable after Decline")
+        Assert.DoesNotContain("Please Wait", guest.ConversationBox.Text)
+    End Sub
+
+End Class
+
+Public Class ChatVoiceTests
+    Inherits ChatPair
+
+    <Fact>
+    Public Sub VoiceFlowsBothWaysUntilStopped()
+        Dim before As Integer = AudioPlayer.Played.Length
+        Click(guest.VoiceButton)
+        Click(Ringing(False).AcceptCallButton)
+        For Each side As frmChat In {guest, host}
+            WaitUntil(Function() side.StatusLabel.Text.StartsWith("Receiving Voice Data -> ") AndAlso Not side.StatusLabel.Text.Contains("> 0 Bytes"), "voice played at " & side.Text)
+        Next
+        Assert.True(AudioPlayer.Played.Length > before)
+
+        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "Stop", "the guest's Stop")
+        Click(guest.VoiceButton)
+        Shows(host, "Audio Transfer was stopped by: guest.")
+        WaitUntil(Function() host.VoiceButton.Text = "StartVoice" AndAlso guest.VoiceButton.Text = "StartVoice", "both sides to stop")
+        Thread.Sleep(500)
+        Dim stopped As Integer = AudioPlayer.Played.Length
+        Thread.Sleep(1000)
+        Assert.Equal(stopped, AudioPlayer.Played.Length)
+    End Sub
+
+End Class
+
+Public Class ChatVoiceRefusedTests
+    Inherits ChatPair
+
+    <Fact>
+    Public Sub BusyOrDeclinedCallSendsNoVoice()
+        Dim before As Integer = AudioPlayer.Played.Length
+        Click(guest.VoiceButton)
+        Click(Ringing(False).BusyButton)
+        Shows(guest, "(Audio Call Transfer was Busied.)")
+        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "StartVoice", "StartVoice after Busy")
+
+        Click(guest.VoiceButton)
+        Click(Ringing(False).DeclineButton)
+        Shows(guest, "(Audio Call Transfer was Declined.)")
+        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "StartVoice", "StartVoice after Decline")
+        Thread.Sleep(500)
+        Assert.Equal(before, AudioPlayer.Played.Length)
     End Sub
 
 End Class
@@ -129,6 +173,27 @@ Public Class ChatScreenTests
         Assert.Equal(Screen.PrimaryScreen.Bounds.Size, picture.PictureBox1.Image.Size)
         Click(guest.ShareScreenButton)
         WaitUntil(Function() Not picture.Visible AndAlso host.ShareScreenButton.Text = "StartScreenShare", "screen sharing to stop")
+    End Sub
+
+End Class
+
+Public Class ChatWebcamTests
+    Inherits ChatPair
+
+    <Fact>
+    Public Sub WebcamPicturesArriveAtBothSides()
+        AppHost._settings.WebCamIndex = -1
+        Click(guest.VideoButton)
+        Dim config As frmWebcamConfig = WaitForForm(Of frmWebcamConfig)()
+        WaitUntil(Function() CStr(config.DeviceListBox.SelectedItem).StartsWith("Stand-in Camera"), "the stand-in camera to be offered")
+        Click(config.OkButton)
+        Click(Ringing(True).AcceptCallButton)
+        WaitUntil(Function() OpenForms().OfType(Of frmWebcamShare)().Count(Function(f) f.Visible AndAlso f.pbRemotePicture.Image IsNot Nothing AndAlso f.pbRemotePicture.Image.Width = 640) = 2, "camera frames (640 wide) at both sides")
+        Assert.Equal(0, AppHost._settings.WebCamIndex)
+
+        Click(guest.VideoButton)
+        WaitUntil(Function() Not OpenForms().OfType(Of frmWebcamShare)().Any(Function(f) f.Visible), "the webcam windows to close")
+        WaitUntil(Function() host.VideoButton.Text = "StartCamming" AndAlso guest.VideoButton.Text = "StartCamming", "StartCamming again")
     End Sub
 
 End Class
@@ -173,6 +238,36 @@ Public Class ChatKeysTests
         Shows(host, "after new keys")
         ChatTests.Send(host, "read here too")
         Shows(guest, "read here too")
+    End Sub
+
+End Class
+
+Public Class ChatRawDataTests
+    Inherits ChatPair
+
+    Public Sub New()
+        MyBase.New(noTyping:=True) ' fewer lines written into the raw data box from other threads
+    End Sub
+
+    <Fact>
+    Public Sub TransmittedDataShowsRawTrafficOnlyWhenAgreed()
+        OnUi(guest, Sub() guest.ViewTransmittedDataItem.PerformClick())
+        AnswerMessageBox("No")
+        Thread.Sleep(1000)
+        Assert.False(OpenForms().OfType(Of frmTransmittedData)().Any(Function(f) f.Visible))
+
+        OnUi(guest, Sub() guest.ViewTransmittedDataItem.PerformClick())
+        AnswerMessageBox("Yes")
+        Dim raw As frmTransmittedData = WaitForForm(Of frmTransmittedData)()
+        ChatTests.Send(guest, "plain words")
+        Shows(host, "plain words")
+        ChatTests.Send(host, "more plain words")
+        Shows(guest, "more plain words")
+        WaitUntil(Function() raw.RtbConversation.Text.Contains("SENDING:TEXT: ") AndAlso raw.RtbConversation.Text.Contains("RECEIVED:TEXT: "), "both directions in the raw data")
+        Assert.DoesNotContain("plain words", raw.RtbConversation.Text)
+
+        OnUi(guest, Sub() guest.ViewTransmittedDataItem.PerformClick()) ' the item closes the raw data again
+        WaitUntil(Function() Not raw.Visible, "the raw data window to close")
     End Sub
 
 End Class
