@@ -45,6 +45,22 @@ Public NotInheritable Class AppDataPaths
         IO.File.WriteAllLines(UsersFile, users.Select(Function(u) String.Join(vbTab, u)).ToArray())
     End Sub
 
+    ''' <summary>
+    ''' Loads the accounts, lets change alter them, and saves them when it returns True. An error is
+    ''' kept for GetLastError and gives False.
+    ''' </summary>
+    Private Function ChangeUsers(ByVal change As Func(Of List(Of String()), Boolean)) As Boolean
+        Try
+            Dim users As List(Of String()) = LoadUsers()
+            If Not change(users) Then Return False
+            SaveUsers(users)
+            Return True
+        Catch ex As Exception
+            _lastError = ex.Message
+            Return False
+        End Try
+    End Function
+
     Private Function FindUser(ByVal users As List(Of String()), ByVal user As String) As String()
         Dim found As String() = users.Find(Function(u) u(0) = user)
         If found Is Nothing Then _lastError = "User " & user & " does not exist."
@@ -60,22 +76,17 @@ Public NotInheritable Class AppDataPaths
     End Function
 
     Public Function SetSaveCredentials(ByVal user As String, ByVal password As String, ByVal key As String, ByVal useKey As Boolean) As Boolean
-        Try
-            Dim users As List(Of String()) = LoadUsers()
-            Dim account As String() = users.Find(Function(u) u(0) = user)
-            If account Is Nothing Then
-                account = {user, String.Empty, String.Empty, String.Empty, String.Empty}
-                users.Add(account)
-            End If
-            account(1) = ChatUtilities.ComputeSha1Hex(password)
-            account(2) = useKey.ToString()
-            account(3) = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(key))
-            SaveUsers(users)
-            Return True
-        Catch ex As Exception
-            _lastError = ex.Message
-            Return False
-        End Try
+        Return ChangeUsers(Function(users)
+                               Dim account As String() = users.Find(Function(u) u(0) = user)
+                               If account Is Nothing Then
+                                   account = {user, String.Empty, String.Empty, String.Empty, String.Empty}
+                                   users.Add(account)
+                               End If
+                               account(1) = ChatUtilities.ComputeSha1Hex(password)
+                               account(2) = useKey.ToString()
+                               account(3) = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(key))
+                               Return True
+                           End Function)
     End Function
 
     Public Function GetCredentialsAdminFlag(ByVal user As String, ByVal unused As Boolean) As Boolean
@@ -90,17 +101,7 @@ Public NotInheritable Class AppDataPaths
     End Function
 
     Public Function DeleteCredentials(ByVal user As String) As Boolean
-        Try
-            Dim users As List(Of String()) = LoadUsers()
-            Dim account As String() = FindUser(users, user)
-            If account Is Nothing Then Return False
-            users.Remove(account)
-            SaveUsers(users)
-            Return True
-        Catch ex As Exception
-            _lastError = ex.Message
-            Return False
-        End Try
+        Return ChangeUsers(Function(users) users.Remove(FindUser(users, user)))
     End Function
 
     Public Function SignupVerifyMatch(ByVal user As String, ByVal password As String) As Boolean
@@ -109,18 +110,13 @@ Public NotInheritable Class AppDataPaths
     End Function
 
     Public Function SignupPostNewPassword(ByVal user As String, ByVal newPassword As String, ByVal email As String) As Boolean
-        Try
-            Dim users As List(Of String()) = LoadUsers()
-            Dim account As String() = FindUser(users, user)
-            If account Is Nothing Then Return False
-            account(1) = ChatUtilities.ComputeSha1Hex(newPassword)
-            account(4) = email
-            SaveUsers(users)
-            Return True
-        Catch ex As Exception
-            _lastError = ex.Message
-            Return False
-        End Try
+        Return ChangeUsers(Function(users)
+                               Dim account As String() = FindUser(users, user)
+                               If account Is Nothing Then Return False
+                               account(1) = ChatUtilities.ComputeSha1Hex(newPassword)
+                               account(4) = email
+                               Return True
+                           End Function)
     End Function
 
     Public Function ValidateRSAPublicKey(ByVal text As String) As Boolean
