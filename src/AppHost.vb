@@ -15,6 +15,7 @@ Module AppHost
 
     ' The main entry point for the application.
     Public Sub StartMainContext()
+        ThreadSynchronizationContext.Install()
         _isStarted = True
 
         _mainContext = New TrayListenerContext
@@ -22,6 +23,7 @@ Module AppHost
     End Sub
 
     Public Sub StartByMode()
+        ThreadSynchronizationContext.Install()
         Select Case _settings.SelectedConnectionMode()
             Case 1
                 Dim session As New ChatSession(_settings.RemoteHostname())

@@ -404,13 +404,9 @@ Public NotInheritable Class ChatClientContext
     Private Sub onGServerDetailsReceived(ByVal Sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
         Select Case e.ProgressPercentage
             Case 8
-                ' Under Mono progress arrives on the program's first UI thread (My\MyApplication.vb):
-                ' the chat window is shown on the thread that made it, or showing it there never returns.
-                frmGChat.BeginInvoke(New MethodInvoker(Sub()
-                                                           frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
+                frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
 
-                                                           frmGChat.Show()
-                                                       End Sub))
+                frmGChat.Show()
 
             Case -2
                 MsgBox(StringLookup.GetString(-930283132) & ipAddress & StringLookup.GetString(-930283080), MsgBoxStyle.Exclamation)
@@ -475,6 +471,15 @@ look:
                         End If
                 End Select
         End Select
+    End Sub
+
+    ''' <summary>
+    ''' The reader has stopped: the room, a refusal or the connection has ended, so this thread ends.
+    ''' Under Mono ExitThread ends this thread's Application.Run only through a MainForm of this thread.
+    ''' </summary>
+    Private Sub onGServerClosed(ByVal Sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
+        MainForm = frmGChat
+        ExitThread()
     End Sub
 
     Private Sub showJoinChatRoomDlg(ByVal sServerDisplayMessage As String)

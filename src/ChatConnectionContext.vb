@@ -42,9 +42,9 @@ Public NotInheritable Class ChatConnectionContext
         _client = client
         BackgroundWorker1.RunWorkerAsync()
         frmCall = New SecureIPChat.frmDirectVoiceCall()
-        ' Under Mono every WindowsFormsSynchronizationContext posts to the program's first UI thread, and
-        ' ExitThread ends this thread's Application.Run only when called on this thread with a MainForm
-        ' made on this thread: this hidden form's handle is made here, and CloseContext runs through it.
+        ' Under Mono ExitThread ends this thread's Application.Run only when called on this thread with
+        ' a MainForm made on this thread: this hidden form's handle is made here, and CloseContext runs
+        ' through it.
         _threadForm = New Form()
         Dim handle As IntPtr = _threadForm.Handle
     End Sub
@@ -316,13 +316,7 @@ Public NotInheritable Class ChatConnectionContext
     End Sub
 
     Private Sub CloseContext()
-        ' Under Mono the call window is made on the program's first UI thread (progress reports run
-        ' there): closed from here, its timer would be removed from that thread's list under it.
-        If frmCall.InvokeRequired Then
-            frmCall.BeginInvoke(New MethodInvoker(AddressOf frmCall.Close))
-        Else
-            frmCall.Close()
-        End If
+        frmCall.Close()
         MainForm = _threadForm
         ExitThread()
     End Sub

@@ -1,5 +1,6 @@
 ''' <summary>
-''' The second part of ChatUtilities: the log subject, connection states and authentication modes.
+''' The second part of ChatUtilities: the log subject, connection states, authentication modes and
+''' window updates from other threads.
 ''' </summary>
 Partial Friend Module ChatUtilities
 
@@ -27,5 +28,34 @@ Partial Friend Module ChatUtilities
     ''' AUTHREQUEST value asking for nick and password.
     ''' </summary>
     Public Const PasswordAuth As String = authtype.Credentials
+
+    ''' <summary>
+    ''' Runs an update of a window on the thread that made it (under Mono a control may be touched only
+    ''' from there): at once on that thread, else queued to it, and dropped once the window has gone.
+    ''' </summary>
+    Public Sub RunOnOwnThread(ByVal window As Control, ByVal update As MethodInvoker)
+        If Not window.InvokeRequired Then
+            update()
+            Exit Sub
+        End If
+        Try
+            window.BeginInvoke(update)
+        Catch ex As Exception
+            ' The window has closed.
+        End Try
+    End Sub
+
+    Private ReadOnly OwnScrollLock As New Object
+
+    ''' <summary>
+    ''' What a text box holds while the program scrolls it: under Mono, the X lock of the X11 driver.
+    ''' The driver waits for a scroll to be drawn without that lock, so a second window thread that
+    ''' reads X events meanwhile can take the event, and the scrolling window waits for ever.
+    ''' </summary>
+    Public Function ScrollLock() As Object
+        Dim driver As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUIX11")
+        If driver Is Nothing Then Return OwnScrollLock
+        Return If(driver.GetField("XlibLock", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), OwnScrollLock)
+    End Function
 
 End Module

@@ -69,6 +69,8 @@ Public NotInheritable Class ChatSession
         frmCall = New frmDirectVoiceCall(ip)
         frmCall.CallStateLabel.Text = "Calling"
         frmCall.Show()
+        ' Under Mono ExitThread ends this thread's Application.Run only through a MainForm of this thread.
+        MainForm = frmCall
         Me.youraddress = ip
         Me.BackgroundWorker1.WorkerReportsProgress = True
         Me.BackgroundWorker1.RunWorkerAsync()
@@ -126,8 +128,10 @@ Public NotInheritable Class ChatSession
                                         ConnectionEstablished = True
                                         Dim rms As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(content), MyKeys.PrivateKey)
                                         Nickname = rms.GetText
-                                        frmCall.Text = "ESS-Secure Direct Call with " & Nickname
-                                        frmCall.CallStateLabel.Text = "Call Accepted"
+                                        RunOnOwnThread(frmCall, Sub()
+                                                                    frmCall.Text = "ESS-Secure Direct Call with " & Nickname
+                                                                    frmCall.CallStateLabel.Text = "Call Accepted"
+                                                                End Sub)
                                         Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.NickName, partnerCheckingKey)
                                         SendMessage(MessageCodes.NICKNAMESETRESPONSE, ams.GetBase64)
                                         If AppHost._settings.myStatus <> String.Empty Then
@@ -160,7 +164,7 @@ Public NotInheritable Class ChatSession
                                             Integer.TryParse(rms.GetText, foreignRijndaelIterations)
                                         End If
                                     Case MessageCodes.AUTHREQUEST
-                                        frmCall.CallStateLabel.Text = "ESS-Secure Password Chat with "
+                                        RunOnOwnThread(frmCall, Sub() frmCall.CallStateLabel.Text = "ESS-Secure Password Chat with ")
                                         Select Case content
                                             Case PublicKeyAuth
                                                 lastAskedAuth = PublicKeyAuth
@@ -212,7 +216,7 @@ Public NotInheritable Class ChatSession
                                         Disconnect()
                                         mthBool = False
                                     Case MessageCodes.DISCONNECTED
-                                        frmCall.CallStateLabel.Text = "Disconnected: " & content
+                                        RunOnOwnThread(frmCall, Sub() frmCall.CallStateLabel.Text = "Disconnected: " & content)
                                 End Select
 
                                 Me.BackgroundWorker1.ReportProgress(0, received)

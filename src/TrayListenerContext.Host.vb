@@ -45,7 +45,7 @@ Partial Public NotInheritable Class TrayListenerContext
     End Sub
 
     Private Sub RunConnection(ByVal client As Object)
-        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        ThreadSynchronizationContext.Install()
         Application.Run(New ChatConnectionContext(CType(client, TcpClient)))
     End Sub
 
@@ -71,7 +71,8 @@ Partial Public NotInheritable Class TrayListenerContext
     Protected Overrides Sub ExitThreadCore()
         tcpListener.Stop()
         Tray.Visible = False
-        If _mappedPort <> 0 Then AppHost._dataCache.DeletePortMapping(_mappedPort, "TCP")
+        ' This runs twice when the host ends (End Server calls ExitThread, then Application.Exit).
+        If _mappedPort <> 0 AndAlso AppHost._dataCache.DeletePortMapping(_mappedPort, "TCP") Then _mappedPort = 0
         ' Mono ends this thread's Application.Run only through a MainForm made on this thread.
         MainForm = _serverWindow
         MyBase.ExitThreadCore()

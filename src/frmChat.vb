@@ -114,6 +114,7 @@ Public Class frmChat
     End Sub
 
     Public Sub SetChatState(ByVal state As Boolean)
+        If InvokeRequired Then ChatUtilities.RunOnOwnThread(Me, Sub() SetChatState(state)) : Exit Sub
         cbMute.Enabled = state
         cbFlash.Enabled = state
         AckTimer.Enabled = state
@@ -213,7 +214,7 @@ Public Class frmChat
                                 If frmSrcLoaded Then
                                     Dim decryptedFileData() As Byte = AppHost._cipher.DecryptToBytes(strPayLoad, strLastEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
                                     Dim ScreenImage As Bitmap = AppHost._registry.BytesToImage(decryptedFileData)
-                                    frmScr.PictureBox1.Image = ScreenImage
+                                    ChatUtilities.RunOnOwnThread(frmScr, Sub() frmScr.PictureBox1.Image = ScreenImage)
                                     Call SendToClient(MessageCodes.SCREENSHAREDATANEXT, String.Empty)
                                 End If
 
@@ -237,7 +238,7 @@ Public Class frmChat
                                     Dim decryptedFileData() As Byte = AppHost._cipher.DecryptToBytes(strPayLoad, strLastEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
                                     If decryptedFileData.Length > 1 Then
                                         Dim CamImage As Image = AppHost._registry.BytesToImage(decryptedFileData)
-                                        frmWbc.pbRemotePicture.Image = CamImage
+                                        ChatUtilities.RunOnOwnThread(frmWbc, Sub() frmWbc.pbRemotePicture.Image = CamImage)
                                     End If
                                     Call SendToClient(MessageCodes.VIDEODATANEXT, String.Empty)
                                 End If
@@ -902,7 +903,7 @@ ConfigWebcam:
 
         If File.Exists(strFilePathPlusName) Then
             blnSendingFile = True
-            SendFileButton.Enabled = False
+            ChatUtilities.RunOnOwnThread(Me, Sub() SendFileButton.Enabled = False)
             Call DisplayMessage(Color.Black, "Please Wait, Data Transfer in Progress...")
             Dim lastBufferIndex As Integer
             Dim dataBuffer As List(Of Byte)
@@ -922,7 +923,7 @@ ConfigWebcam:
                     lastBufferIndex = bufferIndex
 
                     Dim TotalPercentageComplete As Double = (bufferIndex / fsFile.Length) * 100
-                    StatusLabel.Text = "Sending File -> " & TotalPercentageComplete.ToString("0.##") & "%"
+                    ChatUtilities.RunOnOwnThread(Me, Sub() StatusLabel.Text = "Sending File -> " & TotalPercentageComplete.ToString("0.##") & "%")
                 End If
             Next
 
@@ -935,13 +936,15 @@ ConfigWebcam:
                 Call SendToClient(MessageCodes.DATAFILETRANSFER, encryptedFileBuffer)
 
                 Dim TotalPercentageComplete As Double = 100
-                StatusLabel.Text = "Sending File -> " & TotalPercentageComplete.ToString("0.##") & "%"
+                ChatUtilities.RunOnOwnThread(Me, Sub() StatusLabel.Text = "Sending File -> " & TotalPercentageComplete.ToString("0.##") & "%")
             End If
 
             fsFile.Close()
             Call SendToClient(MessageCodes.DATAFILETRANSFERCOMPLETE, "Transfer File Completed Successfully.")
-            StatusLabel.Text = String.Empty
-            SendFileButton.Enabled = True
+            ChatUtilities.RunOnOwnThread(Me, Sub()
+                                                 StatusLabel.Text = String.Empty
+                                                 SendFileButton.Enabled = True
+                                             End Sub)
             blnSendingFile = False
             Call DisplayMessage(Color.Black, "Transfer File: " & strFileNameBeingReceived & " Completed Successfully.")
         End If
@@ -1029,24 +1032,24 @@ ConfigWebcam:
     End Sub
 
     Private Sub OnEnter()
-        Me.SendMessageButton.Enabled = False
+        ChatUtilities.RunOnOwnThread(Me, Sub() Me.SendMessageButton.Enabled = False)
         If MessageToSendBox.Text.Trim <> String.Empty Then
             Dim msg As String = GetEncryptedMessage(String.Empty)
 
             If SendToClient(MessageCodes.TEXT, msg) Then
                 Call DisplayMessage(Color.Black, MessageToSendBox.Text)
-                MessageToSendBox.Clear()
+                ChatUtilities.RunOnOwnThread(Me, AddressOf MessageToSendBox.Clear)
             Else 'Critical Failure
                 Call SetChatState(False)
-                Me.Text += " (Disconnected)"
+                ChatUtilities.RunOnOwnThread(Me, Sub() Me.Text += " (Disconnected)")
             End If
         End If
-        Me.SendMessageButton.Enabled = True
+        ChatUtilities.RunOnOwnThread(Me, Sub() Me.SendMessageButton.Enabled = True)
     End Sub
 
     Private Sub RegenerateKeys()
 
-        StatusLabel.Text = "Regenerating Keys..."
+        ChatUtilities.RunOnOwnThread(Me, Sub() StatusLabel.Text = "Regenerating Keys...")
 
         MyKeyPair = Keypair.CreateNewKeys()
         Call SendToClient(MessageCodes.PUBLICKEYSET, MyKeyPair.Publickey)
@@ -1056,7 +1059,7 @@ ConfigWebcam:
         Call SendNewRandomEncryptionPassword(True)
         Call SendRijndaelSetupInfo(True, True)
 
-        StatusLabel.Text = String.Empty
+        ChatUtilities.RunOnOwnThread(Me, Sub() StatusLabel.Text = String.Empty)
 
     End Sub
 
@@ -1109,6 +1112,7 @@ ConfigWebcam:
     Public Sub DisplayMessage(ByVal clr As Color, ByVal msg As String)
 
         Try
+            If InvokeRequired Then ChatUtilities.RunOnOwnThread(Me, Sub() DisplayMessage(clr, msg)) : Exit Sub
             Dim iOrigSelectionStart As Integer = MessageToSendBox.SelectionStart
             Dim iOrigSelectionLength As Integer = MessageToSendBox.SelectionLength
 
@@ -1119,11 +1123,15 @@ ConfigWebcam:
             ConversationBox.SelectionColor = clr
 
             ' Add the received text
-            ConversationBox.SelectedText = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
+            SyncLock ChatUtilities.ScrollLock()
+                ConversationBox.SelectedText = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
+            End SyncLock
 
             ' Move the caret down one line
             ConversationBox.Focus()
-            ConversationBox.ScrollToCaret()
+            SyncLock ChatUtilities.ScrollLock()
+                ConversationBox.ScrollToCaret()
+            End SyncLock
 
             'Re-define the Original Selection Start, and the Length. Since we are changing the Focus.
             MessageToSendBox.Focus()
@@ -1257,7 +1265,7 @@ ConfigWebcam:
 
     Private Sub SendFileXThread()
 
-        SendFileButton.Enabled = False
+        ChatUtilities.RunOnOwnThread(Me, Sub() SendFileButton.Enabled = False)
 
         Dim ofdFileToSend As New OpenFileDialog
         ofdFileToSend.Filter = "All Files (*.*)|*.*|Executables (*.exe)|*.exe|Dynamic Libraries (*.dll)|*.dll"
@@ -1276,7 +1284,7 @@ ConfigWebcam:
             Call SendToClient(MessageCodes.TRANSFERFILEREQUEST, encryptedFileObjectRequest.GetBase64())
             DisplayMessage(Color.Black, "You are requesting to send the File: " & sFileName)
         Else
-            SendFileButton.Enabled = True
+            ChatUtilities.RunOnOwnThread(Me, Sub() SendFileButton.Enabled = True)
         End If
 
     End Sub

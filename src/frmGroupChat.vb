@@ -51,11 +51,13 @@ Public Class frmGroupChat
             ' The line is added first and then coloured, which works the same on an empty box.
             Dim line As String = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
             Dim start As Integer = ConversationBox.TextLength
-            ConversationBox.AppendText(line)
-            ConversationBox.Select(start, ConversationBox.TextLength - start)
-            ConversationBox.SelectionColor = clr
-            ConversationBox.Select(ConversationBox.TextLength, 0)
-            ConversationBox.ScrollToCaret()
+            SyncLock ChatUtilities.ScrollLock()
+                ConversationBox.AppendText(line)
+                ConversationBox.Select(start, ConversationBox.TextLength - start)
+                ConversationBox.SelectionColor = clr
+                ConversationBox.Select(ConversationBox.TextLength, 0)
+                ConversationBox.ScrollToCaret()
+            End SyncLock
         Catch ex As Exception
             ' The window is closing or gone.
         End Try
@@ -76,9 +78,11 @@ Public Class frmGroupChat
 
     Private Sub ShowGroupLog()
         If _currentGroup Is Nothing Then Exit Sub
-        ConversationBox.Text = _currentGroup.MessageLog
-        ConversationBox.SelectionStart = ConversationBox.TextLength
-        ConversationBox.ScrollToCaret()
+        SyncLock ChatUtilities.ScrollLock()
+            ConversationBox.Text = _currentGroup.MessageLog
+            ConversationBox.SelectionStart = ConversationBox.TextLength
+            ConversationBox.ScrollToCaret()
+        End SyncLock
     End Sub
 
     Private Sub SendButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendButton.Click

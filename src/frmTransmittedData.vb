@@ -5,6 +5,7 @@ Public Class frmTransmittedData
     End Sub
 
     Public Sub DisplayMessage(msg As String)
+        If InvokeRequired Then ChatUtilities.RunOnOwnThread(Me, Sub() DisplayMessage(msg)) : Exit Sub
 
         Dim colour As Color
 
@@ -19,9 +20,11 @@ Public Class frmTransmittedData
         RtbConversation.SelectionStart = RtbConversation.TextLength
         RtbConversation.SelectionColor = colour
 
-        RtbConversation.SelectedText = vbNewLine & "[" & DateTime.Now.ToShortTimeString & "]: " & msg & vbNewLine
+        SyncLock ChatUtilities.ScrollLock()
+            RtbConversation.SelectedText = vbNewLine & "[" & DateTime.Now.ToShortTimeString & "]: " & msg & vbNewLine
 
-        RtbConversation.ScrollToCaret()
+            RtbConversation.ScrollToCaret()
+        End SyncLock
 
     End Sub
 End Class

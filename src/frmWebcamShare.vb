@@ -72,6 +72,14 @@ Public Class frmWebcamShare
     On Error Resume Next
     Dim retimg As Image = Nothing
 
+    ' The capture window and the clipboard are used on this window's thread; a caller on another
+    ' thread waits for the frame, at most 5 seconds (the window may be closing).
+    If InvokeRequired Then
+      Dim asked As IAsyncResult = BeginInvoke(New Func(Of Image)(AddressOf GetWebcamImage))
+      If asked.AsyncWaitHandle.WaitOne(5000) Then retimg = EndInvoke(asked)
+      Return retimg
+    End If
+
     Dim ClipImage As System.Windows.Forms.IDataObject
 
     ' The frame is read back through the clipboard. Nothing is returned when no bitmap is there.
