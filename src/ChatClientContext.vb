@@ -407,6 +407,8 @@ Public NotInheritable Class ChatClientContext
                 frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
 
                 frmGChat.Show()
+                ' Leaving the room ends this thread (under Mono only through a MainForm of this thread).
+                MainForm = frmGChat
 
             Case -2
                 MsgBox(StringLookup.GetString(-930283132) & ipAddress & StringLookup.GetString(-930283080), MsgBoxStyle.Exclamation)
@@ -474,8 +476,9 @@ look:
     End Sub
 
     ''' <summary>
-    ''' The reader has stopped: the room, a refusal or the connection has ended, so this thread ends.
-    ''' Under Mono ExitThread ends this thread's Application.Run only through a MainForm of this thread.
+    ''' The reader has stopped: a refusal or the connection has ended, so this thread ends. Under Mono
+    ''' ExitThread ends this thread's Application.Run only through a MainForm of this thread whose
+    ''' window is still there, as the room window is until it has been shown and closed.
     ''' </summary>
     Private Sub onGServerClosed(ByVal Sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         MainForm = frmGChat

@@ -1264,8 +1264,10 @@ ConfigWebcam:
     End Sub
 
     Private Sub SendFileXThread()
+        ' The file dialog, like the rest of this window, belongs to the window's own thread.
+        If InvokeRequired Then ChatUtilities.RunOnOwnThread(Me, AddressOf SendFileXThread) : Exit Sub
 
-        ChatUtilities.RunOnOwnThread(Me, Sub() SendFileButton.Enabled = False)
+        SendFileButton.Enabled = False
 
         Dim ofdFileToSend As New OpenFileDialog
         ofdFileToSend.Filter = "All Files (*.*)|*.*|Executables (*.exe)|*.exe|Dynamic Libraries (*.dll)|*.dll"
@@ -1284,7 +1286,7 @@ ConfigWebcam:
             Call SendToClient(MessageCodes.TRANSFERFILEREQUEST, encryptedFileObjectRequest.GetBase64())
             DisplayMessage(Color.Black, "You are requesting to send the File: " & sFileName)
         Else
-            ChatUtilities.RunOnOwnThread(Me, Sub() SendFileButton.Enabled = True)
+            SendFileButton.Enabled = True
         End If
 
     End Sub

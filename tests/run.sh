@@ -1,8 +1,7 @@
 #!/usr/bin/env bash
 # Builds the program and its tests, runs them under Mono (in Xvfb when there is no display)
 # and ends with the line "N passed, N failed". Run from the project root.
-# Each test class runs in a process of its own with its own HOME, as each copy of the program
-# has; a class whose process dies or fails (Mono's X11 driver is not thread-safe) is run again, up to four times.
+# Each test class runs in a process of its own with its own HOME, as each copy of the program has.
 set -eo pipefail
 root=$(cd "$(dirname "$0")/.." && pwd)
 cd "$root"
@@ -13,13 +12,8 @@ results="$root/tests/results"
 rm -rf "$results" && mkdir -p "$results"
 classes=${TEST_CLASSES:-$(grep -ho "^Public Class [A-Za-z]*Tests" tests/SecureIPChat.Tests/*.vb | awk '{print $3}')}
 for class in $classes; do
-    for attempt in 1 2 3 4; do
-        rm -f "$results/$class.xml"
-        HOME=$(mktemp -d) xvfb-run -a -s "-screen 0 1280x1024x24" timeout 300 mono "$runner" "$dll" -nologo -noshadow -parallel none \
-            -class "SecureIPChat.Tests.$class" -xml "$results/$class.xml" "$@" 2>/dev/null | grep -v "^\s*$" || true
-        grep -q '<assembly [^>]* failed="0"' "$results/$class.xml" 2>/dev/null && break
-        echo "$class: the test process died or a test failed; running it again"
-    done
+    HOME=$(mktemp -d) xvfb-run -a -s "-screen 0 1280x1024x24" timeout 300 mono "$runner" "$dll" -nologo -noshadow -parallel none \
+        -class "SecureIPChat.Tests.$class" -xml "$results/$class.xml" "$@" 2>/dev/null | grep -v "^\s*$" || true
 done
 python3 - "$results" $classes <<'PY'
 import sys, os, xml.etree.ElementTree as ET

@@ -1,71 +1,16 @@
 Imports System.IO
 Imports System.Threading
 Imports SecureIPChat
-' One test per class, and one file dialog per test: each class runs in a process of its own, and
-' under Mono a second chat joined in one process, or a second file dialog, can crash it (the
-' text caret left behind by the first one's windows is freed twice).
-
-''' <summary>A host and a joiner ("guest") in a 1:1 chat, joined as ChatTests joins them, with "Flash" ticked.</summary>
-Public MustInherit Class ChatPair
-    Implements IDisposable
-
-    Protected guest As frmChat, host As frmChat
-
-    Protected Sub New(Optional ByVal noTyping As Boolean = False)
-        AppHost._settings.NoTyping = noTyping
-        AppHost._settings.RSAKeySize = 1024
-        AppHost._settings.AuthType = String.Empty
-        AppHost._settings.NickName = "host"
-        AppHost._settings.MyStatus = String.Empty
-        AppHost._settings.DoFlash = True ' every notice below also calls the FlashWindowEx stand-in
-        AppHost._settings.WebCamIndex = 0
-        StartHost()
-        Dim chat As frmChat() = ChatTests.Connect()
-        guest = chat(0) : host = chat(1)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        ' The guest leaves first, so what the host shows for it is on screen before CloseAll closes it.
-        Try
-            OnUi(guest, Sub() guest.Close())
-            WaitUntil(Function() host.Text.EndsWith("(Disconnected)"), "the host to see the guest leave")
-            Thread.Sleep(1000)
-        Finally
-            Try
-                CloseAll()
-            Catch ex As InvalidOperationException ' a window (the host's) went away while CloseAll was at it
-                CloseAll()
-            End Try
-        End Try
-    End Sub
-
-    Protected Shared Sub Shows(ByVal chat As frmChat, ByVal text As String)
-        WaitUntil(Function() chat.ConversationBox.Text.Contains(text), """" & text & """ in " & chat.Text)
-    End Sub
-
-    ''' <summary>Presses a dialog's button as a mouse click does, focus first (so Mono tears no text caret down as it closes).</summary>
-    Protected Shared Sub Press(ByVal button As Button)
-        OnUi(button, Sub() button.Focus())
-        WaitUntil(Function() button.Focused, "the focus on " & button.Text)
-        Thread.Sleep(300)
-        Click(button)
-    End Sub
-
-    Protected Shared Function Ringing(ByVal video As Boolean) As frmIncomingCall
-        Return WaitForForm(Of frmIncomingCall)(Function(f) f.Text = If(video, "Incoming Video Call", "Incoming Voice Call"))
-    End Function
-
-End Class
 
 Public Class ChatFileTests
     Inherits ChatPair
 
-    ''' <summary>Chooses the file in SendFileXThread's open-file dialog (Mono shows it as a CommonDialog+DialogForm).</summary>
-    Friend Shared Sub ChooseFile(ByVal path As String)
-        Dim dialog As Form = WaitForForm(Of Form)(Function(f) f.GetType().Name = "DialogForm")
-        SetText(dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown), path)
-        Press(dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open"))
-    End Sub
+    ''' <summary>The sample file's bytes: the same in both copies.</summary>
+    Friend Shared Function Sample(ByVal size As Integer) As Byte()
+        Dim data(size - 1) As Byte
+        Call New Random(7).NextBytes(data)
+        Return data
+    End Function
 
     ''' <summary>A new folder of its own (the file dialog then lists only what is put there).</summary>
     Friend Shared Function NewFolder() As String
@@ -74,44 +19,28 @@ Public Class ChatFileTests
 
     <Fact>
     Public Sub FileArrivesWholeInTheChosenFolder()
-        Dim folder As String = NewFolder(), source As String = Path.Combine(NewFolder(), "sample.bin")
-        Dim data(19999) As Byte
-        Call New Random(7).NextBytes(data)
-        File.WriteAllBytes(source, data)
-
-        Click(guest.SendFileButton)
-        ChooseFile(source)
+        Dim folder As String = NewFolder()
+        Connect("SendFile")
         Dim incoming As frmIncomingFileTransfer = WaitForForm(Of frmIncomingFileTransfer)()
         Assert.Equal("[guest] is sending you a File!", incoming.GetInfoLabel.Text)
-        Assert.Equal("Size: 19.53 KB", incoming.FileSizeLabel.Text)
+        Assert.Equal("Size: 195.31 KB", incoming.FileSizeLabel.Text)
         SetText(incoming.SaveFolderTextBox, folder)
-        Press(incoming.AcceptFileButton)
+        Click(incoming.AcceptFileButton)
 
         Shows(host, "Transfer File: sample.bin Completed Successfully.")
-        Shows(guest, "Transfer File: sample.bin Completed Successfully.")
-        Assert.Equal(data, File.ReadAllBytes(Path.Combine(folder, "sample.bin")))
-        WaitUntil(Function() guest.SendFileButton.Enabled AndAlso host.SendFileButton.Enabled, "Send File to be usable again")
-
-        Click(guest.btnSendPage)
+        Assert.Equal(Sample(200000), File.ReadAllBytes(Path.Combine(folder, "sample.bin")))
+        WaitUntil(Function() host.SendFileButton.Enabled, "Send File to be usable again")
+        Send(host, "got it")
         Shows(host, "You were Poked by: guest.")
     End Sub
 
-End Class
-
-Public Class ChatFileDeclineTests
-    Inherits ChatPair
-
     <Fact>
     Public Sub DeclinedFileIsNotSent()
-        Dim source As String = Path.Combine(ChatFileTests.NewFolder(), "unwanted.txt")
-        File.WriteAllText(source, "not wanted")
-        Click(guest.SendFileButton)
-        ChatFileTests.ChooseFile(source)
-        Press(WaitForForm(Of frmIncomingFileTransfer)().DeclineButton)
-        Shows(guest, "host didn't accept the file transfer.")
+        Connect("SendUnwantedFile")
+        Click(WaitForForm(Of frmIncomingFileTransfer)().DeclineButton)
         Shows(host, "Your Declined the Transfer of File: unwanted.txt")
-        WaitUntil(Function() guest.SendFileButton.Enabled AndAlso host.SendFileButton.Enabled, "Send File to be usable after Decline")
-        Assert.DoesNotContain("Please Wait", guest.ConversationBox.Text)
+        WaitUntil(Function() host.SendFileButton.Enabled, "Send File to be usable after Decline")
+        Send(host, "not wanted")
     End Sub
 
 End Class
@@ -122,40 +51,27 @@ Public Class ChatVoiceTests
     <Fact>
     Public Sub VoiceFlowsBothWaysUntilStopped()
         Dim before As Integer = AudioPlayer.Played.Length
-        Click(guest.VoiceButton)
+        Connect("Voice")
         Click(Ringing(False).AcceptCallButton)
-        For Each side As frmChat In {guest, host}
-            WaitUntil(Function() side.StatusLabel.Text.StartsWith("Receiving Voice Data -> ") AndAlso Not side.StatusLabel.Text.Contains("> 0 Bytes"), "voice played at " & side.Text)
-        Next
-        Assert.True(AudioPlayer.Played.Length > before)
-
-        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "Stop", "the guest's Stop")
-        Click(guest.VoiceButton)
+        WaitUntil(Function() host.StatusLabel.Text.StartsWith("Receiving Voice Data -> ") AndAlso Not host.StatusLabel.Text.Contains("> 0 Bytes"), "voice played at the host")
+        Send(host, "heard you")
         Shows(host, "Audio Transfer was stopped by: guest.")
-        WaitUntil(Function() host.VoiceButton.Text = "StartVoice" AndAlso guest.VoiceButton.Text = "StartVoice", "both sides to stop")
+        WaitUntil(Function() host.VoiceButton.Text = "StartVoice", "the host to stop")
+        Assert.True(AudioPlayer.Played.Length > before)
         Thread.Sleep(500)
         Dim stopped As Integer = AudioPlayer.Played.Length
         Thread.Sleep(1000)
         Assert.Equal(stopped, AudioPlayer.Played.Length)
     End Sub
 
-End Class
-
-Public Class ChatVoiceRefusedTests
-    Inherits ChatPair
-
     <Fact>
     Public Sub BusyOrDeclinedCallSendsNoVoice()
         Dim before As Integer = AudioPlayer.Played.Length
-        Click(guest.VoiceButton)
-        Click(Ringing(False).BusyButton)
-        Shows(guest, "(Audio Call Transfer was Busied.)")
-        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "StartVoice", "StartVoice after Busy")
-
-        Click(guest.VoiceButton)
-        Click(Ringing(False).DeclineButton)
-        Shows(guest, "(Audio Call Transfer was Declined.)")
-        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "StartVoice", "StartVoice after Decline")
+        Connect("VoiceRefused")
+        Dim first As frmIncomingCall = Ringing(False)
+        Click(first.BusyButton)
+        Click(Ringing(False, first).DeclineButton)
+        Shows(host, "You Declined the Audio Call.")
         Thread.Sleep(500)
         Assert.Equal(before, AudioPlayer.Played.Length)
     End Sub
@@ -167,11 +83,11 @@ Public Class ChatScreenTests
 
     <Fact>
     Public Sub SharedScreenArrivesAsAPicture()
-        Click(guest.ShareScreenButton)
+        Connect("ShareScreen")
         Dim picture As frmPicture = WaitForForm(Of frmPicture)()
         WaitUntil(Function() picture.PictureBox1.Image IsNot Nothing, "the shared screen")
         Assert.Equal(Screen.PrimaryScreen.Bounds.Size, picture.PictureBox1.Image.Size)
-        Click(guest.ShareScreenButton)
+        Send(host, "seen")
         WaitUntil(Function() Not picture.Visible AndAlso host.ShareScreenButton.Text = "StartScreenShare", "screen sharing to stop")
     End Sub
 
@@ -180,47 +96,36 @@ End Class
 Public Class ChatWebcamTests
     Inherits ChatPair
 
+    Friend Shared Function CamFrames(ByVal chat As frmChat) As Boolean
+        Return OpenForms().OfType(Of frmWebcamShare)().Any(Function(f) f.Visible AndAlso f.pbRemotePicture.Image IsNot Nothing AndAlso f.pbRemotePicture.Image.Width = 640)
+    End Function
+
+    Friend Shared Function NoCamWindow() As Boolean
+        Return Not OpenForms().OfType(Of frmWebcamShare)().Any(Function(f) f.Visible)
+    End Function
+
     <Fact>
     Public Sub WebcamPicturesArriveAtBothSides()
-        AppHost._settings.WebCamIndex = -1
-        Click(guest.VideoButton)
-        Dim config As frmWebcamConfig = WaitForForm(Of frmWebcamConfig)()
-        WaitUntil(Function() CStr(config.DeviceListBox.SelectedItem).StartsWith("Stand-in Camera"), "the stand-in camera to be offered")
-        Click(config.OkButton)
+        Connect("Webcam")
         Click(Ringing(True).AcceptCallButton)
-        WaitUntil(Function() OpenForms().OfType(Of frmWebcamShare)().Count(Function(f) f.Visible AndAlso f.pbRemotePicture.Image IsNot Nothing AndAlso f.pbRemotePicture.Image.Width = 640) = 2, "camera frames (640 wide) at both sides")
-        Assert.Equal(0, AppHost._settings.WebCamIndex)
-
-        Click(guest.VideoButton)
-        WaitUntil(Function() Not OpenForms().OfType(Of frmWebcamShare)().Any(Function(f) f.Visible), "the webcam windows to close")
-        WaitUntil(Function() host.VideoButton.Text = "StartCamming" AndAlso guest.VideoButton.Text = "StartCamming", "StartCamming again")
+        WaitUntil(Function() CamFrames(host), "camera frames (640 wide) at the host")
+        Send(host, "seen")
+        WaitUntil(Function() NoCamWindow() AndAlso host.VideoButton.Text = "StartCamming", "the webcam window to close")
     End Sub
-
-End Class
-
-Public Class ChatNoWebcamTests
-    Inherits ChatPair
 
     <Fact>
     Public Sub NoCameraChosenMeansNoVideo()
         AppHost._settings.WebCamIndex = -1
-        Click(guest.VideoButton)
-        Click(WaitForForm(Of frmWebcamConfig)().CancelButton)
-        Thread.Sleep(1000)
+        Connect("NoWebcam")
+        Shows(host, "no camera here")
         Assert.False(OpenForms().OfType(Of frmIncomingCall)().Any(Function(f) f.Visible))
-        Assert.Equal("StartCamming", guest.VideoButton.Text)
+        Send(host, "go on")
 
-        ' The callee has no camera set (the setting is shared in this process) and cancels choosing one.
-        AppHost._settings.WebCamIndex = 0
-        Click(guest.VideoButton)
-        Dim incoming As frmIncomingCall = Ringing(True)
-        AppHost._settings.WebCamIndex = -1
-        Click(incoming.AcceptCallButton)
+        ' The guest now has a camera, the host none, and it cancels choosing one.
+        Click(Ringing(True).AcceptCallButton)
         Click(WaitForForm(Of frmWebcamConfig)().CancelButton)
-        Shows(guest, "(Video Call Transfer Not Initiated, Your Webcam is Unusable!)")
         Shows(host, "Your Webcam is Not Configured Correctly in the Application.")
-        WaitUntil(Function() guest.VideoButton.Enabled AndAlso guest.VideoButton.Text = "StartCamming", "StartCamming after the error")
-        Assert.False(OpenForms().OfType(Of frmWebcamShare)().Any(Function(f) f.Visible))
+        Assert.True(NoCamWindow())
     End Sub
 
 End Class
@@ -230,14 +135,9 @@ Public Class ChatKeysTests
 
     <Fact>
     Public Sub RegeneratedKeysStillReadBothWays()
-        Dim old As String = guest.MyKeyPair.Publickey
-        OnUi(guest, Sub() guest.RegenerateEncryptionItem.PerformClick())
-        WaitUntil(Function() guest.MyKeyPair.Publickey <> old AndAlso host.OtherSidePublicKey = guest.MyKeyPair.Publickey, "the new key at the host")
-        WaitUntil(Function() guest.StatusLabel.Text = String.Empty, "the regeneration to end")
-        ChatTests.Send(guest, "after new keys")
+        Connect("RegenerateKeys")
         Shows(host, "after new keys")
-        ChatTests.Send(host, "read here too")
-        Shows(guest, "read here too")
+        Send(host, "read here too")
     End Sub
 
 End Class
@@ -245,12 +145,157 @@ End Class
 Public Class ChatRawDataTests
     Inherits ChatPair
 
-    Public Sub New()
-        MyBase.New(noTyping:=True) ' fewer lines written into the raw data box from other threads
-    End Sub
-
     <Fact>
     Public Sub TransmittedDataShowsRawTrafficOnlyWhenAgreed()
+        AppHost._settings.NoTyping = True ' fewer lines in the raw data
+        Connect("RawData")
+        OnUi(host, Sub() host.ViewTransmittedDataItem.PerformClick())
+        AnswerMessageBox("Yes")
+        Dim raw As frmTransmittedData = WaitForForm(Of frmTransmittedData)()
+        Shows(host, "plain words")
+        Send(host, "more plain words")
+
+        ' Voice while both sides show their raw data.
+        Click(Ringing(False).AcceptCallButton)
+        WaitUntil(Function() raw.RtbConversation.Text.Contains("RECEIVED:AUDIOTRANSFER: ") AndAlso raw.RtbConversation.Text.Contains("SENDING:AUDIOTRANSFER: "), "voice in the raw data")
+        Shows(host, "Audio Transfer was stopped by: guest.")
+        Assert.DoesNotContain("plain words", raw.RtbConversation.Text)
+    End Sub
+
+End Class
+
+Partial Public Class ChatPeers
+
+    ''' <summary>Chooses the file in SendFileXThread's open-file dialog (Mono shows it as a CommonDialog+DialogForm).</summary>
+    Private Shared Sub SendFile(ByVal guest As frmChat, ByVal file As String)
+        Click(guest.SendFileButton)
+        Dim dialog As Form = WaitForForm(Of Form)(Function(f) f.GetType().Name = "DialogForm")
+        SetText(dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown), file)
+        Click(dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open"))
+    End Sub
+
+    <PeerFact>
+    Public Sub SendFile()
+        Dim source As String = Path.Combine(ChatFileTests.NewFolder(), "sample.bin")
+        File.WriteAllBytes(source, ChatFileTests.Sample(200000))
+        Dim guest As frmChat = Join()
+        SendFile(guest, source)
+        ChatPair.Shows(guest, "Transfer File: sample.bin Completed Successfully.")
+        WaitUntil(Function() guest.SendFileButton.Enabled, "Send File to be usable again")
+        ChatPair.Shows(guest, "got it")
+        Click(guest.btnSendPage)
+        ChatPair.Shows(guest, "You Poked: host.")
+        Leave(guest)
+    End Sub
+
+    <PeerFact>
+    Public Sub SendUnwantedFile()
+        Dim source As String = Path.Combine(ChatFileTests.NewFolder(), "unwanted.txt")
+        File.WriteAllText(source, "not wanted")
+        Dim guest As frmChat = Join()
+        SendFile(guest, source)
+        ChatPair.Shows(guest, "host didn't accept the file transfer.")
+        WaitUntil(Function() guest.SendFileButton.Enabled, "Send File to be usable after Decline")
+        Assert.DoesNotContain("Please Wait", guest.ConversationBox.Text)
+        ChatPair.Shows(guest, "not wanted")
+        Leave(guest)
+    End Sub
+
+    ''' <summary>Calls by voice and waits until voice from the host is played here.</summary>
+    Private Shared Sub StartVoice(ByVal guest As frmChat)
+        Click(guest.VoiceButton)
+        WaitUntil(Function() guest.StatusLabel.Text.StartsWith("Receiving Voice Data -> ") AndAlso Not guest.StatusLabel.Text.Contains("> 0 Bytes"), "voice played at the guest")
+        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "Stop", "the guest's Stop")
+    End Sub
+
+    <PeerFact>
+    Public Sub Voice()
+        Dim guest As frmChat = Join()
+        StartVoice(guest)
+        ChatPair.Shows(guest, "heard you")
+        Click(guest.VoiceButton)
+        WaitUntil(Function() guest.VoiceButton.Text = "StartVoice", "the guest to stop")
+        Thread.Sleep(500)
+        Dim stopped As Integer = AudioPlayer.Played.Length
+        Thread.Sleep(1000)
+        Assert.True(stopped > 0 AndAlso AudioPlayer.Played.Length = stopped)
+        Leave(guest)
+    End Sub
+
+    <PeerFact>
+    Public Sub VoiceRefused()
+        Dim guest As frmChat = Join()
+        Click(guest.VoiceButton)
+        ChatPair.Shows(guest, "(Audio Call Transfer was Busied.)")
+        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "StartVoice", "StartVoice after Busy")
+        Click(guest.VoiceButton)
+        ChatPair.Shows(guest, "(Audio Call Transfer was Declined.)")
+        WaitUntil(Function() guest.VoiceButton.Enabled AndAlso guest.VoiceButton.Text = "StartVoice", "StartVoice after Decline")
+        Thread.Sleep(500)
+        Assert.Equal(0, AudioPlayer.Played.Length)
+        Leave(guest)
+    End Sub
+
+    <PeerFact>
+    Public Sub ShareScreen()
+        Dim guest As frmChat = Join()
+        Click(guest.ShareScreenButton)
+        ChatPair.Shows(guest, "seen")
+        Click(guest.ShareScreenButton)
+        WaitUntil(Function() guest.ShareScreenButton.Text = "StartScreenShare", "screen sharing to stop")
+        Leave(guest)
+    End Sub
+
+    <PeerFact>
+    Public Sub Webcam()
+        AppHost._settings.WebCamIndex = -1
+        Dim guest As frmChat = Join()
+        Click(guest.VideoButton)
+        Dim config As frmWebcamConfig = WaitForForm(Of frmWebcamConfig)()
+        WaitUntil(Function() CStr(config.DeviceListBox.SelectedItem).StartsWith("Stand-in Camera"), "the stand-in camera to be offered")
+        Click(config.OkButton)
+        WaitUntil(Function() ChatWebcamTests.CamFrames(guest), "camera frames (640 wide) at the guest")
+        Assert.Equal(0, AppHost._settings.WebCamIndex)
+        ChatPair.Shows(guest, "seen")
+        Click(guest.VideoButton)
+        WaitUntil(Function() ChatWebcamTests.NoCamWindow() AndAlso guest.VideoButton.Text = "StartCamming", "the webcam window to close")
+        Leave(guest)
+    End Sub
+
+    <PeerFact>
+    Public Sub NoWebcam()
+        AppHost._settings.WebCamIndex = -1
+        Dim guest As frmChat = Join()
+        Click(guest.VideoButton)
+        Click(WaitForForm(Of frmWebcamConfig)().CancelButton)
+        Thread.Sleep(1000)
+        Assert.Equal("StartCamming", guest.VideoButton.Text)
+        ChatPair.Send(guest, "no camera here")
+        ChatPair.Shows(guest, "go on")
+
+        AppHost._settings.WebCamIndex = 0
+        Click(guest.VideoButton)
+        ChatPair.Shows(guest, "(Video Call Transfer Not Initiated, Your Webcam is Unusable!)")
+        WaitUntil(Function() guest.VideoButton.Enabled AndAlso guest.VideoButton.Text = "StartCamming", "StartCamming after the error")
+        Assert.True(ChatWebcamTests.NoCamWindow())
+        Leave(guest)
+    End Sub
+
+    <PeerFact>
+    Public Sub RegenerateKeys()
+        Dim guest As frmChat = Join()
+        Dim old As String = guest.MyKeyPair.Publickey
+        OnUi(guest, Sub() guest.RegenerateEncryptionItem.PerformClick())
+        WaitUntil(Function() guest.MyKeyPair.Publickey <> old AndAlso guest.StatusLabel.Text = String.Empty, "the regeneration to end")
+        ChatPair.Send(guest, "after new keys")
+        ChatPair.Shows(guest, "read here too")
+        Leave(guest)
+    End Sub
+
+    <PeerFact>
+    Public Sub RawData()
+        AppHost._settings.NoTyping = True
+        Dim guest As frmChat = Join()
         OnUi(guest, Sub() guest.ViewTransmittedDataItem.PerformClick())
         AnswerMessageBox("No")
         Thread.Sleep(1000)
@@ -259,15 +304,19 @@ Public Class ChatRawDataTests
         OnUi(guest, Sub() guest.ViewTransmittedDataItem.PerformClick())
         AnswerMessageBox("Yes")
         Dim raw As frmTransmittedData = WaitForForm(Of frmTransmittedData)()
-        ChatTests.Send(guest, "plain words")
-        Shows(host, "plain words")
-        ChatTests.Send(host, "more plain words")
-        Shows(guest, "more plain words")
+        ChatPair.Send(guest, "plain words")
+        ChatPair.Shows(guest, "more plain words")
         WaitUntil(Function() raw.RtbConversation.Text.Contains("SENDING:TEXT: ") AndAlso raw.RtbConversation.Text.Contains("RECEIVED:TEXT: "), "both directions in the raw data")
+
+        StartVoice(guest)
+        WaitUntil(Function() raw.RtbConversation.Text.Contains("RECEIVED:AUDIOTRANSFER: ") AndAlso raw.RtbConversation.Text.Contains("SENDING:AUDIOTRANSFER: "), "voice in the raw data")
+        Thread.Sleep(3000)
+        Click(guest.VoiceButton)
         Assert.DoesNotContain("plain words", raw.RtbConversation.Text)
 
         OnUi(guest, Sub() guest.ViewTransmittedDataItem.PerformClick()) ' the item closes the raw data again
         WaitUntil(Function() Not raw.Visible, "the raw data window to close")
+        Leave(guest)
     End Sub
 
 End Class

@@ -20,6 +20,12 @@ Friend Module HostAccessKit
         CloseAll()
     End Sub
 
+    ' Tells the guest, whose copy waits for it, that the host's chat window knows it.
+    Public Sub Welcome(ByVal host As frmChat)
+        Threading.Thread.Sleep(2000) ' the host sends its cipher settings twice after the hand-over
+        ChatPair.Send(host, "welcome")
+    End Sub
+
     ' Waits until the window's thread has run what was queued before (its Load, say).
     Public Sub Settle(ByVal form As Form)
         Dim done As Boolean = False
@@ -84,24 +90,9 @@ Public Class SetupWindowTests
             Assert.Equal({"host", CStr(port), "1024", "False", "stored.example", "2"}, {.NickName, CStr(.PortNumber), CStr(.RSAKeySize), CStr(.UPnP), .RemoteHostname, CStr(.SelectedConnectionMode)})
         End With
 
-        setup = OpenForm(Function() New frmSetup())
-        Settle(setup)
-        SetText(setup.NickNameBox, "guest")
-        SetText(setup.RemoteHostBox, "127.0.0.1")
-        SetText(setup.PasswordBox, "")
-        OnUi(setup, Sub()
-                        setup.JoinRadio.Checked = True
-                        setup.ConnectionModeBox.SelectedIndex = 0
-                    End Sub)
-        Settle(setup)
-        Click(setup.OkButton)
-        ' Both sides read the one NickName setting, now "guest".
-        WaitUntil(Function() OpenForms().OfType(Of frmChat)().Count(Function(f) f.Text = "Chat with: guest") = 2, "both chat windows")
-
-        Global.SecureIPChat.My.Settings.Reload()
-        With AppHost._settings
-            Assert.Equal({"guest", CStr(port), "127.0.0.1", "", "0"}, {.NickName, CStr(.PortNumber), .RemoteHostname, .UserPassword, CStr(.SelectedConnectionMode)})
-        End With
+        Dim guest As Process = StartPeer("AccessPeers.JoinFromSetup", port)
+        Welcome(WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: guest", 60))
+        PeerPassed(guest)
     End Sub
 
 End Class
@@ -130,42 +121,39 @@ Public Class HostAuthTests
         End Using
     End Function
 
-    ' Joins as nick: True when both sides know each other, False when the host refused and logged why.
-    Private Shared Function Join(ByVal nick As String, ByVal refusal As String) As Boolean
+    ' A guest joins as nick with password (and key file) in a copy of its own: True when the host's
+    ' chat window knows it, False when the host refused and logged why. The guest checks its side.
+    Private Shared Function Join(ByVal nick As String, ByVal password As String, ByVal refusal As String, Optional ByVal keyFile As String = "") As Boolean
         Dim before As Integer = AuthLog().Length
-        Dim guest As frmChat = OpenForm(Function() New frmChat("127.0.0.1", nick))
-        WaitUntil(Function() guest.Text = "Chat with: host" OrElse guest.Text.EndsWith("(Disconnected)"), "the host to answer " & nick)
-        Dim joined As Boolean = guest.Text = "Chat with: host"
-        If joined Then
-            WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: " & nick)
-        Else
-            WaitUntil(Function() AuthLog().Substring(before).Contains(refusal), "the refusal in the log")
-            Assert.Single(OpenForms().OfType(Of frmChat)())
+        Dim guest As Process = StartPeer("AccessPeers.Join", AppHost._settings.PortNumber, nick, password, keyFile, refusal Is Nothing)
+        If refusal Is Nothing Then
+            Dim host As frmChat = WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: " & nick, 60)
+            Welcome(host)
+            PeerPassed(guest)
+            OnUi(host, Sub() host.Close())
+            WaitUntil(Function() host.IsDisposed, "the host's chat window to close")
+            Return True
         End If
-        For Each chat As frmChat In OpenForms().OfType(Of frmChat)()
-            OnUi(chat, Sub() chat.Close())
-        Next
-        WaitUntil(Function() Not OpenForms().OfType(Of frmChat)().Any(), "the chat windows to close")
-        Return joined
+        WaitUntil(Function() AuthLog().Substring(before).Contains(refusal), "the refusal in the log", 60)
+        PeerPassed(guest)
+        Assert.Empty(OpenForms().OfType(Of frmChat)())
+        Return False
     End Function
 
     <Fact>
     Public Sub PasswordModeRefusesWrongPasswordAcceptsRight()
         AppHost._settings.AuthType = authtype.Password
         AppHost._settings.ReplyPhrase = "secret"
-        AppHost._settings.UserPassword = "wrong"
-        Assert.False(Join("guest", "Presented an Incorrect Challenge Phrase."))
-        AppHost._settings.UserPassword = "secret"
-        Assert.True(Join("guest", Nothing))
+        Assert.False(Join("guest", "wrong", "Presented an Incorrect Challenge Phrase."))
+        Assert.True(Join("guest", "secret", Nothing))
     End Sub
 
     <Fact>
     Public Sub CredentialsModeAcceptsAccountRefusesUnknownUser()
         AppHost._settings.AuthType = authtype.Credentials
         Assert.True(AppHost._services.SetSaveCredentials("guest", "pw", String.Empty, False))
-        AppHost._settings.UserPassword = "pw"
-        Assert.True(Join("guest", Nothing))
-        Assert.False(Join("nobody", "Presented an Incorrect Server Password: nobody"))
+        Assert.True(Join("guest", "pw", Nothing))
+        Assert.False(Join("nobody", "pw", "Presented an Incorrect Server Password: nobody"))
     End Sub
 
     <Fact>
@@ -173,10 +161,9 @@ Public Class HostAuthTests
         AppHost._settings.AuthType = authtype.Credentials
         Dim keys As Keypair = Keypair.CreateNewKeys()
         Assert.True(AppHost._services.SetSaveCredentials("keyed", "pw", keys.Publickey, True))
-        AppHost._settings.UserPassword = "pw"
-        AppHost._settings.PrivateKeyFilePath = IO.Path.GetTempFileName()
-        IO.File.WriteAllText(AppHost._settings.PrivateKeyFilePath, keys.PrivateKey)
-        Assert.True(Join("keyed", Nothing))
+        Dim keyFile As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(keyFile, keys.PrivateKey)
+        Assert.True(Join("keyed", "pw", Nothing, keyFile))
     End Sub
 
 End Class
@@ -248,16 +235,8 @@ Public Class AccountTests
     <Fact>
     Public Sub UserChangesOwnPasswordFromChat()
         Assert.True(AppHost._services.SetSaveCredentials("guest", "old", String.Empty, False))
-        AppHost._settings.UserPassword = "old"
         StartHost()
-        Dim guest As frmChat = ChatTests.Connect()(0)
-        OnUi(guest, Sub() guest.ChangePasswordItem.PerformClick())
-        Dim change As frmChangeMyPassword = WaitForForm(Of frmChangeMyPassword)()
-        SetText(change.txtChangeSignupPassword, "new")
-        SetText(change.txtChangeSignupEmailAddress, "guest@example.org")
-        Click(change.OkButton)
-        WaitUntil(Function() MessageBoxText() = "Server Password was Accepted and Changed.", "the host's answer")
-        AnswerMessageBox("OK")
+        PeerPassed(StartPeer("AccessPeers.ChangePassword", AppHost._settings.PortNumber))
         Assert.True(AppHost._services.SignupVerifyMatch("guest", "new"))
         Assert.False(AppHost._services.SignupVerifyMatch("guest", "old"))
     End Sub
@@ -327,6 +306,73 @@ Public Class FramingTests
             Assert.Equal({"AUTHREQUEST", authtype.Password}, Receive(client.GetStream()))
             Assert.Equal("NICKNAMESET", Receive(client.GetStream())(0))
         End Using
+    End Sub
+
+End Class
+
+''' <summary>The joining side of the setup, sign-in and account tests, each run in a copy of its own.</summary>
+Public Class AccessPeers
+
+    <PeerFact>
+    Public Sub JoinFromSetup()
+        EnsureStarted()
+        AppHost._settings.SelectedConnectionMode = 2
+        Dim setup As frmSetup = OpenForm(Function() New frmSetup())
+        Settle(setup)
+        SetText(setup.NickNameBox, "guest")
+        SetText(setup.RemoteHostBox, "127.0.0.1")
+        SetText(setup.PasswordBox, "")
+        OnUi(setup, Sub()
+                        setup.PortNumberBox.Value = CInt(PeerValues()(0))
+                        setup.KeySizeBox.SelectedIndex = 0
+                        setup.JoinRadio.Checked = True
+                        setup.ConnectionModeBox.SelectedIndex = 0
+                    End Sub)
+        Settle(setup)
+        Click(setup.OkButton)
+        Dim chat As frmChat = WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: host", 60)
+
+        Global.SecureIPChat.My.Settings.Reload()
+        With AppHost._settings
+            Assert.Equal({"guest", PeerValues()(0), "1024", "127.0.0.1", "", "0"}, {.NickName, CStr(.PortNumber), CStr(.RSAKeySize), .RemoteHostname, .UserPassword, CStr(.SelectedConnectionMode)})
+        End With
+        ChatPair.Shows(chat, "welcome")
+        Leave(chat)
+    End Sub
+
+    ''' <summary>Joins as nick with password (and key file); the host either knows the guest or hangs up.</summary>
+    <PeerFact>
+    Public Sub Join()
+        Dim values As String() = PeerValues()
+        EnsureStarted()
+        With AppHost._settings
+            .PortNumber = CInt(values(0))
+            .NickName = values(1)
+            .UserPassword = values(2)
+            .PrivateKeyFilePath = values(3)
+            .RemoteHostname = "127.0.0.1"
+            .RSAKeySize = 1024
+        End With
+        StartSta(AddressOf AppHost.StartByMode)
+        Dim chat As frmChat = WaitForForm(Of frmChat)()
+        WaitUntil(Function() chat.Text = "Chat with: host" OrElse chat.Text.EndsWith("(Disconnected)"), "the host to answer", 60)
+        Assert.Equal(CBool(values(4)), chat.Text = "Chat with: host")
+        If CBool(values(4)) Then ChatPair.Shows(chat, "welcome")
+        Leave(chat)
+    End Sub
+
+    <PeerFact>
+    Public Sub ChangePassword()
+        AppHost._settings.UserPassword = "old"
+        Dim guest As frmChat = JoinChat("guest")
+        OnUi(guest, Sub() guest.ChangePasswordItem.PerformClick())
+        Dim change As frmChangeMyPassword = WaitForForm(Of frmChangeMyPassword)()
+        SetText(change.txtChangeSignupPassword, "new")
+        SetText(change.txtChangeSignupEmailAddress, "guest@example.org")
+        Click(change.OkButton)
+        WaitUntil(Function() MessageBoxText() = "Server Password was Accepted and Changed.", "the host's answer")
+        AnswerMessageBox("OK")
+        Leave(guest)
     End Sub
 
 End Class

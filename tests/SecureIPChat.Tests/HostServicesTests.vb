@@ -47,14 +47,14 @@ Public Class VoiceCallTests
         HostServicesKit.EndHost()
     End Sub
 
-    Private session As ChatSession, caller As frmDirectVoiceCall, ring As frmIncomingCall
+    Private session As ChatSession, caller As frmDirectVoiceCall, ring As frmIncomingCall, callerThread As Threading.Thread
 
     ''' <summary>Calls as StartByMode does in mode 1.</summary>
     Private Sub Dial()
-        StartSta(Sub()
-                     session = New ChatSession("127.0.0.1")
-                     Application.Run(session)
-                 End Sub)
+        callerThread = StartSta(Sub()
+                                    session = New ChatSession("127.0.0.1")
+                                    Application.Run(session)
+                                End Sub)
         caller = WaitForForm(Of frmDirectVoiceCall)(Function(f) f.Text.StartsWith("Direct Call - 127.0.0.1"))
         ring = WaitForForm(Of frmIncomingCall)()
         Assert.StartsWith("[caller] is calling", ring.CallerLabel.Text)
@@ -72,13 +72,23 @@ Public Class VoiceCallTests
         Dim played0 As Integer = AudioPlayer.Played.Length, heard0 As Integer = heard()
         WaitUntil(Function() heard() - heard0 > 8000 AndAlso AudioPlayer.Played.Length - played0 - (heard() - heard0) > 8000, "audio both ways")
 
-        ' Closing the caller's window ends the call; both microphones stop.
+        ' Closing the caller's window ends the call and the caller; both microphones stop.
         OnUi(caller, Sub() caller.Close())
-        WaitUntil(Function() Not host.Visible AndAlso Not caller.Visible, "the call to end")
+        WaitUntil(Function() Not host.Visible AndAlso Not caller.Visible AndAlso Not callerThread.IsAlive, "the call to end")
         Threading.Thread.Sleep(500)
         Dim played1 As Integer = AudioPlayer.Played.Length
         Threading.Thread.Sleep(1500)
         Assert.Equal(played1, AudioPlayer.Played.Length)
+    End Sub
+
+    <Fact>
+    Public Sub HostHangingUpEndsTheCaller()
+        Dial()
+        Click(ring.AcceptCallButton)
+        Dim host As frmDirectVoiceCall = WaitForForm(Of frmDirectVoiceCall)(Function(f) f IsNot caller)
+        WaitUntil(Function() caller.CallTimeLabel.Text <> "00:00", "the caller's call time")
+        Click(host.EndCallButton)
+        WaitUntil(Function() Not host.Visible AndAlso Not caller.Visible AndAlso Not callerThread.IsAlive, "the caller to end")
     End Sub
 
     <Fact>
@@ -160,73 +170,99 @@ Public Class ChatRoomTests
         Assert.True(secret.Password = "s2" AndAlso secret.PublicGroup AndAlso Not rooms.ListBox1.Items.Contains("tmp"))
     End Sub
 
-    ''' <summary>Focus off text boxes: Mono's one caret, used by two threads, can crash.</summary>
-    Private Shared Sub Calm(ByVal button As Button)
-        OnUi(button, Sub() button.Focus())
-        Threading.Thread.Sleep(300)
+    Friend Shared Sub Say(ByVal chat As frmGroupChat, ByVal text As String)
+        SetText(chat.MessageTextBox, text)
+        Click(chat.SendButton)
     End Sub
 
-    ''' <summary>A room client as StartByMode starts it in mode 2.</summary>
-    Private Shared Function StartClient(ByVal nick As String, Optional ByVal other As frmGroupChat = Nothing) As frmRoomJoin
-        AppHost._settings.NickName = nick
-        If other IsNot Nothing Then Calm(other.SendButton)
-        StartSta(Sub() Application.Run(New ChatClientContext("127.0.0.1")))
-        Return WaitForForm(Of frmRoomJoin)()
+    Friend Shared Function Shows(ByVal text As String, ByVal ParamArray chats As frmGroupChat()) As Boolean
+        Return chats.All(Function(c) c.ConversationBox.Text.Contains(text))
+    End Function
+
+    ''' <summary>Room clients ann and bob each run in a copy of their own (RoomPeers), as users run them.</summary>
+    <Fact>
+    Public Sub RoomClientsJoinChatWithTheHostAndAreToldWhoLeaves()
+        GroupStore.NewChatRoom("hall", "open", "host", True)
+        GroupStore.NewChatRoom("vault", "v", "host", False)
+        Dim hall As Group = GroupStore.GetGroups().Find(Function(g) g.Name = "hall")
+
+        Dim ann As Process = StartPeer("RoomPeers.Ann", AppHost._settings.PortNumber)
+        WaitUntil(Function() hall.Members.MemberExists("ann"), "ann in the room", 60)
+        Dim bob As Process = StartPeer("RoomPeers.Bob", AppHost._settings.PortNumber)
+        WaitUntil(Function() hall.MessageLog.Contains("bob: hi all"), "bob's message", 60)
+
+        Dim rooms As frmManageChatRooms = OpenRooms()
+        Pick(rooms, "hall", rooms.btnViewChat)
+        Dim view As frmGroupChat = WaitForForm(Of frmGroupChat)(Function(f) f.CurrentGroup IsNot Nothing)
+        WaitUntil(Function() Shows("bob: hi all", view), "the room's log")
+        Say(view, "welcome")
+        WaitUntil(Function() Shows("host: welcome", view), "the host's message")
+
+        PeerPassed(bob) ' bob leaves once it has the host's message
+        WaitUntil(Function() Shows("[bob] has disconnected!", view) AndAlso Not hall.Members.MemberExists("bob"), "bob's leaving")
+        PeerPassed(ann)
+        Shut(rooms)
+    End Sub
+
+End Class
+
+''' <summary>The room clients of ChatRoomTests, each run in a copy of its own.</summary>
+Public Class RoomPeers
+
+    Private Shared client As Threading.Thread
+
+    ''' <summary>Starts a room client as the setup window's Join does in mode 2; returns its room dialog.</summary>
+    Private Shared Function StartClient(ByVal nick As String) As frmRoomJoin
+        EnsureStarted()
+        With AppHost._settings
+            .PortNumber = CInt(PeerValues()(0))
+            .NickName = nick
+            .RemoteHostname = "127.0.0.1"
+            .SelectedConnectionMode = 2
+            .RSAKeySize = 1024
+        End With
+        client = StartSta(AddressOf AppHost.StartByMode)
+        Return WaitForForm(Of frmRoomJoin)(Nothing, 60)
     End Function
 
     Private Shared Function Join(ByVal dialog As frmRoomJoin, ByVal password As String, Optional ByVal joins As Boolean = True) As frmGroupChat
         SetText(dialog.GetCmbGroup, "hall")
         SetText(dialog.GetTxtPassword, password)
-        Dim before As frmGroupChat() = OpenForms().OfType(Of frmGroupChat)().ToArray()
-        Calm(dialog.OkButton)
         Click(dialog.OkButton)
         WaitUntil(Function() Not dialog.Visible, "the dialog to close")
         If Not joins Then Return Nothing
-        Dim chat As frmGroupChat = WaitForForm(Of frmGroupChat)(Function(f) Not before.Contains(f))
-        OnUi(chat, Sub() chat.Height = 900)
-        Return chat
+        Return WaitForForm(Of frmGroupChat)()
     End Function
 
-    Private Shared Sub Say(ByVal chat As frmGroupChat, ByVal text As String)
-        SetText(chat.MessageTextBox, text)
-        Click(chat.SendButton)
+    ''' <summary>Leaves the room: the client's thread, and with it the copy, ends.</summary>
+    Private Shared Sub Leave(ByVal chat As frmGroupChat)
+        OnUi(chat, Sub() chat.Close())
+        WaitUntil(Function() Not client.IsAlive, "the room client to end")
     End Sub
 
-    Private Shared Function Shows(ByVal text As String, ByVal ParamArray chats As frmGroupChat()) As Boolean
-        Return chats.All(Function(c) c.ConversationBox.Text.Contains(text))
-    End Function
-
-    <Fact>
-    Public Sub RoomClientsJoinChatWithTheHostAndAreToldWhoLeaves()
-        GroupStore.NewChatRoom("hall", "open", "host", True)
-        GroupStore.NewChatRoom("vault", "v", "host", False)
-
+    <PeerFact>
+    Public Sub Ann()
         Dim dialog As frmRoomJoin = StartClient("ann")
         Assert.True(dialog.GetCmbGroup.Items.Contains("hall") AndAlso Not dialog.GetCmbGroup.Items.Contains("vault"))
         Join(dialog, "wrong", False)
         Dim again As frmRoomJoin = WaitForForm(Of frmRoomJoin)(Function(f) f IsNot dialog)
         WaitUntil(Function() again.tbServerDisplay.Visible AndAlso again.tbServerDisplay.Text = StringLookup.GetString(-930281488), "the refusal")
         Dim ann As frmGroupChat = Join(again, "open")
-        WaitUntil(Function() Shows("ann", ann), "members at ann")
+        WaitUntil(Function() ChatRoomTests.Shows("ann", ann), "members at ann")
+        WaitUntil(Function() ChatRoomTests.Shows("[bob] has connected!", ann), "bob's arrival", 60)
+        WaitUntil(Function() ChatRoomTests.Shows("hi all", ann) AndAlso ChatRoomTests.Shows("welcome", ann), "bob's and the host's messages", 60)
+        WaitUntil(Function() ChatRoomTests.Shows("[bob] has disconnected!", ann), "bob's leaving", 60)
+        Leave(ann)
+    End Sub
 
-        Dim bob As frmGroupChat = Join(StartClient("bob", ann), "open")
-        WaitUntil(Function() Shows("ann", bob) AndAlso Shows("bob", bob) AndAlso Shows("[bob] has connected!", ann), "bob's arrival")
-        Say(bob, "hi all")
-        WaitUntil(Function() Shows("hi all", ann, bob), "bob's message")
-
-        AppHost._settings.NickName = "host"
-        Calm(bob.SendButton)
-        Dim rooms As frmManageChatRooms = OpenRooms()
-        Pick(rooms, "hall", rooms.btnViewChat)
-        Dim view As frmGroupChat = WaitForForm(Of frmGroupChat)(Function(f) f.CurrentGroup IsNot Nothing)
-        OnUi(view, Sub() view.Height = 900)
-        WaitUntil(Function() Shows("bob: hi all", view), "the room's log")
-        Say(view, "welcome")
-        WaitUntil(Function() Shows("welcome", ann, bob) AndAlso Shows("host: welcome", view), "the host's message")
-
-        Shut(rooms) ' while a modal window is open, Mono leaves other windows' Close undone
-        OnUi(bob, Sub() bob.Close())
-        WaitUntil(Function() Shows("[bob] has disconnected!", ann, view), "bob's leaving")
+    <PeerFact>
+    Public Sub Bob()
+        Dim bob As frmGroupChat = Join(StartClient("bob"), "open")
+        WaitUntil(Function() ChatRoomTests.Shows("ann", bob) AndAlso ChatRoomTests.Shows("bob", bob), "the members at bob")
+        ChatRoomTests.Say(bob, "hi all")
+        WaitUntil(Function() ChatRoomTests.Shows("hi all", bob), "bob's message")
+        WaitUntil(Function() ChatRoomTests.Shows("welcome", bob), "the host's message", 60)
+        Leave(bob)
     End Sub
 
 End Class

@@ -46,13 +46,20 @@ Friend Module TestKit
         Return port
     End Function
 
-    ''' <summary>Runs start on a new STA thread, as frmSetup starts the host and the joiners.</summary>
-    Public Sub StartSta(ByVal start As ThreadStart)
-        Dim t As New Thread(start)
+    ''' <summary>
+    ''' Runs start on a new STA thread, as frmSetup starts the host and the joiners (AppHost first
+    ''' installs the thread's synchronization context); returns the thread.
+    ''' </summary>
+    Public Function StartSta(ByVal start As ThreadStart) As Thread
+        Dim t As New Thread(Sub()
+                                ThreadSynchronizationContext.Install()
+                                start()
+                            End Sub)
         t.IsBackground = True
         t.TrySetApartmentState(ApartmentState.STA)
         t.Start()
-    End Sub
+        Return t
+    End Function
 
     ''' <summary>Opens a form on its own STA thread with its own message loop.</summary>
     Public Function OpenForm(Of T As Form)(ByVal create As Func(Of T)) As T
@@ -126,6 +133,73 @@ Friend Module TestKit
         Return text
     End Function
 
+    Private Const PeerVariable As String = "SECUREIPCHAT_PEER"
+    Private ReadOnly peerOutputs As New Dictionary(Of Process, Text.StringBuilder)
+
+    ''' <summary>
+    ''' Starts the other copy of the program, as a second user runs it: a process of its own with its
+    ''' own HOME under this display, running this assembly's peer test name ("Class.Method") through
+    ''' the xunit runner. The values reach it as PeerValues.
+    ''' </summary>
+    Public Function StartPeer(ByVal name As String, ByVal ParamArray values() As Object) As Process
+        Dim info As New ProcessStartInfo("mono", String.Format("""{0}"" ""{1}"" -nologo -noshadow -method SecureIPChat.Tests.{2}",
+                                                               Environment.GetCommandLineArgs()(0), GetType(TestKit).Assembly.Location, name))
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        info.EnvironmentVariables("HOME") = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
+        info.EnvironmentVariables(PeerVariable) = String.Join(vbTab, values)
+        Dim peer As Process = Process.Start(info)
+        Dim output As New Text.StringBuilder()
+        Dim keep As DataReceivedEventHandler = Sub(sender, e)
+                                                   SyncLock output
+                                                       output.AppendLine(e.Data)
+                                                   End SyncLock
+                                               End Sub
+        AddHandler peer.OutputDataReceived, keep
+        AddHandler peer.ErrorDataReceived, keep
+        peer.BeginOutputReadLine()
+        peer.BeginErrorReadLine()
+        peerOutputs(peer) = output
+        Return peer
+    End Function
+
+    ''' <summary>The values StartPeer gave this copy; Nothing in a copy that no test started.</summary>
+    Public Function PeerValues() As String()
+        Dim values As String = Environment.GetEnvironmentVariable(PeerVariable)
+        Return If(values Is Nothing, Nothing, values.Split(CChar(vbTab)))
+    End Function
+
+    ''' <summary>Waits for the other copy's test to end; fails with what it printed unless it passed.</summary>
+    Public Sub PeerPassed(ByVal peer As Process, Optional ByVal seconds As Integer = 60)
+        If Not peer.WaitForExit(seconds * 1000) Then peer.Kill()
+        peer.WaitForExit()
+        Assert.True(peer.ExitCode = 0, "the other copy: " & peerOutputs(peer).ToString())
+    End Sub
+
+    ''' <summary>Joins the copy whose port is the first peer value, as the setup window's Join does in mode 0.</summary>
+    Public Function JoinChat(ByVal nick As String) As frmChat
+        EnsureStarted()
+        With AppHost._settings
+            .PortNumber = CInt(PeerValues()(0))
+            .NickName = nick
+            .RemoteHostname = "127.0.0.1"
+            .SelectedConnectionMode = 0
+            .RSAKeySize = 1024
+            .MyStatus = String.Empty
+        End With
+        StartSta(AddressOf AppHost.StartByMode)
+        Dim chat As frmChat = WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: host", 60)
+        Thread.Sleep(2000) ' the host sends its cipher settings twice after the hand-over
+        Return chat
+    End Function
+
+    ''' <summary>Closes the chat window and waits until it has gone: the other side is told.</summary>
+    Public Sub Leave(ByVal chat As frmChat)
+        OnUi(chat, Sub() chat.Close())
+        WaitUntil(Function() chat.IsDisposed, "the chat to close")
+    End Sub
+
     ''' <summary>Closes every window the program left open and ends the host.</summary>
     Public Sub CloseAll()
         If AppHost._mainContext IsNot Nothing Then
@@ -139,9 +213,22 @@ Friend Module TestKit
                                                      End Sub)
         End If
         For Each f As Form In OpenForms().Where(Function(w) w.Visible AndAlso w.IsHandleCreated)
-            OnUi(f, Sub() f.Close())
+            Try
+                OnUi(f, Sub() f.Close())
+            Catch ex As InvalidOperationException ' it closed meanwhile
+            End Try
         Next
         WaitUntil(Function() Not OpenForms().Any(Function(w) w.Visible), "all windows to close")
     End Sub
 
 End Module
+
+''' <summary>One side of a two-copy test: it runs only in the copy that TestKit.StartPeer starts.</summary>
+Public NotInheritable Class PeerFactAttribute
+    Inherits FactAttribute
+
+    Public Sub New()
+        If PeerValues() Is Nothing Then Skip = "the other copy of a two-copy test"
+    End Sub
+
+End Class
