@@ -113,18 +113,10 @@ Public Class HostAuthTests
         EndHostThenCloseAll()
     End Sub
 
-    Private Shared Function AuthLog() As String
-        Dim path As String = ChatUtilities.GetExecutablePath() & "Error Logs\AuthenticationLog-" & Now.Day & "-" & Now.Month & "-" & Now.Year & StringLookup.GetString(-930270837)
-        If Not IO.File.Exists(path) Then Return String.Empty
-        Using reader As New IO.StreamReader(New IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
-            Return reader.ReadToEnd() ' shared, so the host can go on writing
-        End Using
-    End Function
-
     ' A guest joins as nick with password (and key file) in a copy of its own: True when the host's
     ' chat window knows it, False when the host refused and logged why. The guest checks its side.
     Private Shared Function Join(ByVal nick As String, ByVal password As String, ByVal refusal As String, Optional ByVal keyFile As String = "") As Boolean
-        Dim before As Integer = AuthLog().Length
+        Dim before As Integer = LogText("AuthenticationLog").Length
         Dim guest As Process = StartPeer("AccessPeers.Join", AppHost._settings.PortNumber, nick, password, keyFile, refusal Is Nothing)
         If refusal Is Nothing Then
             Dim host As frmChat = WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: " & nick, 60)
@@ -134,7 +126,7 @@ Public Class HostAuthTests
             WaitUntil(Function() host.IsDisposed, "the host's chat window to close")
             Return True
         End If
-        WaitUntil(Function() AuthLog().Substring(before).Contains(refusal), "the refusal in the log", 60)
+        WaitUntil(Function() LogText("AuthenticationLog").Substring(before).Contains(refusal), "the refusal in the log", 60)
         PeerPassed(guest)
         Assert.Empty(OpenForms().OfType(Of frmChat)())
         Return False

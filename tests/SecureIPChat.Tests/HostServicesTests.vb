@@ -306,8 +306,14 @@ Public Class HostToolsTests
         port = AppHost._settings.PortNumber
         WaitUntil(Function() Mapped(port), "the mapping at start")
         Assert.DoesNotContain(OpenForms(), Function(f) f.GetType().Name = "MessageBoxForm")
-        HostServicesKit.EndHost()
-        WaitUntil(Function() Not Mapped(port), "the mapping to go")
+
+        ' "End Server" and "Yes", as a user ends the host: the mapping is removed, once.
+        Dim logged As Integer = LogText(UPnP_Definitions.Logging).Length
+        Click(WaitForForm(Of frmServerOptions)().EndButton)
+        HostServicesKit.Answer("Yes")
+        WaitUntil(Function() Not Mapped(port) AndAlso Not OpenForms().Any(Function(f) f.Visible), "the host to end")
+        Threading.Thread.Sleep(500)
+        Assert.DoesNotContain("Failure", LogText(UPnP_Definitions.Logging).Substring(logged))
     End Sub
 
     <Fact>
