@@ -1,11 +1,36 @@
 Public Class frmTransmittedData
 
+    ' What DisplayMessage is given, from any thread, waits here for ShowTimer to show it on this
+    ' window's thread (the chat window's). Under Mono the box takes about a tenth of a second to lay out
+    ' a line of raw voice data, and a call brings ten a second each way: each tick shows what it can in
+    ' a tenth of a second, so that the chat window stays usable while this one catches up.
+    Private ReadOnly waiting As New Queue(Of String)
+    Private WithEvents ShowTimer As New Timer With {.Interval = 50}
+
     Private Sub frmRemoteConnection_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         CheckForIllegalCrossThreadCalls = False
+        ShowTimer.Start()
     End Sub
 
     Public Sub DisplayMessage(msg As String)
-        If InvokeRequired Then ChatUtilities.RunOnOwnThread(Me, Sub() DisplayMessage(msg)) : Exit Sub
+        SyncLock waiting
+            waiting.Enqueue(msg)
+        End SyncLock
+    End Sub
+
+    Private Sub ShowTimer_Tick(sender As Object, e As EventArgs) Handles ShowTimer.Tick
+        Dim tickEnd As Date = Date.Now.AddMilliseconds(100)
+        Do While Date.Now < tickEnd
+            Dim msg As String
+            SyncLock waiting
+                If waiting.Count = 0 Then Exit Sub
+                msg = waiting.Dequeue()
+            End SyncLock
+            ShowMessage(msg)
+        Loop
+    End Sub
+
+    Private Sub ShowMessage(msg As String)
 
         Dim colour As Color
 
