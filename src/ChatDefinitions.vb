@@ -48,14 +48,27 @@ Partial Friend Module ChatUtilities
     Private ReadOnly OwnScrollLock As New Object
 
     ''' <summary>
-    ''' What a text box holds while the program scrolls it: under Mono, the X lock of the X11 driver.
-    ''' The driver waits for a scroll to be drawn without that lock, so a second window thread that
-    ''' reads X events meanwhile can take the event, and the scrolling window waits for ever.
+    ''' What a text box holds while the program scrolls it or moves its focus: under Mono, the X lock of
+    ''' the X11 driver. The driver waits for a scroll to be drawn without that lock, so a second window
+    ''' thread that reads X events meanwhile can take the event, and the scrolling window waits for ever;
+    ''' and a focus move frees and remakes the driver's one text caret, which the windows of every thread
+    ''' draw while they paint, so another thread's paint would draw with the freed caret.
     ''' </summary>
     Public Function ScrollLock() As Object
         Dim driver As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUIX11")
         If driver Is Nothing Then Return OwnScrollLock
         Return If(driver.GetField("XlibLock", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), OwnScrollLock)
     End Function
+
+    ''' <summary>
+    ''' Hides the text caret of a closing window's focused box. Under Mono the X11 driver keeps one caret
+    ''' for all window threads, which every window draws while it paints, and a closed window leaves it
+    ''' behind: hidden, no window draws it while the next box to take the caret frees it.
+    ''' </summary>
+    Public Sub ReleaseCaret(ByVal window As Form)
+        Dim driver As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUI")
+        If driver Is Nothing OrElse window.ActiveControl Is Nothing Then Exit Sub
+        driver.GetMethod("CaretVisible", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, New Object() {window.ActiveControl.Handle, False})
+    End Sub
 
 End Module

@@ -1125,16 +1125,14 @@ ConfigWebcam:
             ' Add the received text
             SyncLock ChatUtilities.ScrollLock()
                 ConversationBox.SelectedText = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
-            End SyncLock
 
-            ' Move the caret down one line
-            ConversationBox.Focus()
-            SyncLock ChatUtilities.ScrollLock()
+                ' Move the caret down one line
+                ConversationBox.Focus()
                 ConversationBox.ScrollToCaret()
-            End SyncLock
 
-            'Re-define the Original Selection Start, and the Length. Since we are changing the Focus.
-            MessageToSendBox.Focus()
+                'Re-define the Original Selection Start, and the Length. Since we are changing the Focus.
+                MessageToSendBox.Focus()
+            End SyncLock
             MessageToSendBox.SelectionStart = iOrigSelectionStart
             MessageToSendBox.SelectionLength = iOrigSelectionLength
         Catch ex As Exception
@@ -1164,6 +1162,7 @@ ConfigWebcam:
     End Sub
 
     Private Sub frmConversation_StatusDisconnected(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        ChatUtilities.ReleaseCaret(Me)
         If blnChatClientConnectionStarted Then
             Call SendToClient(MessageCodes.DISCONNECTED, "Peer has Disconnected...")
         End If
