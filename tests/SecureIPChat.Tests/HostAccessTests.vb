@@ -336,16 +336,9 @@ Public Class AccessPeers
     <PeerFact>
     Public Sub Join()
         Dim values As String() = PeerValues()
-        EnsureStarted()
-        With AppHost._settings
-            .PortNumber = CInt(values(0))
-            .NickName = values(1)
-            .UserPassword = values(2)
-            .PrivateKeyFilePath = values(3)
-            .RemoteHostname = "127.0.0.1"
-            .RSAKeySize = 1024
-        End With
-        StartSta(AddressOf AppHost.StartByMode)
+        AppHost._settings.UserPassword = values(2)
+        AppHost._settings.PrivateKeyFilePath = values(3)
+        StartJoiner(values(1), 0)
         Dim chat As frmChat = WaitForForm(Of frmChat)()
         WaitUntil(Function() chat.Text = "Chat with: host" OrElse chat.Text.EndsWith("(Disconnected)"), "the host to answer", 60)
         Assert.Equal(CBool(values(4)), chat.Text = "Chat with: host")

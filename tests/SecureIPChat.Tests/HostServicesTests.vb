@@ -213,15 +213,7 @@ Public Class RoomPeers
 
     ''' <summary>Starts a room client as the setup window's Join does in mode 2; returns its room dialog.</summary>
     Private Shared Function StartClient(ByVal nick As String) As frmRoomJoin
-        EnsureStarted()
-        With AppHost._settings
-            .PortNumber = CInt(PeerValues()(0))
-            .NickName = nick
-            .RemoteHostname = "127.0.0.1"
-            .SelectedConnectionMode = 2
-            .RSAKeySize = 1024
-        End With
-        client = StartSta(AddressOf AppHost.StartByMode)
+        client = StartJoiner(nick, 2)
         Return WaitForForm(Of frmRoomJoin)(Nothing, 60)
     End Function
 

@@ -177,18 +177,25 @@ Friend Module TestKit
         Assert.True(peer.ExitCode = 0, "the other copy: " & peerOutputs(peer).ToString())
     End Sub
 
-    ''' <summary>Joins the copy whose port is the first peer value, as the setup window's Join does in mode 0.</summary>
-    Public Function JoinChat(ByVal nick As String) As frmChat
+    ''' <summary>
+    ''' Joins the copy whose port is the first peer value as nick in the connection mode, as the setup
+    ''' window's Join does; returns the thread it starts.
+    ''' </summary>
+    Public Function StartJoiner(ByVal nick As String, ByVal mode As Integer) As Thread
         EnsureStarted()
         With AppHost._settings
             .PortNumber = CInt(PeerValues()(0))
             .NickName = nick
             .RemoteHostname = "127.0.0.1"
-            .SelectedConnectionMode = 0
+            .SelectedConnectionMode = mode
             .RSAKeySize = 1024
-            .MyStatus = String.Empty
         End With
-        StartSta(AddressOf AppHost.StartByMode)
+        Return StartSta(AddressOf AppHost.StartByMode)
+    End Function
+
+    ''' <summary>Joins as nick in mode 0 (StartJoiner); returns the chat window once it knows the host.</summary>
+    Public Function JoinChat(ByVal nick As String) As frmChat
+        StartJoiner(nick, 0)
         Dim chat As frmChat = WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: host", 60)
         Thread.Sleep(2000) ' the host sends its cipher settings twice after the hand-over
         Return chat
