@@ -48,8 +48,8 @@ Partial Friend Module ChatUtilities
     Private ReadOnly OwnScrollLock As New Object
 
     ''' <summary>
-    ''' What a text box holds while the program scrolls it or moves its focus: under Mono, the X lock of
-    ''' the X11 driver. The driver waits for a scroll to be drawn without that lock, so a second window
+    ''' What a text box holds while it scrolls (LockScrolling) or the program moves its focus: under
+    ''' Mono, the X lock of the X11 driver. The driver waits for a scroll to be drawn without that lock, so a second window
     ''' thread that reads X events meanwhile can take the event, and the scrolling window waits for ever;
     ''' and a focus move frees and remakes the driver's one text caret, which the windows of every thread
     ''' draw while they paint, so another thread's paint would draw with the freed caret.
@@ -59,6 +59,26 @@ Partial Friend Module ChatUtilities
         If driver Is Nothing Then Return OwnScrollLock
         Return If(driver.GetField("XlibLock", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), OwnScrollLock)
     End Function
+
+    ''' <summary>
+    ''' Makes every scroll of a text box hold ScrollLock, the user's too (wheel, scroll bar, keys). Under
+    ''' Mono a box scrolls in the handlers that it gives its scroll bars' ValueChanged: each is put back
+    ''' inside the lock.
+    ''' </summary>
+    Public Sub LockScrolling(ByVal box As TextBoxBase)
+        For Each name As String In {"hscroll", "vscroll"}
+            Dim bar As Reflection.FieldInfo = GetType(TextBoxBase).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            If bar Is Nothing Then Exit Sub
+            Dim scrollBar As ScrollBar = CType(bar.GetValue(box), ScrollBar)
+            Dim scroll As EventHandler = CType([Delegate].CreateDelegate(GetType(EventHandler), box, GetType(TextBoxBase).GetMethod(name & "_ValueChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)), EventHandler)
+            RemoveHandler scrollBar.ValueChanged, scroll
+            AddHandler scrollBar.ValueChanged, Sub(sender, e)
+                                                   SyncLock ScrollLock()
+                                                       scroll(sender, e)
+                                                   End SyncLock
+                                               End Sub
+        Next
+    End Sub
 
     ''' <summary>
     ''' Hides the text caret of a closing window's focused box. Under Mono the X11 driver keeps one caret

@@ -310,7 +310,9 @@ CryptStart:
         End Select
     End Sub
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
-        Application.ExitThread()
+        ' Closed as a user closes it: its FormClosing ends the call and this thread (under Mono ExitThread
+        ' alone would dispose it unclosed, and a start that had taken it as its main form would run on).
+        frmCall.Close()
     End Sub
 
     Private Function SendMessage(ByVal command As MessageCodes, ByVal message As String) As Boolean

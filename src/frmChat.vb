@@ -1185,6 +1185,8 @@ ConfigWebcam:
     Private Sub SetCheckBoxes(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Control.CheckForIllegalCrossThreadCalls = False 'This code is done on thread but still isn't thread safe.
+        ChatUtilities.LockScrolling(ConversationBox)
+        ChatUtilities.LockScrolling(MessageToSendBox)
 
         'Syncing Check Boxes.
         cbFlash.Checked = AppHost._settings.DoFlash

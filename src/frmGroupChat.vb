@@ -16,6 +16,8 @@ Public Class frmGroupChat
         ' thread before the window is first shown can be marshalled to it (InvokeRequired is only
         ' reliable once a handle exists).
         Me.CreateHandle()
+        ChatUtilities.LockScrolling(ConversationBox)
+        ChatUtilities.LockScrolling(MessageTextBox)
     End Sub
 
     ''' <summary>

@@ -9,7 +9,16 @@ Public Class frmTransmittedData
 
     Private Sub frmRemoteConnection_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         CheckForIllegalCrossThreadCalls = False
+        ChatUtilities.LockScrolling(RtbConversation)
         ShowTimer.Start()
+    End Sub
+
+    ' ShowTimer is not one of the window's components: closing the window ends it and drops what waits.
+    Private Sub frmTransmittedData_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+        ShowTimer.Dispose()
+        SyncLock waiting
+            waiting.Clear()
+        End SyncLock
     End Sub
 
     Public Sub DisplayMessage(msg As String)
