@@ -61,24 +61,57 @@ Partial Friend Module ChatUtilities
     End Function
 
     ''' <summary>
-    ''' Makes every scroll of a text box hold ScrollLock, the user's too (wheel, scroll bar, keys). Under
-    ''' Mono a box scrolls in the handlers that it gives its scroll bars' ValueChanged: each is put back
-    ''' inside the lock.
+    ''' Makes a text box hold ScrollLock while it scrolls as the user asks (wheel, scroll bars, keys,
+    ''' selecting past its edge). Under Mono those scrolls run in the messages of the box and of its
+    ''' scroll bars, and in their repeat timers: each of them runs inside the lock.
     ''' </summary>
     Public Sub LockScrolling(ByVal box As TextBoxBase)
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim selectTimer As Reflection.FieldInfo = GetType(TextBoxBase).GetField("scroll_timer", flags)
+        If selectTimer Is Nothing Then Exit Sub
+        box.WindowTarget = New LockedTarget(box.WindowTarget)
         For Each name As String In {"hscroll", "vscroll"}
-            Dim bar As Reflection.FieldInfo = GetType(TextBoxBase).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            If bar Is Nothing Then Exit Sub
-            Dim scrollBar As ScrollBar = CType(bar.GetValue(box), ScrollBar)
-            Dim scroll As EventHandler = CType([Delegate].CreateDelegate(GetType(EventHandler), box, GetType(TextBoxBase).GetMethod(name & "_ValueChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)), EventHandler)
-            RemoveHandler scrollBar.ValueChanged, scroll
-            AddHandler scrollBar.ValueChanged, Sub(sender, e)
-                                                   SyncLock ScrollLock()
-                                                       scroll(sender, e)
-                                                   End SyncLock
-                                               End Sub
+            Dim bar As ScrollBar = CType(GetType(TextBoxBase).GetField(name, flags).GetValue(box), ScrollBar)
+            bar.WindowTarget = New LockedTarget(bar.WindowTarget)
+            LockTicks(CType(GetType(ScrollBar).GetField("timer", flags).GetValue(bar), Timer), bar, GetType(ScrollBar).GetMethod("OnTimer", flags))
         Next
+        ' The box makes this timer when a selection first goes past its edge, unless it is there.
+        selectTimer.SetValue(box, New Timer With {.Interval = 100})
+        LockTicks(CType(selectTimer.GetValue(box), Timer), box, GetType(TextBoxBase).GetMethod("ScrollTimerTickHandler", flags))
     End Sub
+
+    ' Puts a timer's handler (a method of owner) inside ScrollLock.
+    Private Sub LockTicks(ByVal tmr As Timer, ByVal owner As Object, ByVal handler As Reflection.MethodInfo)
+        Dim tick As EventHandler = CType([Delegate].CreateDelegate(GetType(EventHandler), owner, handler), EventHandler)
+        RemoveHandler tmr.Tick, tick
+        AddHandler tmr.Tick, Sub(sender, e)
+                                 SyncLock ScrollLock()
+                                     tick(sender, e)
+                                 End SyncLock
+                             End Sub
+    End Sub
+
+    ' Handles a control's messages inside ScrollLock.
+    Private NotInheritable Class LockedTarget
+        Implements IWindowTarget
+
+        Private ReadOnly target As IWindowTarget
+
+        Public Sub New(ByVal target As IWindowTarget)
+            Me.target = target
+        End Sub
+
+        Public Sub OnHandleChange(ByVal newHandle As IntPtr) Implements IWindowTarget.OnHandleChange
+            target.OnHandleChange(newHandle)
+        End Sub
+
+        Public Sub OnMessage(ByRef m As Message) Implements IWindowTarget.OnMessage
+            SyncLock ScrollLock()
+                target.OnMessage(m)
+            End SyncLock
+        End Sub
+
+    End Class
 
     ''' <summary>
     ''' Hides the text caret of a closing window's focused box. Under Mono the X11 driver keeps one caret

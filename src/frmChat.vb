@@ -1116,14 +1116,14 @@ ConfigWebcam:
             Dim iOrigSelectionStart As Integer = MessageToSendBox.SelectionStart
             Dim iOrigSelectionLength As Integer = MessageToSendBox.SelectionLength
 
-            ' If it's a new line...
-            ConversationBox.SelectionStart = ConversationBox.TextLength
+            SyncLock ChatUtilities.ScrollLock() ' moving the selection to the end scrolls there too
+                ' If it's a new line...
+                ConversationBox.SelectionStart = ConversationBox.TextLength
 
-            ' Set the line color
-            ConversationBox.SelectionColor = clr
+                ' Set the line color
+                ConversationBox.SelectionColor = clr
 
-            ' Add the received text
-            SyncLock ChatUtilities.ScrollLock()
+                ' Add the received text
                 ConversationBox.SelectedText = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
 
                 ' Move the caret down one line
@@ -1186,7 +1186,6 @@ ConfigWebcam:
 
         Control.CheckForIllegalCrossThreadCalls = False 'This code is done on thread but still isn't thread safe.
         ChatUtilities.LockScrolling(ConversationBox)
-        ChatUtilities.LockScrolling(MessageToSendBox)
 
         'Syncing Check Boxes.
         cbFlash.Checked = AppHost._settings.DoFlash

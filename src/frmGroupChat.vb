@@ -17,7 +17,6 @@ Public Class frmGroupChat
         ' reliable once a handle exists).
         Me.CreateHandle()
         ChatUtilities.LockScrolling(ConversationBox)
-        ChatUtilities.LockScrolling(MessageTextBox)
     End Sub
 
     ''' <summary>

@@ -50,11 +50,11 @@ Public Class frmTransmittedData
             colour = Color.Green
         End If
 
-        ' Put the caret at the end so the colour and text apply only to the new entry.
-        RtbConversation.SelectionStart = RtbConversation.TextLength
-        RtbConversation.SelectionColor = colour
+        SyncLock ChatUtilities.ScrollLock() ' moving the caret to the end scrolls there too
+            ' Put the caret at the end so the colour and text apply only to the new entry.
+            RtbConversation.SelectionStart = RtbConversation.TextLength
+            RtbConversation.SelectionColor = colour
 
-        SyncLock ChatUtilities.ScrollLock()
             RtbConversation.SelectedText = vbNewLine & "[" & DateTime.Now.ToShortTimeString & "]: " & msg & vbNewLine
 
             RtbConversation.ScrollToCaret()
