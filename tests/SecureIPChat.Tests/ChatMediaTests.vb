@@ -155,11 +155,20 @@ Public Class ChatRawDataTests
         Shows(host, "plain words")
         Send(host, "more plain words")
 
-        ' Voice while both sides show their raw data.
+        ' Voice while both sides show their raw data, scrolled back by the host's user, who closes it during the call.
         Click(Ringing(False).AcceptCallButton)
         WaitUntil(Function() raw.RtbConversation.Text.Contains("RECEIVED:AUDIOTRANSFER: ") AndAlso raw.RtbConversation.Text.Contains("SENDING:AUDIOTRANSFER: "), "voice in the raw data")
+        Wheel(raw.RtbConversation, 4, 20)
+        OnUi(host, Sub() host.ViewTransmittedDataItem.PerformClick())
+        WaitUntil(Function() Not raw.Visible, "the raw data window to close")
         Shows(host, "Audio Transfer was stopped by: guest.")
         Assert.DoesNotContain("plain words", raw.RtbConversation.Text)
+
+        ' A line given to it as it closed is laid out no more.
+        Dim shown As Integer = raw.RtbConversation.TextLength
+        raw.DisplayMessage("RECEIVED:AUDIOTRANSFER: late")
+        Threading.Thread.Sleep(500)
+        Assert.Equal(shown, raw.RtbConversation.TextLength)
     End Sub
 
 End Class

@@ -64,9 +64,10 @@ Public Class ChatTests
     <Fact>
     Public Sub ChatBothWaysWithTypingPokeStatusAndDisconnect()
         Connect("Chat")
-        ' Enough lines both ways for both conversation boxes to scroll.
+        ' Enough lines both ways for both conversation boxes to scroll, while the host's user scrolls back.
         For i As Integer = 1 To 10
             Shows(host, "hello host " & i & ".")
+            Wheel(host.ConversationBox, 4 + i Mod 2, 6)
             Send(host, "hello guest " & i & ".")
         Next
         WaitUntil(Function() host.StatusLabel.Text.StartsWith("Typing: "), "typing notice")

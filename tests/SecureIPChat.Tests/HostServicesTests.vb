@@ -87,8 +87,10 @@ Public Class VoiceCallTests
         Click(ring.AcceptCallButton)
         Dim host As frmDirectVoiceCall = WaitForForm(Of frmDirectVoiceCall)(Function(f) f IsNot caller)
         WaitUntil(Function() caller.CallTimeLabel.Text <> "00:00", "the caller's call time")
+        Dim closed As Boolean = False ' as a window is closed, so that a start that took it as main form ends too
+        AddHandler caller.FormClosed, Sub() closed = True
         Click(host.EndCallButton)
-        WaitUntil(Function() Not host.Visible AndAlso Not caller.Visible AndAlso Not callerThread.IsAlive, "the caller to end")
+        WaitUntil(Function() closed AndAlso Not host.Visible AndAlso Not caller.Visible AndAlso Not callerThread.IsAlive, "the caller to close and end")
     End Sub
 
     <Fact>
@@ -195,6 +197,10 @@ Public Class ChatRoomTests
         Pick(rooms, "hall", rooms.btnViewChat)
         Dim view As frmGroupChat = WaitForForm(Of frmGroupChat)(Function(f) f.CurrentGroup IsNot Nothing)
         WaitUntil(Function() Shows("bob: hi all", view), "the room's log")
+        For i As Integer = 1 To 25 ' enough for the view to scroll, while the host's user scrolls back
+            Say(view, "note " & i)
+            Wheel(view.ConversationBox, 4, 3)
+        Next
         Say(view, "welcome")
         WaitUntil(Function() Shows("host: welcome", view), "the host's message")
 

@@ -118,6 +118,15 @@ Friend Module TestKit
         WaitUntil(Function() control.Text = text, "text to be set")
     End Sub
 
+    ''' <summary>
+    ''' Clicks into a box and turns the mouse wheel as its user does, up (X button 4) or down (5): real
+    ''' X events (xdotool) to the box's window, raised first.
+    ''' </summary>
+    Public Sub Wheel(ByVal box As Control, ByVal button As Integer, ByVal steps As Integer)
+        Dim centre As Point = box.PointToScreen(New Point(box.Width \ 2, box.Height \ 2))
+        Process.Start("xdotool", String.Format("windowraise {0} mousemove {1} {2} click 1 click --repeat {3} --delay 40 {4}", box.FindForm().Handle, centre.X, centre.Y, steps, button)).WaitForExit()
+    End Sub
+
     ''' <summary>Answers the open message box (Mono shows it as a form) with the named button; returns its text.</summary>
     Public Function AnswerMessageBox(ByVal buttonText As String) As String
         Dim box As Form = Nothing
