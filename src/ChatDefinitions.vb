@@ -49,10 +49,11 @@ Partial Friend Module ChatUtilities
 
     ''' <summary>
     ''' What a text box holds while it scrolls (LockScrolling) or the program moves its focus: under
-    ''' Mono, the X lock of the X11 driver. The driver waits for a scroll to be drawn without that lock, so a second window
-    ''' thread that reads X events meanwhile can take the event, and the scrolling window waits for ever;
-    ''' and a focus move frees and remakes the driver's one text caret, which the windows of every thread
-    ''' draw while they paint, so another thread's paint would draw with the freed caret.
+    ''' Mono, the X lock of the X11 driver. The driver waits for a scroll to be drawn without that lock,
+    ''' so a second window thread that reads X events meanwhile can take the event, and the scrolling
+    ''' window waits for ever; and a focus move frees and remakes the driver's one text caret, which the
+    ''' windows of every thread draw while they paint, so another thread's paint would draw with the
+    ''' freed caret.
     ''' </summary>
     Public Function ScrollLock() As Object
         Dim driver As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.XplatUIX11")
