@@ -77,8 +77,9 @@ Partial Friend Module ChatUtilities
             LockTicks(CType(GetType(ScrollBar).GetField("timer", flags).GetValue(bar), Timer), bar, GetType(ScrollBar).GetMethod("OnTimer", flags))
         Next
         ' The box makes this timer when a selection first goes past its edge, unless it is there.
-        selectTimer.SetValue(box, New Timer With {.Interval = 100})
-        LockTicks(CType(selectTimer.GetValue(box), Timer), box, GetType(TextBoxBase).GetMethod("ScrollTimerTickHandler", flags))
+        Dim selecting As New Timer With {.Interval = 100}
+        selectTimer.SetValue(box, selecting)
+        LockTicks(selecting, box, GetType(TextBoxBase).GetMethod("ScrollTimerTickHandler", flags))
     End Sub
 
     ' Puts a timer's handler (a method of owner) inside ScrollLock.
