@@ -42,9 +42,8 @@ Public NotInheritable Class ChatConnectionContext
         _client = client
         BackgroundWorker1.RunWorkerAsync()
         frmCall = New SecureIPChat.frmDirectVoiceCall()
-        ' Under Mono ExitThread ends this thread's Application.Run only when called on this thread with
-        ' a MainForm made on this thread: this hidden form's handle is made here, and CloseContext runs
-        ' through it.
+        ' EndConnection runs from any thread: this hidden form's handle is made here, on the thread of the
+        ' host's windows, and CloseContext runs there through it.
         _threadForm = New Form()
         Dim handle As IntPtr = _threadForm.Handle
     End Sub
@@ -302,7 +301,7 @@ Public NotInheritable Class ChatConnectionContext
 
     ''' <summary>
     ''' Ends the connection once, from any thread: stops the microphone, leaves the room, closes the
-    ''' socket and ends this context on its own thread.
+    ''' socket and closes the call window on the thread of the host's windows.
     ''' </summary>
     Private Sub EndConnection()
         SyncLock _writeLock
@@ -317,7 +316,6 @@ Public NotInheritable Class ChatConnectionContext
 
     Private Sub CloseContext()
         frmCall.Close()
-        MainForm = _threadForm
-        ExitThread()
+        _threadForm.Dispose()
     End Sub
 End Class

@@ -35,6 +35,8 @@ Partial Friend Module ChatUtilities
                 End If
                 My.Computer.FileSystem.WriteAllText(LogFileName, Body, True)
             End SyncLock
+        Catch ex As Threading.ThreadAbortException
+            ' Mono aborts a copy's background threads as it ends: the write was cut off, not refused.
         Catch ex As Exception
             MsgBox("Error writing to log: " & Body, MsgBoxStyle.Critical)
         End Try

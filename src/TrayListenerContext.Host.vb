@@ -6,8 +6,10 @@ Partial Public NotInheritable Class TrayListenerContext
 
     Private _mappedPort As Integer = 0
     Private _serverWindow As frmServerOptions
+    Private _windowThread As SynchronizationContext
 
     Private Sub InitializeTrayContext()
+        _windowThread = SynchronizationContext.Current
         _serverWindow = New frmServerOptions()
         _serverWindow.Show()
 
@@ -27,17 +29,14 @@ Partial Public NotInheritable Class TrayListenerContext
     End Sub
 
     ''' <summary>
-    ''' Each client gets its own STA thread with its own message loop; the synchronization context is
-    ''' installed before ChatConnectionContext starts its BackgroundWorker, which captures it.
+    ''' Each client is handled on the thread of the host's windows, where ChatConnectionContext's
+    ''' BackgroundWorker reports and its windows are made: under Mono a copy's windows are safe only on
+    ''' one thread (the X11 driver's one text caret is freed and drawn by every window thread).
     ''' </summary>
     Private Sub ListenForClients()
         Try
             Do
-                Dim client As TcpClient = tcpListener.AcceptTcpClient()
-                Dim connectionThread As New Thread(AddressOf RunConnection)
-                connectionThread.SetApartmentState(ApartmentState.STA)
-                connectionThread.IsBackground = True
-                connectionThread.Start(client)
+                _windowThread.Post(AddressOf RunConnection, tcpListener.AcceptTcpClient())
             Loop
         Catch ex As Exception
             'tcpListener.Stop() ends AcceptTcpClient.
@@ -45,8 +44,7 @@ Partial Public NotInheritable Class TrayListenerContext
     End Sub
 
     Private Sub RunConnection(ByVal client As Object)
-        ThreadSynchronizationContext.Install()
-        Application.Run(New ChatConnectionContext(CType(client, TcpClient)))
+        Dim connection As New ChatConnectionContext(CType(client, TcpClient))
     End Sub
 
     Public Sub ForwardPortsViaUPnP(ByVal showResult As Boolean)
@@ -71,6 +69,10 @@ Partial Public NotInheritable Class TrayListenerContext
     Protected Overrides Sub ExitThreadCore()
         tcpListener.Stop()
         Tray.Visible = False
+        ' Each connection ends as its own close ends it: Application.Exit closes windows without FormClosed.
+        For Each window As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If window IsNot _serverWindow AndAlso window.Visible Then ChatUtilities.RunOnOwnThread(window, AddressOf window.Close)
+        Next
         ' This runs twice when the host ends (End Server calls ExitThread, then Application.Exit).
         If _mappedPort <> 0 AndAlso AppHost._dataCache.DeletePortMapping(_mappedPort, "TCP") Then _mappedPort = 0
         ' Mono ends this thread's Application.Run only through a MainForm made on this thread.

@@ -1143,16 +1143,19 @@ ConfigWebcam:
 
     Private Sub WebLinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkClickedEventArgs) Handles ConversationBox.LinkClicked
         ' Open the link in the default web browser
+        ' This runs inside the box's message, which holds ScrollLock (LockScrolling): a message box is shown
+        ' after it, so that no lock is held while it runs.
+        Dim unableToOpen As New MethodInvoker(Sub() MessageBox.Show("Unable to Open: " & e.LinkText, "Navigational Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation))
         Try
             Dim linkUri As Uri = Nothing
             If Not Uri.TryCreate(e.LinkText, UriKind.Absolute, linkUri) Then Uri.TryCreate("http://" & e.LinkText, UriKind.Absolute, linkUri)
             If linkUri IsNot Nothing AndAlso (linkUri.Scheme = Uri.UriSchemeHttp OrElse linkUri.Scheme = Uri.UriSchemeHttps OrElse linkUri.Scheme = Uri.UriSchemeMailto) Then
                 Process.Start(linkUri.AbsoluteUri)
             Else
-                MessageBox.Show("Unable to Open: " & e.LinkText, "Navigational Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                BeginInvoke(unableToOpen)
             End If
         Catch ex As Exception
-            MessageBox.Show("Unable to Open: " & e.LinkText, "Navigational Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            BeginInvoke(unableToOpen)
         End Try
     End Sub
 

@@ -81,6 +81,73 @@ Public Class ChatTests
 
 End Class
 
+''' <summary>
+''' A host with two chats at once (ann and bob, each in a copy of their own), used as its user uses it:
+''' clicking and typing in turn in each chat while lines arrive, a message box from a chat, End Server.
+''' </summary>
+Public Class HostTwoChatsTests
+    Inherits ChatPair
+
+    <Fact>
+    Public Sub TwoChatsBesideTheServerWindowUntilEndServer()
+        Dim server As frmServerOptions = WaitForForm(Of frmServerOptions)()
+        guest = StartPeer("ChatPeers.Pal", AppHost._settings.PortNumber, "ann")
+        Dim bobsCopy As Process = StartPeer("ChatPeers.Pal", AppHost._settings.PortNumber, "bob")
+        Dim chats As frmChat() = {WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: ann", 60), WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: bob", 60)}
+        Dim names As String() = {"ann", "bob"}
+        Dim closed As Integer = 0
+        For Each chat As frmChat In chats
+            AddHandler chat.FormClosed, Sub() Threading.Interlocked.Increment(closed)
+        Next
+        ' Mono's X11 driver keeps one text caret for a copy, which a focus move frees and every window
+        ' thread draws: a host's windows live on one thread.
+        Dim oneThread As Boolean? = Nothing
+        OnUi(server, Sub() oneThread = Not chats(0).InvokeRequired AndAlso Not chats(1).InvokeRequired)
+        WaitUntil(Function() oneThread.HasValue, "the server window's thread")
+        Assert.True(oneThread.Value, "the host's chats run on threads of their own")
+        Threading.Thread.Sleep(2000) ' the host sends its cipher settings twice after the hand-over
+
+        For i As Integer = 1 To 5
+            For c As Integer = 0 To 1
+                ClickAt(chats(c).MessageToSendBox, New Point(5, 5))
+                Send(chats(c), "to " & names(c) & " " & i & ".")
+                Wheel(chats(1 - c).ConversationBox, 4 + i Mod 2, 3)
+                Shows(chats(c), "from " & names(c) & " " & i & ".")
+            Next
+        Next
+
+        ' A link the chat cannot open: while its box is up, no lock is held and the other chat goes on.
+        Send(chats(1), "ping")
+        Send(chats(0), "see ftp://nowhere")
+        Shows(chats(0), "ftp://nowhere")
+        Dim link As Point? = Nothing
+        OnUi(chats(0), Sub()
+                           chats(0).ConversationBox.Update() ' the box finds its links as it paints
+                           link = chats(0).ConversationBox.GetPositionFromCharIndex(chats(0).ConversationBox.Text.LastIndexOf("ftp://nowhere") + 3)
+                       End Sub)
+        WaitUntil(Function() link.HasValue, "the link's place")
+        ClickAt(chats(0).ConversationBox, link.Value + New Size(1, 4))
+        WaitUntil(Function() OpenForms().Any(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible), "the box")
+        Dim pongs As Integer = chats(1).ConversationBox.Text.Split({"pong"}, StringSplitOptions.None).Length
+        WaitUntil(Function() chats(1).ConversationBox.Text.Split({"pong"}, StringSplitOptions.None).Length > pongs, "a line in the other chat while the box is up")
+        Assert.True(Threading.Monitor.TryEnter(ChatUtilities.ScrollLock(), 5000), "a lock is held while the box is up")
+        Threading.Monitor.Exit(ChatUtilities.ScrollLock())
+        Assert.Equal("Unable to Open: ftp://nowhere", HostServicesKit.Answer("OK"))
+        Send(chats(1), "stop")
+
+        ' End Server, first answered No: nothing ends; then Yes: each chat closes as a user closes it.
+        Click(server.EndButton)
+        HostServicesKit.Answer("No")
+        Threading.Thread.Sleep(1000)
+        Assert.Equal(0, closed)
+        Click(server.EndButton)
+        HostServicesKit.Answer("Yes")
+        WaitUntil(Function() closed = 2 AndAlso Not OpenForms().Any(Function(f) f.Visible), "the host to end")
+        PeerPassed(bobsCopy)
+    End Sub
+
+End Class
+
 ''' <summary>The guest's side of the 1:1 chat tests, each run in a copy of its own by the test that names it.</summary>
 Partial Public Class ChatPeers
 
@@ -102,6 +169,26 @@ Partial Public Class ChatPeers
         Click(guest.btnSendPage)
         ChatPair.Shows(guest, "host has Changed Their Status to: away")
         Leave(guest)
+    End Sub
+
+    ''' <summary>One of a host's two guests: answers each line; bob then sends until told to stop.</summary>
+    <PeerFact>
+    Public Sub Pal()
+        Dim nick As String = PeerValues()(1)
+        Dim chat As frmChat = JoinChat(nick)
+        For i As Integer = 1 To 5
+            ChatPair.Shows(chat, "to " & nick & " " & i & ".")
+            ChatPair.Send(chat, "from " & nick & " " & i & ".")
+        Next
+        If nick = "bob" Then
+            ChatPair.Shows(chat, "ping")
+            For i As Integer = 1 To 200
+                ChatPair.Send(chat, "pong " & i & ".")
+                If chat.ConversationBox.Text.Contains("stop") Then Exit For
+            Next
+        End If
+        ChatPair.Shows(chat, "Peer has Disconnected...")
+        Leave(chat)
     End Sub
 
 End Class

@@ -2,7 +2,7 @@ Imports System.Globalization
 Imports System.Threading
 Imports SecureIPChat
 
-''' <summary>The rules the jobs rest on: ciphers, seed strings, address ranges, sizes, rooms.</summary>
+''' <summary>The rules the jobs rest on: ciphers, seed strings, address ranges, sizes, rooms, the log.</summary>
 Public Class RulesTests
 
     Private ReadOnly cipher As New RijndaelCipher()
@@ -94,6 +94,30 @@ Public Class RulesTests
         Dim lines As String() = room.MessageLog.Split({vbCrLf}, StringSplitOptions.None)
         Assert.Equal(2, lines.Length)
         Assert.Matches("^\[[^\]]+\] \[System\]: \[Carol\] has connected!$", lines(1))
+    End Sub
+
+    ''' <summary>
+    ''' A log write cut off as the copy ends (Mono aborts the background threads left, a reader's logging
+    ''' among them) shows no box that would hold the copy open; a write that fails shows it.
+    ''' </summary>
+    <Fact>
+    Public Sub LogWriteCutOffShowsNoBoxButAFailedWriteDoes()
+        Dim logLock As Object = GetType(ChatUtilities).GetField("LogLock", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim writer As Thread
+        SyncLock logLock
+            writer = New Thread(Sub() ChatUtilities.AppendLogEntry("ErrorLog", "ERRORUnable to read data from the transport connection: interrupted."))
+            writer.Start()
+            WaitUntil(Function() writer.ThreadState = ThreadState.WaitSleepJoin, "the writer to wait for the log")
+            writer.Abort()
+        End SyncLock
+        Dim ended As Boolean = writer.Join(5000)
+        If Not ended Then AnswerMessageBox("OK")
+        Assert.True(ended, "a box held the aborted writer")
+
+        writer = New Thread(Sub() ChatUtilities.AppendLogEntry("no/such folder", "lost"))
+        writer.Start()
+        Assert.Contains("lost", HostServicesKit.Answer("OK"))
+        Assert.True(writer.Join(5000))
     End Sub
 
 End Class

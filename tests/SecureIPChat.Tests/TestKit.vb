@@ -123,8 +123,17 @@ Friend Module TestKit
     ''' X events (xdotool) to the box's window, raised first.
     ''' </summary>
     Public Sub Wheel(ByVal box As Control, ByVal button As Integer, ByVal steps As Integer)
-        Dim centre As Point = box.PointToScreen(New Point(box.Width \ 2, box.Height \ 2))
-        Process.Start("xdotool", String.Format("windowraise {0} mousemove {1} {2} click 1 click --repeat {3} --delay 40 {4}", box.FindForm().Handle, centre.X, centre.Y, steps, button)).WaitForExit()
+        ClickAt(box, New Point(box.Width \ 2, box.Height \ 2))
+        Process.Start("xdotool", String.Format("click --repeat {0} --delay 40 {1}", steps, button)).WaitForExit()
+    End Sub
+
+    ''' <summary>Clicks into a box at a point of its own as its user does: raises its window, then points and clicks (real X events).</summary>
+    Public Sub ClickAt(ByVal box As Control, ByVal at As Point)
+        Dim window As Form = box.FindForm()
+        OnUi(window, AddressOf window.Activate) ' as a window manager raises it (Handle is not the frame X raises)
+        Settle(window)
+        at = box.PointToScreen(at)
+        Process.Start("xdotool", String.Format("sleep 0.3 mousemove {0} {1} sleep 0.3 click 1", at.X, at.Y)).WaitForExit()
     End Sub
 
     ''' <summary>Answers the open message box (Mono shows it as a form) with the named button; returns its text.</summary>
