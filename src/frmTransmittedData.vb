@@ -1,9 +1,10 @@
 Public Class frmTransmittedData
 
     ' What DisplayMessage is given, from any thread, waits here for ShowTimer to show it on this
-    ' window's thread (the chat window's). Under Mono the box takes about a tenth of a second to lay out
-    ' a line of raw voice data, and a call brings ten a second each way: each tick shows what it can in
-    ' a tenth of a second, so that the chat window stays usable while this one catches up.
+    ' window's thread (the chat window's, which a host's other windows share). Under Mono the box takes
+    ' about a tenth of a second to lay out a line of raw voice data, longer as it fills, and a call
+    ' brings ten a second each way: each tick shows what it can in a twentieth of a second, and the next
+    ' waits three times as long as it took, so that the other windows stay usable while this one catches up.
     Private ReadOnly waiting As New Queue(Of String)
     Private WithEvents ShowTimer As New Timer With {.Interval = 50}
 
@@ -28,15 +29,16 @@ Public Class frmTransmittedData
     End Sub
 
     Private Sub ShowTimer_Tick(sender As Object, e As EventArgs) Handles ShowTimer.Tick
-        Dim tickEnd As Date = Date.Now.AddMilliseconds(100)
-        Do While Date.Now < tickEnd
+        Dim tickStart As Date = Date.Now
+        Do While Date.Now < tickStart.AddMilliseconds(50)
             Dim msg As String
             SyncLock waiting
-                If waiting.Count = 0 Then Exit Sub
+                If waiting.Count = 0 Then Exit Do
                 msg = waiting.Dequeue()
             End SyncLock
             ShowMessage(msg)
         Loop
+        ShowTimer.Interval = Math.Max(50, CInt(3 * (Date.Now - tickStart).TotalMilliseconds))
     End Sub
 
     Private Sub ShowMessage(msg As String)
