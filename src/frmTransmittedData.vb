@@ -24,7 +24,7 @@ Public Class frmTransmittedData
 
     Public Sub DisplayMessage(msg As String)
         SyncLock waiting
-            waiting.Enqueue(msg)
+            waiting.Enqueue("[" & DateTime.Now.ToShortTimeString & "]: " & msg) ' stamped as it is sent or received
         End SyncLock
     End Sub
 
@@ -57,7 +57,7 @@ Public Class frmTransmittedData
             RtbConversation.SelectionStart = RtbConversation.TextLength
             RtbConversation.SelectionColor = colour
 
-            RtbConversation.SelectedText = vbNewLine & "[" & DateTime.Now.ToShortTimeString & "]: " & msg & vbNewLine
+            RtbConversation.SelectedText = vbNewLine & msg & vbNewLine
 
             RtbConversation.ScrollToCaret()
         End SyncLock
