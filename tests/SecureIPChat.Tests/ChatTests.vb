@@ -91,8 +91,9 @@ Public Class HostTwoChatsTests
     <Fact>
     Public Sub TwoChatsBesideTheServerWindowUntilEndServer()
         Dim server As frmServerOptions = WaitForForm(Of frmServerOptions)()
-        guest = StartPeer("ChatPeers.Pal", AppHost._settings.PortNumber, "ann")
-        Dim bobsCopy As Process = StartPeer("ChatPeers.Pal", AppHost._settings.PortNumber, "bob")
+        Dim boxUp As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName()) ' bob types once it is there
+        guest = StartPeer("ChatPeers.Pal", AppHost._settings.PortNumber, "ann", boxUp)
+        Dim bobsCopy As Process = StartPeer("ChatPeers.Pal", AppHost._settings.PortNumber, "bob", boxUp)
         Dim chats As frmChat() = {WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: ann", 60), WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: bob", 60)}
         Dim names As String() = {"ann", "bob"}
         Dim closed As Integer = 0
@@ -117,7 +118,6 @@ Public Class HostTwoChatsTests
         Next
 
         ' A link the chat cannot open: while its box is up, no lock is held and the other chat goes on.
-        Send(chats(1), "ping")
         Send(chats(0), "see ftp://nowhere")
         Shows(chats(0), "ftp://nowhere")
         Dim link As Point? = Nothing
@@ -128,8 +128,8 @@ Public Class HostTwoChatsTests
         WaitUntil(Function() link.HasValue, "the link's place")
         ClickAt(chats(0).ConversationBox, link.Value + New Size(1, 4))
         WaitUntil(Function() OpenForms().Any(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible), "the box")
-        Dim pongs As Integer = chats(1).ConversationBox.Text.Split({"pong"}, StringSplitOptions.None).Length
-        WaitUntil(Function() chats(1).ConversationBox.Text.Split({"pong"}, StringSplitOptions.None).Length > pongs, "a line in the other chat while the box is up")
+        IO.File.WriteAllText(boxUp, "")
+        Shows(chats(1), "pong 2.")
         Assert.True(Threading.Monitor.TryEnter(ChatUtilities.ScrollLock(), 5000), "a lock is held while the box is up")
         Threading.Monitor.Exit(ChatUtilities.ScrollLock())
         Assert.Equal("Unable to Open: ftp://nowhere", HostServicesKit.Answer("OK"))
@@ -171,7 +171,7 @@ Partial Public Class ChatPeers
         Leave(guest)
     End Sub
 
-    ''' <summary>One of a host's two guests: answers each line; bob then sends until told to stop.</summary>
+    ''' <summary>One of a host's two guests: answers each line; bob then sends, once the host's box is up, until told to stop.</summary>
     <PeerFact>
     Public Sub Pal()
         Dim nick As String = PeerValues()(1)
@@ -181,7 +181,7 @@ Partial Public Class ChatPeers
             ChatPair.Send(chat, "from " & nick & " " & i & ".")
         Next
         If nick = "bob" Then
-            ChatPair.Shows(chat, "ping")
+            WaitUntil(Function() IO.File.Exists(PeerValues()(2)), "the host's message box", 60)
             For i As Integer = 1 To 200
                 ChatPair.Send(chat, "pong " & i & ".")
                 If chat.ConversationBox.Text.Contains("stop") Then Exit For

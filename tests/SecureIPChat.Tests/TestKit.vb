@@ -127,13 +127,16 @@ Friend Module TestKit
         Process.Start("xdotool", String.Format("click --repeat {0} --delay 40 {1}", steps, button)).WaitForExit()
     End Sub
 
-    ''' <summary>Clicks into a box at a point of its own as its user does: raises its window, then points and clicks (real X events).</summary>
+    ''' <summary>
+    ''' Clicks into a box at a point of its own as its user does: raises its window (there is no window
+    ''' manager to do it: xdotool raises the X window that Mono puts around the form's own), then points
+    ''' and clicks (real X events).
+    ''' </summary>
     Public Sub ClickAt(ByVal box As Control, ByVal at As Point)
-        Dim window As Form = box.FindForm()
-        OnUi(window, AddressOf window.Activate) ' as a window manager raises it (Handle is not the frame X raises)
-        Settle(window)
+        Dim hwnd As Type = GetType(Control).Assembly.GetType("System.Windows.Forms.Hwnd")
+        Dim frame As Object = hwnd.GetField("whole_window", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(hwnd.GetMethod("ObjectFromHandle").Invoke(Nothing, {box.FindForm().Handle}))
         at = box.PointToScreen(at)
-        Process.Start("xdotool", String.Format("sleep 0.3 mousemove {0} {1} sleep 0.3 click 1", at.X, at.Y)).WaitForExit()
+        Process.Start("xdotool", String.Format("windowraise {0} sleep 0.3 mousemove {1} {2} sleep 0.3 click 1", frame, at.X, at.Y)).WaitForExit()
     End Sub
 
     ''' <summary>Answers the open message box (Mono shows it as a form) with the named button; returns its text.</summary>
