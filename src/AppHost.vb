@@ -13,29 +13,27 @@ Module AppHost
 
     Public _isStarted As Boolean = False
 
-    ' The main entry point for the application.
+    ' The main entry point for the application. Each session runs on the thread of the program's
+    ' windows (the setup window's): under Mono a copy's windows are safe only on one thread (the X11
+    ' driver's one text caret is freed and drawn by every window thread). The copy ends when its last
+    ' window closes.
     Public Sub StartMainContext()
-        ThreadSynchronizationContext.Install()
         _isStarted = True
 
         _mainContext = New TrayListenerContext
-        Application.Run(_mainContext)
     End Sub
 
     Public Sub StartByMode()
-        ThreadSynchronizationContext.Install()
         Select Case _settings.SelectedConnectionMode()
             Case 1
                 Dim session As New ChatSession(_settings.RemoteHostname())
-                Application.Run(session)
             Case 2
                 Dim groupClient As New ChatClientContext(_settings.RemoteHostname())
-                Application.Run(groupClient)
             Case Else
 
                 ' Create the chat form with the given receiver name
                 Dim client As New frmChat(_settings.RemoteHostname(), _settings.NickName())
-                Application.Run(client)
+                client.Show()
         End Select
     End Sub
 

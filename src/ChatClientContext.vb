@@ -48,6 +48,9 @@ Public NotInheritable Class ChatClientContext
         MyBase.New()
 
         Me.ipAddress = ipAddress
+        ' The room window is the client's window from now, shown or not, so that the copy runs on while
+        ' the room is chosen: under Mono a window joins Application.OpenForms only once shown.
+        GetType(Application).GetMethod("AddForm", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)?.Invoke(Nothing, {frmGChat})
 
         BackgroundWorker1.WorkerReportsProgress = True
         BackgroundWorker1.RunWorkerAsync()
@@ -198,7 +201,7 @@ Public NotInheritable Class ChatClientContext
 
                                                     ' Room password required
                                                     If AppHost._settings.UserPassword() = String.Empty Then
-                                                        MsgBox("The server requires a password to connect, please update the CONFIG file and supply a password.", MsgBoxStyle.Exclamation)
+                                                        frmGChat.Invoke(New MethodInvoker(Sub() MsgBox("The server requires a password to connect, please update the CONFIG file and supply a password.", MsgBoxStyle.Exclamation)))
                                                         Application.Exit()
                                                     End If
 
@@ -215,7 +218,7 @@ Public NotInheritable Class ChatClientContext
 
                                                     ' Room password required
                                                     If AppHost._settings.UserPassword() = String.Empty Then
-                                                        MsgBox("The server requires a migrated keypair to connect with, please use the ADMIN console to generate and import a migrated keypair into the config file.", MsgBoxStyle.Exclamation)
+                                                        frmGChat.Invoke(New MethodInvoker(Sub() MsgBox("The server requires a migrated keypair to connect with, please use the ADMIN console to generate and import a migrated keypair into the config file.", MsgBoxStyle.Exclamation)))
                                                         Application.Exit()
                                                     End If
 
@@ -230,7 +233,7 @@ Public NotInheritable Class ChatClientContext
                                                 Case Else
 
                                                     ' Show login failed!
-                                                    MsgBox("You supplied a incorrect login!", MsgBoxStyle.Critical)
+                                                    frmGChat.Invoke(New MethodInvoker(Sub() MsgBox("You supplied a incorrect login!", MsgBoxStyle.Critical)))
                                                     sendData(ChatUtilities.MessageCodes.DISCONNECTED, StringLookup.GetString(-930272727))
                                             End Select
 
@@ -249,8 +252,8 @@ Public NotInheritable Class ChatClientContext
                                                 Case StringLookup.GetString(-930270135)
 
                                                     ' This should not really happen, but we should let the user know..
-                                                    MsgBox("The server denied our permission to join rooms." & vbCrLf & vbCrLf & _
-                                                           "This connection will be dropped.", MsgBoxStyle.Exclamation)
+                                                    frmGChat.Invoke(New MethodInvoker(Sub() MsgBox("The server denied our permission to join rooms." & vbCrLf & vbCrLf & _
+                                                           "This connection will be dropped.", MsgBoxStyle.Exclamation)))
                                             End Select
 
 
@@ -269,7 +272,7 @@ Public NotInheritable Class ChatClientContext
                                             Next
 
                                             ' Show the room join dialog box
-                                            showJoinChatRoomDlg(String.Empty)
+                                            frmGChat.Invoke(New MethodInvoker(Sub() showJoinChatRoomDlg(String.Empty)))
 
 
                                         Case ChatUtilities.MessageCodes.GROUPJOINREQUESTRESPONSE
@@ -284,35 +287,31 @@ Public NotInheritable Class ChatClientContext
 
                                                 Case StringLookup.GetString(-930270164)
                                                     ' Re-show the join room dlg
-                                                    showJoinChatRoomDlg(StringLookup.GetString(-930281969))
+                                                    frmGChat.Invoke(New MethodInvoker(Sub() showJoinChatRoomDlg(StringLookup.GetString(-930281969))))
 
                                                 Case StringLookup.GetString(-930269706)
                                                     ' Re-show the join room dlg
-                                                    showJoinChatRoomDlg(StringLookup.GetString(-930281488))
+                                                    frmGChat.Invoke(New MethodInvoker(Sub() showJoinChatRoomDlg(StringLookup.GetString(-930281488))))
 
                                                 Case StringLookup.GetString(-930269734)
                                                     Select Case Me.authMode
                                                         Case StringLookup.GetString(-930268576)
-                                                            MsgBox(StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)
+                                                            frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)))
                                                             keepAlive = False
                                                             Disconnect()
-                                                            Application.ExitThread()
                                                         Case StringLookup.GetString(-930268644)
-                                                            MsgBox(StringLookup.GetString(-930281610), MsgBoxStyle.Exclamation)
+                                                            frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930281610), MsgBoxStyle.Exclamation)))
                                                             keepAlive = False
                                                             Disconnect()
-                                                            Application.ExitThread()
                                                         Case String.Empty
-                                                            MsgBox(StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)
+                                                            frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)))
                                                             keepAlive = False
                                                             Disconnect()
-                                                            Application.ExitThread()
                                                     End Select
                                                 Case Else
-                                                    MsgBox(StringLookup.GetString(-930283306), MsgBoxStyle.Exclamation)
+                                                    frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930283306), MsgBoxStyle.Exclamation)))
                                                     keepAlive = False
                                                     Disconnect()
-                                                    Application.ExitThread()
                                             End Select
 
 
@@ -346,20 +345,19 @@ Public NotInheritable Class ChatClientContext
                                         Case ChatUtilities.MessageCodes.DISCONNECTED
                                             ' Display reason
                                             If iData <> String.Empty Then
-                                                MsgBox(StringLookup.GetString(-930283490) & iData, MsgBoxStyle.Exclamation)
+                                                frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930283490) & iData, MsgBoxStyle.Exclamation)))
                                             Else
-                                                MsgBox(StringLookup.GetString(-930283475), MsgBoxStyle.Exclamation)
+                                                frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930283475), MsgBoxStyle.Exclamation)))
                                             End If
 
                                             Me.isConnected = False
 
                                             ' We are being disconnected, so close the chat window
                                             If Me.readyToChat Then
-                                                Me.frmGChat.Close()
+                                                ChatUtilities.RunOnOwnThread(frmGChat, AddressOf frmGChat.Close)
                                             Else
                                                 keepAlive = False
                                                 Disconnect()
-                                                Application.ExitThread()
                                             End If
 
 
@@ -407,12 +405,9 @@ Public NotInheritable Class ChatClientContext
                 frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
 
                 frmGChat.Show()
-                ' Leaving the room ends this thread (under Mono only through a MainForm of this thread).
-                MainForm = frmGChat
 
             Case -2
                 MsgBox(StringLookup.GetString(-930283132) & ipAddress & StringLookup.GetString(-930283080), MsgBoxStyle.Exclamation)
-                Application.ExitThread()
 
             Case 0
                 Dim iSplit As String() = CStr(e.UserState).Split(ChatUtilities.DefaultSettingsName)
@@ -476,13 +471,12 @@ look:
     End Sub
 
     ''' <summary>
-    ''' The reader has stopped: a refusal or the connection has ended, so this thread ends. Under Mono
-    ''' ExitThread ends this thread's Application.Run only through a MainForm of this thread whose
-    ''' window is still there, as the room window is until it has been shown and closed.
+    ''' The reader has stopped: a refusal or the connection has ended, so the room window closes (shown
+    ''' or not), and with it the copy if it was the last window.
     ''' </summary>
     Private Sub onGServerClosed(ByVal Sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
-        MainForm = frmGChat
-        ExitThread()
+        frmGChat.Close()
+        frmGChat.Dispose()
     End Sub
 
     Private Sub showJoinChatRoomDlg(ByVal sServerDisplayMessage As String)
@@ -517,7 +511,6 @@ look:
 
                 keepAlive = False
                 Disconnect()
-                Application.ExitThread()
         End Select
     End Sub
 
@@ -605,7 +598,6 @@ look:
 
         Disconnect()
         keepAlive = False
-        Application.ExitThread()
     End Sub
 
     Private Sub sendPrivMessage(ByVal sText As String) Handles frmGChat.SendMessage

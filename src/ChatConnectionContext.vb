@@ -317,5 +317,14 @@ Public NotInheritable Class ChatConnectionContext
     Private Sub CloseContext()
         frmCall.Close()
         _threadForm.Dispose()
+        ExitThread()
+    End Sub
+
+    ''' <summary>
+    ''' Ends the connection as the host ends it (End Server): a client still connected is told first.
+    ''' </summary>
+    Public Sub Disconnect()
+        SendData(MessageCodes.DISCONNECTED, "Peer has Disconnected...")
+        EndConnection()
     End Sub
 End Class

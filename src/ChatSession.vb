@@ -69,8 +69,6 @@ Public NotInheritable Class ChatSession
         frmCall = New frmDirectVoiceCall(ip)
         frmCall.CallStateLabel.Text = "Calling"
         frmCall.Show()
-        ' Under Mono ExitThread ends this thread's Application.Run only through a MainForm of this thread.
-        MainForm = frmCall
         Me.youraddress = ip
         Me.BackgroundWorker1.WorkerReportsProgress = True
         Me.BackgroundWorker1.RunWorkerAsync()
@@ -169,7 +167,7 @@ Public NotInheritable Class ChatSession
                                             Case PublicKeyAuth
                                                 lastAskedAuth = PublicKeyAuth
                                                 If AppHost._settings.UserPassword = String.Empty Then
-                                                    MsgBox("Partner requesting authentication via PublicKey, please enter password by opening ESS-Secure and considering that user as trusted friend.", MsgBoxStyle.Exclamation)
+                                                    frmCall.Invoke(New MethodInvoker(Sub() MsgBox("Partner requesting authentication via PublicKey, please enter password by opening ESS-Secure and considering that user as trusted friend.", MsgBoxStyle.Exclamation)))
                                                     Application.Exit()
                                                 End If
                                                 Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, partnerCheckingKey)
@@ -177,7 +175,7 @@ Public NotInheritable Class ChatSession
                                             Case PasswordAuth
                                                 lastAskedAuth = PasswordAuth
                                                 If AppHost._settings.UserPassword = String.Empty Then
-                                                    MsgBox("Partner requesting authentication via Password, please enter password by clicking Settings->Global Settings->Secure Password and assign a password.", MsgBoxStyle.Exclamation)
+                                                    frmCall.Invoke(New MethodInvoker(Sub() MsgBox("Partner requesting authentication via Password, please enter password by clicking Settings->Global Settings->Secure Password and assign a password.", MsgBoxStyle.Exclamation)))
                                                     Application.Exit()
                                                 End If
 
@@ -186,7 +184,7 @@ Public NotInheritable Class ChatSession
                                                 Dim rms As EncryptedPayload = RsaCrypto.EncryptText(sharedAuth, partnerCheckingKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, rms.GetBase64)
                                             Case Else
-                                                MsgBox("Partner is using an unknown validation method to secure communication.", MsgBoxStyle.Critical)
+                                                frmCall.Invoke(New MethodInvoker(Sub() MsgBox("Partner is using an unknown validation method to secure communication.", MsgBoxStyle.Critical)))
                                                 SendMessage(MessageCodes.DISCONNECTED, "Unable to establish secure communication")
                                         End Select
 
@@ -229,7 +227,6 @@ Public NotInheritable Class ChatSession
                         mthBool = False
                         AppendLogEntry(Logging, "ERROR" & ex.Message)
                         Disconnect()
-                        Application.ExitThread()
                     End Try
                 End While
             End If
@@ -310,8 +307,7 @@ CryptStart:
         End Select
     End Sub
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
-        ' Closed as a user closes it: its FormClosing ends the call and this thread (under Mono ExitThread
-        ' alone would dispose it unclosed, and a start that had taken it as its main form would run on).
+        ' Closed as a user closes it: its FormClosing ends the call.
         frmCall.Close()
     End Sub
 
@@ -366,6 +362,5 @@ CryptStart:
         snd.StopRecordMono()
         mthBool = False
         Disconnect()
-        Application.ExitThread()
     End Sub
 End Class

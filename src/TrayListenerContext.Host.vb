@@ -7,6 +7,7 @@ Partial Public NotInheritable Class TrayListenerContext
     Private _mappedPort As Integer = 0
     Private _serverWindow As frmServerOptions
     Private _windowThread As SynchronizationContext
+    Private ReadOnly _connections As New List(Of ChatConnectionContext)
 
     Private Sub InitializeTrayContext()
         _windowThread = SynchronizationContext.Current
@@ -29,9 +30,8 @@ Partial Public NotInheritable Class TrayListenerContext
     End Sub
 
     ''' <summary>
-    ''' Each client is handled on the thread of the host's windows, where ChatConnectionContext's
-    ''' BackgroundWorker reports and its windows are made: under Mono a copy's windows are safe only on
-    ''' one thread (the X11 driver's one text caret is freed and drawn by every window thread).
+    ''' Each client is handled on the thread of the program's windows, where ChatConnectionContext's
+    ''' BackgroundWorker reports and its windows are made.
     ''' </summary>
     Private Sub ListenForClients()
         Try
@@ -45,6 +45,8 @@ Partial Public NotInheritable Class TrayListenerContext
 
     Private Sub RunConnection(ByVal client As Object)
         Dim connection As New ChatConnectionContext(CType(client, TcpClient))
+        _connections.Add(connection)
+        AddHandler connection.ThreadExit, Sub() _connections.Remove(connection)
     End Sub
 
     Public Sub ForwardPortsViaUPnP(ByVal showResult As Boolean)
@@ -69,14 +71,15 @@ Partial Public NotInheritable Class TrayListenerContext
     Protected Overrides Sub ExitThreadCore()
         tcpListener.Stop()
         Tray.Visible = False
-        ' Each connection ends as its own close ends it: Application.Exit closes windows without FormClosed.
+        ' Each connection with a window ends as its own close ends it: Application.Exit closes windows
+        ' without FormClosed. Every other one (a room client, a client in its handshake) is told.
         For Each window As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If window IsNot _serverWindow AndAlso window.Visible Then ChatUtilities.RunOnOwnThread(window, AddressOf window.Close)
+            If window IsNot _serverWindow AndAlso window.Visible Then window.Close()
         Next
-        ' This runs twice when the host ends (End Server calls ExitThread, then Application.Exit).
+        For Each connection As ChatConnectionContext In _connections.ToArray()
+            connection.Disconnect()
+        Next
         If _mappedPort <> 0 AndAlso AppHost._dataCache.DeletePortMapping(_mappedPort, "TCP") Then _mappedPort = 0
-        ' Mono ends this thread's Application.Run only through a MainForm made on this thread.
-        MainForm = _serverWindow
         MyBase.ExitThreadCore()
     End Sub
 

@@ -1116,23 +1116,21 @@ ConfigWebcam:
             Dim iOrigSelectionStart As Integer = MessageToSendBox.SelectionStart
             Dim iOrigSelectionLength As Integer = MessageToSendBox.SelectionLength
 
-            SyncLock ChatUtilities.ScrollLock() ' moving the selection to the end scrolls there too
-                ' If it's a new line...
-                ConversationBox.SelectionStart = ConversationBox.TextLength
+            ' If it's a new line...
+            ConversationBox.SelectionStart = ConversationBox.TextLength
 
-                ' Set the line color
-                ConversationBox.SelectionColor = clr
+            ' Set the line color
+            ConversationBox.SelectionColor = clr
 
-                ' Add the received text
-                ConversationBox.SelectedText = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
+            ' Add the received text
+            ConversationBox.SelectedText = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
 
-                ' Move the caret down one line
-                ConversationBox.Focus()
-                ConversationBox.ScrollToCaret()
+            ' Move the caret down one line
+            ConversationBox.Focus()
+            ConversationBox.ScrollToCaret()
 
-                'Re-define the Original Selection Start, and the Length. Since we are changing the Focus.
-                MessageToSendBox.Focus()
-            End SyncLock
+            'Re-define the Original Selection Start, and the Length. Since we are changing the Focus.
+            MessageToSendBox.Focus()
             MessageToSendBox.SelectionStart = iOrigSelectionStart
             MessageToSendBox.SelectionLength = iOrigSelectionLength
         Catch ex As Exception
@@ -1143,19 +1141,16 @@ ConfigWebcam:
 
     Private Sub WebLinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkClickedEventArgs) Handles ConversationBox.LinkClicked
         ' Open the link in the default web browser
-        ' This runs inside the box's message, which holds ScrollLock (LockScrolling): a message box is shown
-        ' after it, so that no lock is held while it runs.
-        Dim unableToOpen As New MethodInvoker(Sub() MessageBox.Show("Unable to Open: " & e.LinkText, "Navigational Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation))
         Try
             Dim linkUri As Uri = Nothing
             If Not Uri.TryCreate(e.LinkText, UriKind.Absolute, linkUri) Then Uri.TryCreate("http://" & e.LinkText, UriKind.Absolute, linkUri)
             If linkUri IsNot Nothing AndAlso (linkUri.Scheme = Uri.UriSchemeHttp OrElse linkUri.Scheme = Uri.UriSchemeHttps OrElse linkUri.Scheme = Uri.UriSchemeMailto) Then
                 Process.Start(linkUri.AbsoluteUri)
             Else
-                BeginInvoke(unableToOpen)
+                MessageBox.Show("Unable to Open: " & e.LinkText, "Navigational Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         Catch ex As Exception
-            BeginInvoke(unableToOpen)
+            MessageBox.Show("Unable to Open: " & e.LinkText, "Navigational Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
     End Sub
 
@@ -1165,7 +1160,6 @@ ConfigWebcam:
     End Sub
 
     Private Sub frmConversation_StatusDisconnected(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ChatUtilities.ReleaseCaret(Me)
         If blnChatClientConnectionStarted Then
             Call SendToClient(MessageCodes.DISCONNECTED, "Peer has Disconnected...")
         End If
@@ -1188,7 +1182,6 @@ ConfigWebcam:
     Private Sub SetCheckBoxes(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Control.CheckForIllegalCrossThreadCalls = False 'This code is done on thread but still isn't thread safe.
-        ChatUtilities.LockScrolling(ConversationBox)
 
         'Syncing Check Boxes.
         cbFlash.Checked = AppHost._settings.DoFlash

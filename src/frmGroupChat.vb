@@ -16,7 +16,6 @@ Public Class frmGroupChat
         ' thread before the window is first shown can be marshalled to it (InvokeRequired is only
         ' reliable once a handle exists).
         Me.CreateHandle()
-        ChatUtilities.LockScrolling(ConversationBox)
     End Sub
 
     ''' <summary>
@@ -52,13 +51,11 @@ Public Class frmGroupChat
             ' The line is added first and then coloured, which works the same on an empty box.
             Dim line As String = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
             Dim start As Integer = ConversationBox.TextLength
-            SyncLock ChatUtilities.ScrollLock()
-                ConversationBox.AppendText(line)
-                ConversationBox.Select(start, ConversationBox.TextLength - start)
-                ConversationBox.SelectionColor = clr
-                ConversationBox.Select(ConversationBox.TextLength, 0)
-                ConversationBox.ScrollToCaret()
-            End SyncLock
+            ConversationBox.AppendText(line)
+            ConversationBox.Select(start, ConversationBox.TextLength - start)
+            ConversationBox.SelectionColor = clr
+            ConversationBox.Select(ConversationBox.TextLength, 0)
+            ConversationBox.ScrollToCaret()
         Catch ex As Exception
             ' The window is closing or gone.
         End Try
@@ -79,11 +76,9 @@ Public Class frmGroupChat
 
     Private Sub ShowGroupLog()
         If _currentGroup Is Nothing Then Exit Sub
-        SyncLock ChatUtilities.ScrollLock()
-            ConversationBox.Text = _currentGroup.MessageLog
-            ConversationBox.SelectionStart = ConversationBox.TextLength
-            ConversationBox.ScrollToCaret()
-        End SyncLock
+        ConversationBox.Text = _currentGroup.MessageLog
+        ConversationBox.SelectionStart = ConversationBox.TextLength
+        ConversationBox.ScrollToCaret()
     End Sub
 
     Private Sub SendButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendButton.Click

@@ -12,22 +12,16 @@ Public Class frmSetup
             AppHost._settings.UPnP = UpnpCheckBox.Checked 'Gets whether to open the port with UPnP
             ' The host path saves only the UPnP choice. The connection mode, remote host and
             ' password are left as previously saved.
-            Dim ST As Threading.Thread = New Threading.Thread(AddressOf AppHost.StartMainContext) 'Creates new thread to start host server
-            ' The apartment state can only be set before Start, so this line must stay ahead of
-            ' it.
-            ST.TrySetApartmentState(Threading.ApartmentState.STA) 'Sets ApartmentState of new thread
-            ST.Start() 'Starts thread
+            AppHost.StartMainContext() 'Starts the host server on the thread of the program's windows
         Else
             ' The saved value is the item index: 0 Direct, 1 UPnP, 2 NAT Traversal. Reordering the
             ' items changes what stored settings mean.
             AppHost._settings.SelectedConnectionMode = ConnectionModeBox.SelectedIndex 'Sets the current connection mode
             AppHost._settings.RemoteHostname = RemoteHostBox.Text
             AppHost._settings.UserPassword = PasswordBox.Text
-            Dim ST As Threading.Thread = New Threading.Thread(AddressOf AppHost.StartByMode)
-            ST.TrySetApartmentState(Threading.ApartmentState.STA)
-            ST.Start()
+            AppHost.StartByMode()
         End If
-        ' The session thread is already running and does not depend on this form staying open.
+        ' The session's windows are open and do not depend on this form staying open.
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub

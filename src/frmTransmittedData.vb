@@ -10,7 +10,6 @@ Public Class frmTransmittedData
 
     Private Sub frmRemoteConnection_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         CheckForIllegalCrossThreadCalls = False
-        ChatUtilities.LockScrolling(RtbConversation)
         ShowTimer.Start()
     End Sub
 
@@ -52,15 +51,13 @@ Public Class frmTransmittedData
             colour = Color.Green
         End If
 
-        SyncLock ChatUtilities.ScrollLock() ' moving the caret to the end scrolls there too
-            ' Put the caret at the end so the colour and text apply only to the new entry.
-            RtbConversation.SelectionStart = RtbConversation.TextLength
-            RtbConversation.SelectionColor = colour
+        ' Put the caret at the end so the colour and text apply only to the new entry.
+        RtbConversation.SelectionStart = RtbConversation.TextLength
+        RtbConversation.SelectionColor = colour
 
-            RtbConversation.SelectedText = vbNewLine & msg & vbNewLine
+        RtbConversation.SelectedText = vbNewLine & msg & vbNewLine
 
-            RtbConversation.ScrollToCaret()
-        End SyncLock
+        RtbConversation.ScrollToCaret()
 
     End Sub
 End Class

@@ -130,8 +130,6 @@ Public Class HostTwoChatsTests
         WaitUntil(Function() OpenForms().Any(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible), "the box")
         IO.File.WriteAllText(boxUp, "")
         Shows(chats(1), "pong 2.")
-        Assert.True(Threading.Monitor.TryEnter(ChatUtilities.ScrollLock(), 5000), "a lock is held while the box is up")
-        Threading.Monitor.Exit(ChatUtilities.ScrollLock())
         Assert.Equal("Unable to Open: ftp://nowhere", HostServicesKit.Answer("OK"))
         Send(chats(1), "stop")
 
@@ -148,8 +146,97 @@ Public Class HostTwoChatsTests
 
 End Class
 
+''' <summary>
+''' A copy with two chats of its own, used as its user uses it: it joins host h1, then h2 from the chat's
+''' "New Chat" (each host a copy of its own), clicks and types in turn in each, and closes them.
+''' </summary>
+Public Class CopyWithTwoChatsTests
+    Implements IDisposable
+
+    Private ReadOnly hosts As New List(Of Process)
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            hosts.ForEach(Sub(h) PeerPassed(h))
+        Finally
+            CloseAll()
+        End Try
+    End Sub
+
+    ' Joins the host name, started in a copy of its own, from the setup window.
+    Private Function Join(ByVal name As String, ByVal setup As frmSetup) As frmChat
+        Dim port As Integer = FreePort()
+        hosts.Add(StartPeer("ChatPeers.Host", port, name))
+        WaitUntil(Function()
+                      Using probe As New Net.Sockets.TcpClient("127.0.0.1", port)
+                          Return True
+                      End Using
+                  End Function, name & " to listen", 60)
+        OnUi(setup, Sub()
+                        setup.PortNumberBox.Value = port
+                        setup.RemoteHostBox.Text = "127.0.0.1"
+                        setup.OkButton.PerformClick()
+                    End Sub)
+        Return WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: " & name, 60)
+    End Function
+
+    <Fact>
+    Public Sub NewChatJoinsASecondHostOnTheThreadOfTheFirstChat()
+        With AppHost._settings
+            .RSAKeySize = 1024 : .NickName = "guest" : .UserPassword = "" : .MyStatus = "" : .SelectedConnectionMode = 0
+        End With
+        Dim chats As New List(Of frmChat) From {Join("h1", OpenSetup())}
+        WaitUntil(Function() chats(0).NewChatButton.Enabled, "the chat to be ready")
+        Click(chats(0).NewChatButton)
+        chats.Add(Join("h2", WaitForForm(Of frmSetup)()))
+        ' Mono's X11 driver keeps one text caret for a copy, which a focus move frees and every window
+        ' thread draws: a copy's windows live on one thread.
+        Dim oneThread As Boolean? = Nothing
+        OnUi(chats(0), Sub() oneThread = Not chats(1).InvokeRequired)
+        WaitUntil(Function() oneThread.HasValue, "the first chat's thread")
+        Assert.True(oneThread.Value, "the second chat runs on a thread of its own")
+        Threading.Thread.Sleep(2000) ' the hosts send their cipher settings twice after the hand-over
+
+        For i As Integer = 1 To 5
+            For c As Integer = 0 To 1
+                ClickAt(chats(c).MessageToSendBox, New Point(5, 5))
+                ChatPair.Send(chats(c), "to h" & (c + 1) & " " & i & ".")
+                Wheel(chats(1 - c).ConversationBox, 4 + i Mod 2, 3)
+                ChatPair.Shows(chats(c), "from h" & (c + 1) & " " & i & ".")
+            Next
+        Next
+
+        ' Closing one chat leaves the other chatting; closing the last one ends the copy (CloseAll waits).
+        Leave(chats(0))
+        ChatPair.Send(chats(1), "to h2 6.")
+        ChatPair.Shows(chats(1), "from h2 6.")
+        Leave(chats(1))
+    End Sub
+
+End Class
+
 ''' <summary>The guest's side of the 1:1 chat tests, each run in a copy of its own by the test that names it.</summary>
 Partial Public Class ChatPeers
+
+    ''' <summary>A host (port and nick in the peer values) that answers each line of its guest until the guest leaves.</summary>
+    <PeerFact>
+    Public Sub Host()
+        Dim name As String = PeerValues()(1)
+        With AppHost._settings
+            .RSAKeySize = 1024 : .AuthType = "" : .NickName = name : .MyStatus = "" : .UPnP = False
+            .PortNumber = CInt(PeerValues()(0))
+        End With
+        StartFromSetup(True)
+        Dim chat As frmChat = WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: guest", 60)
+        Dim i As Integer = 1
+        WaitUntil(Function()
+                      If chat.ConversationBox.Text.Contains("to " & name & " " & i & ".") Then
+                          ChatPair.Send(chat, "from " & name & " " & i & ".")
+                          i += 1
+                      End If
+                      Return chat.ConversationBox.Text.Contains("Peer has Disconnected...")
+                  End Function, "the guest to leave", 180)
+    End Sub
 
     ''' <summary>Joins as "guest" with "Flash" ticked, as the setup window's Join does.</summary>
     Private Shared Function Join() As frmChat

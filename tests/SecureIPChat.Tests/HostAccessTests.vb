@@ -4,8 +4,7 @@ Imports SecureIPChat
 
 Friend Module HostAccessKit
 
-    ' Ends the host and closes its window in one call on its thread (CloseAll posts the Close after
-    ' ExitThread: when the host's loop ends first, its window stays open), then the rest.
+    ' Ends the host and closes its window in one call on the program's thread, then the rest.
     Public Sub EndHostThenCloseAll()
         Dim context As TrayListenerContext = AppHost._mainContext
         Dim server As frmServerOptions = OpenForms().OfType(Of frmServerOptions)().FirstOrDefault()

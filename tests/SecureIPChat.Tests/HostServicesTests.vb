@@ -47,14 +47,11 @@ Public Class VoiceCallTests
         HostServicesKit.EndHost()
     End Sub
 
-    Private session As ChatSession, caller As frmDirectVoiceCall, ring As frmIncomingCall, callerThread As Threading.Thread
+    Private session As ChatSession, caller As frmDirectVoiceCall, ring As frmIncomingCall
 
-    ''' <summary>Calls as StartByMode does in mode 1.</summary>
+    ''' <summary>Calls as StartByMode does in mode 1, on the program's thread.</summary>
     Private Sub Dial()
-        callerThread = StartSta(Sub()
-                                    session = New ChatSession("127.0.0.1")
-                                    Application.Run(session)
-                                End Sub)
+        OnUi(WaitForForm(Of frmServerOptions)(), Sub() session = New ChatSession("127.0.0.1"))
         caller = WaitForForm(Of frmDirectVoiceCall)(Function(f) f.Text.StartsWith("Direct Call - 127.0.0.1"))
         ring = WaitForForm(Of frmIncomingCall)()
         Assert.StartsWith("[caller] is calling", ring.CallerLabel.Text)
@@ -74,7 +71,7 @@ Public Class VoiceCallTests
 
         ' Closing the caller's window ends the call and the caller; both microphones stop.
         OnUi(caller, Sub() caller.Close())
-        WaitUntil(Function() Not host.Visible AndAlso Not caller.Visible AndAlso Not callerThread.IsAlive, "the call to end")
+        WaitUntil(Function() Not host.Visible AndAlso caller.IsDisposed, "the call to end")
         Threading.Thread.Sleep(500)
         Dim played1 As Integer = AudioPlayer.Played.Length
         Threading.Thread.Sleep(1500)
@@ -87,10 +84,10 @@ Public Class VoiceCallTests
         Click(ring.AcceptCallButton)
         Dim host As frmDirectVoiceCall = WaitForForm(Of frmDirectVoiceCall)(Function(f) f IsNot caller)
         WaitUntil(Function() caller.CallTimeLabel.Text <> "00:00", "the caller's call time")
-        Dim closed As Boolean = False ' as a window is closed, so that a start that took it as main form ends too
+        Dim closed As Boolean = False ' as a window is closed, so that the copy ends with its last window
         AddHandler caller.FormClosed, Sub() closed = True
         Click(host.EndCallButton)
-        WaitUntil(Function() closed AndAlso Not host.Visible AndAlso Not caller.Visible AndAlso Not callerThread.IsAlive, "the caller to close and end")
+        WaitUntil(Function() closed AndAlso Not host.Visible AndAlso caller.IsDisposed, "the caller to close")
     End Sub
 
     <Fact>
@@ -210,6 +207,18 @@ Public Class ChatRoomTests
         Shut(rooms)
     End Sub
 
+    ''' <summary>End Server tells a room client, whose copy ends once its user has read the notice.</summary>
+    <Fact>
+    Public Sub EndServerTellsRoomClients()
+        If GroupStore.GetGroups().Find(Function(g) g.Name = "hall") Is Nothing Then GroupStore.NewChatRoom("hall", "open", "host", True)
+        Dim ann As Process = StartPeer("RoomPeers.Told", AppHost._settings.PortNumber)
+        WaitUntil(Function() GroupStore.GetGroups().Find(Function(g) g.Name = "hall").Members.MemberExists("ann"), "ann in the room", 60)
+        Click(WaitForForm(Of frmServerOptions)().EndButton)
+        HostServicesKit.Answer("Yes")
+        WaitUntil(Function() Not OpenForms().Any(Function(f) f.Visible), "the host to end")
+        PeerPassed(ann)
+    End Sub
+
 End Class
 
 ''' <summary>The room clients of ChatRoomTests, each run in a copy of its own.</summary>
@@ -251,6 +260,14 @@ Public Class RoomPeers
         WaitUntil(Function() ChatRoomTests.Shows("hi all", ann) AndAlso ChatRoomTests.Shows("welcome", ann), "bob's and the host's messages", 60)
         WaitUntil(Function() ChatRoomTests.Shows("[bob] has disconnected!", ann), "bob's leaving", 60)
         Leave(ann)
+    End Sub
+
+    <PeerFact>
+    Public Sub Told()
+        Dim ann As frmGroupChat = Join(StartClient("ann"), "open")
+        WaitUntil(Function() ChatRoomTests.Shows("ann", ann), "the members at ann")
+        Assert.Equal(StringLookup.GetString(-930283490) & "Peer has Disconnected...", HostServicesKit.Answer("OK"))
+        WaitUntil(Function() ann.IsDisposed AndAlso Not client.IsAlive, "the room window and the copy to end")
     End Sub
 
     <PeerFact>

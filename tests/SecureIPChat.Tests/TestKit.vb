@@ -2,33 +2,48 @@ Imports System.Threading
 Imports SecureIPChat
 
 ''' <summary>
-''' Starts the program's parts the way the program does (each on its own STA thread with its own
-''' message loop), then finds, waits for and drives their windows from the test thread without ever
-''' blocking on a window's thread.
+''' Starts the program and its parts the way its user does (the program on a thread of its own, which
+''' all its windows share; its parts from a setup window), then finds, waits for and drives their
+''' windows from the test thread without ever blocking on the program's thread.
 ''' </summary>
 Friend Module TestKit
 
-    Private started As Boolean = False
+    Private program As Thread
 
     ''' <summary>
-    ''' Starts the program as a user does (its setup window as main form, and the message loop its
-    ''' start keeps for background work) once per test run, then cancels that first setup window.
+    ''' Starts the program as a user does, unless it runs: its setup window as main form. It runs until
+    ''' its last window closes.
     ''' </summary>
     Public Sub EnsureStarted()
-        If started Then Return
-        started = True
+        If program IsNot Nothing AndAlso program.IsAlive Then Return
         AppHost._settings.MuteSounds = True
-        StartSta(Sub() Global.SecureIPChat.My.MyProject.Application.Run(New String() {}))
-        Click(WaitForForm(Of frmSetup)().CancelButton)
-        WaitUntil(Function() OpenForms().Count = 0, "the first setup window to close")
-        Thread.Sleep(1000)
+        program = StartSta(Sub() Global.SecureIPChat.My.MyProject.Application.Run(New String() {}))
+        WaitForForm(Of frmSetup)()
     End Sub
 
-    ''' <summary>Starts the host as frmSetup does, on a free port, and waits until it listens.</summary>
-    Public Sub StartHost()
+    ''' <summary>
+    ''' A setup window that shows what is stored: the program's first, as it starts, or else one opened
+    ''' as "New Chat" and "Options..." open it.
+    ''' </summary>
+    Public Function OpenSetup() As frmSetup
+        If program IsNot Nothing AndAlso program.IsAlive Then Return OpenForm(Function() New frmSetup())
         EnsureStarted()
+        Return WaitForForm(Of frmSetup)()
+    End Function
+
+    ''' <summary>Chooses Host or Join in a setup window that shows what is stored, and OK.</summary>
+    Public Sub StartFromSetup(ByVal host As Boolean)
+        Dim setup As frmSetup = OpenSetup()
+        OnUi(setup, Sub()
+                        If host Then setup.HostRadio.Checked = True Else setup.JoinRadio.Checked = True
+                        setup.OkButton.PerformClick()
+                    End Sub)
+    End Sub
+
+    ''' <summary>Starts the host from a setup window on a free port, and waits until it listens.</summary>
+    Public Sub StartHost()
         AppHost._settings.PortNumber = FreePort()
-        StartSta(AddressOf AppHost.StartMainContext)
+        StartFromSetup(True)
         WaitForForm(Of frmServerOptions)()
         WaitUntil(Function()
                       Using probe As New Net.Sockets.TcpClient()
@@ -46,10 +61,7 @@ Friend Module TestKit
         Return port
     End Function
 
-    ''' <summary>
-    ''' Runs start on a new STA thread, as frmSetup starts the host and the joiners (AppHost first
-    ''' installs the thread's synchronization context); returns the thread.
-    ''' </summary>
+    ''' <summary>Runs start on a new STA thread with a synchronization context of its own; returns the thread.</summary>
     Public Function StartSta(ByVal start As ThreadStart) As Thread
         Dim t As New Thread(Sub()
                                 ThreadSynchronizationContext.Install()
@@ -61,13 +73,14 @@ Friend Module TestKit
         Return t
     End Function
 
-    ''' <summary>Opens a form on its own STA thread with its own message loop.</summary>
+    ''' <summary>Opens a form on the program's thread, as its windows open theirs.</summary>
     Public Function OpenForm(Of T As Form)(ByVal create As Func(Of T)) As T
+        EnsureStarted()
         Dim made As T = Nothing
-        StartSta(Sub()
-                     made = create()
-                     Application.Run(made)
-                 End Sub)
+        OnUi(OpenForms().First(Function(f) f.Visible AndAlso Not f.IsDisposed), Sub()
+                                                                                   made = create()
+                                                                                   made.Show()
+                                                                               End Sub)
         WaitUntil(Function() made IsNot Nothing AndAlso made.Visible AndAlso made.IsHandleCreated, GetType(T).Name & " to open")
         Return made
     End Function
@@ -199,11 +212,10 @@ Friend Module TestKit
     End Sub
 
     ''' <summary>
-    ''' Joins the copy whose port is the first peer value as nick in the connection mode, as the setup
-    ''' window's Join does; returns the thread it starts.
+    ''' Joins the copy whose port is the first peer value as nick in the connection mode from a setup
+    ''' window; returns the program's thread.
     ''' </summary>
     Public Function StartJoiner(ByVal nick As String, ByVal mode As Integer) As Thread
-        EnsureStarted()
         With AppHost._settings
             .PortNumber = CInt(PeerValues()(0))
             .NickName = nick
@@ -211,7 +223,8 @@ Friend Module TestKit
             .SelectedConnectionMode = mode
             .RSAKeySize = 1024
         End With
-        Return StartSta(AddressOf AppHost.StartByMode)
+        StartFromSetup(False)
+        Return program
     End Function
 
     ''' <summary>Joins as nick in mode 0 (StartJoiner); returns the chat window once it knows the host.</summary>
@@ -243,7 +256,6 @@ Friend Module TestKit
             Dim context As TrayListenerContext = AppHost._mainContext
             AppHost._mainContext = Nothing
             Dim server As Form = OpenForms().OfType(Of frmServerOptions)().FirstOrDefault()
-            ' The window first, on the host's own thread: once the host's loop ends, nothing could close it.
             If server IsNot Nothing Then OnUi(server, Sub()
                                                          server.Close()
                                                          context.ExitThread()
@@ -256,6 +268,7 @@ Friend Module TestKit
             End Try
         Next
         WaitUntil(Function() Not OpenForms().Any(Function(w) w.Visible), "all windows to close")
+        WaitUntil(Function() Not program.IsAlive, "the program to end with its last window")
     End Sub
 
 End Module

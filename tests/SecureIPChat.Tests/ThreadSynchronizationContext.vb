@@ -1,10 +1,11 @@
 Imports System.Threading
 
 ''' <summary>
-''' The synchronization context of one window thread: what background work started on the thread
-''' reports (a BackgroundWorker's progress and completion) runs back on that thread. Under Mono,
-''' WindowsFormsSynchronizationContext posts the reports of every thread to the one thread that
-''' first made one; this one posts through a control made on the thread that installs it.
+''' The synchronization context of one run of the program: what background work started on its thread
+''' reports (a BackgroundWorker's progress and completion) runs back on that thread. A test process
+''' starts the program anew on a new thread once its last window has closed, and under Mono
+''' WindowsFormsSynchronizationContext posts to the one thread that first made one (the first run's);
+''' this one posts through a control made on the thread that installs it.
 ''' </summary>
 Friend NotInheritable Class ThreadSynchronizationContext
     Inherits SynchronizationContext
@@ -12,7 +13,7 @@ Friend NotInheritable Class ThreadSynchronizationContext
     Private ReadOnly _owner As Control
 
     ''' <summary>
-    ''' Installs a context for the current thread. Called first on each thread that makes windows.
+    ''' Installs a context for the current thread. Called first on each thread that runs the program.
     ''' </summary>
     Public Shared Sub Install()
         ' Else Mono's Control constructor puts its own context in place of this one.
