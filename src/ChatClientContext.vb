@@ -352,13 +352,10 @@ Public NotInheritable Class ChatClientContext
 
                                             Me.isConnected = False
 
-                                            ' We are being disconnected, so close the chat window
-                                            If Me.readyToChat Then
-                                                ChatUtilities.RunOnOwnThread(frmGChat, AddressOf frmGChat.Close)
-                                            Else
-                                                keepAlive = False
-                                                Disconnect()
-                                            End If
+                                            ' We are being disconnected: the reader stops, and the chat window closes (onGServerClosed),
+                                            ' shown or not
+                                            keepAlive = False
+                                            Disconnect()
 
 
                                         Case ChatUtilities.MessageCodes.GROUPCHATMESSAGE
