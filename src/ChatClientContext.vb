@@ -15,8 +15,6 @@ Public NotInheritable Class ChatClientContext
     Private keepAlive As Boolean = True
     Private isConnected As Boolean = True
 
-    Private readyToChat As Boolean = False
-
     Private WithEvents BackgroundWorker1 As New BackgroundWorker
     Private WithEvents frmGChat As New frmGroupChat
 
@@ -147,8 +145,6 @@ Public NotInheritable Class ChatClientContext
 
 
                                         Case ChatUtilities.MessageCodes.NICKNAMESET
-                                            Me.readyToChat = True
-
                                             Dim iEncryptedNickname As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
 
                                             Me._nickname = iEncryptedNickname.GetText()

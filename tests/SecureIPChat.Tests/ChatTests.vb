@@ -52,6 +52,33 @@ Public MustInherit Class ChatPair
         Return chat.ConversationBox.GetCharIndexFromPosition(Point.Empty) > 0
     End Function
 
+    ''' <summary>
+    ''' Asserts that the chats run on the thread of owner: Mono's X11 driver keeps one text caret for a
+    ''' copy, which a focus move frees and every window thread draws, so a copy's windows live on one thread.
+    ''' </summary>
+    Friend Shared Sub OnOneThread(ByVal owner As Control, ByVal ParamArray chats As frmChat())
+        Dim oneThread As Boolean? = Nothing
+        OnUi(owner, Sub() oneThread = Not chats.Any(Function(c) c.InvokeRequired))
+        WaitUntil(Function() oneThread.HasValue, "the thread of " & owner.Text)
+        Assert.True(oneThread.Value, "a chat runs on a thread of its own")
+        Threading.Thread.Sleep(2000) ' the hosts send their cipher settings twice after the hand-over
+    End Sub
+
+    ''' <summary>
+    ''' Five rounds, as a user uses two chats at once: click into one chat, send "to [name] [round].", turn
+    ''' the wheel in the other, and wait for its peer's "from [name] [round]." answer.
+    ''' </summary>
+    Friend Shared Sub ChatInTurn(ByVal chats As IList(Of frmChat), ByVal names As String())
+        For i As Integer = 1 To 5
+            For c As Integer = 0 To 1
+                ClickAt(chats(c).MessageToSendBox, New Point(5, 5))
+                Send(chats(c), "to " & names(c) & " " & i & ".")
+                Wheel(chats(1 - c).ConversationBox, 4 + i Mod 2, 3)
+                Shows(chats(c), "from " & names(c) & " " & i & ".")
+            Next
+        Next
+    End Sub
+
     Friend Shared Function Ringing(ByVal video As Boolean, Optional ByVal previous As Form = Nothing) As frmIncomingCall
         Return WaitForForm(Of frmIncomingCall)(Function(f) f IsNot previous AndAlso f.Text = If(video, "Incoming Video Call", "Incoming Voice Call"))
     End Function
@@ -95,27 +122,12 @@ Public Class HostTwoChatsTests
         guest = StartPeer("ChatPeers.Pal", AppHost._settings.PortNumber, "ann", boxUp)
         Dim bobsCopy As Process = StartPeer("ChatPeers.Pal", AppHost._settings.PortNumber, "bob", boxUp)
         Dim chats As frmChat() = {WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: ann", 60), WaitForForm(Of frmChat)(Function(f) f.Text = "Chat with: bob", 60)}
-        Dim names As String() = {"ann", "bob"}
         Dim closed As Integer = 0
         For Each chat As frmChat In chats
             AddHandler chat.FormClosed, Sub() Threading.Interlocked.Increment(closed)
         Next
-        ' Mono's X11 driver keeps one text caret for a copy, which a focus move frees and every window
-        ' thread draws: a host's windows live on one thread.
-        Dim oneThread As Boolean? = Nothing
-        OnUi(server, Sub() oneThread = Not chats(0).InvokeRequired AndAlso Not chats(1).InvokeRequired)
-        WaitUntil(Function() oneThread.HasValue, "the server window's thread")
-        Assert.True(oneThread.Value, "the host's chats run on threads of their own")
-        Threading.Thread.Sleep(2000) ' the host sends its cipher settings twice after the hand-over
-
-        For i As Integer = 1 To 5
-            For c As Integer = 0 To 1
-                ClickAt(chats(c).MessageToSendBox, New Point(5, 5))
-                Send(chats(c), "to " & names(c) & " " & i & ".")
-                Wheel(chats(1 - c).ConversationBox, 4 + i Mod 2, 3)
-                Shows(chats(c), "from " & names(c) & " " & i & ".")
-            Next
-        Next
+        OnOneThread(server, chats)
+        ChatInTurn(chats, {"ann", "bob"})
 
         ' A link the chat cannot open: while its box is up, no lock is held and the other chat goes on.
         Send(chats(0), "see ftp://nowhere")
@@ -167,11 +179,7 @@ Public Class CopyWithTwoChatsTests
     Private Function Join(ByVal name As String, ByVal setup As frmSetup) As frmChat
         Dim port As Integer = FreePort()
         hosts.Add(StartPeer("ChatPeers.Host", port, name))
-        WaitUntil(Function()
-                      Using probe As New Net.Sockets.TcpClient("127.0.0.1", port)
-                          Return True
-                      End Using
-                  End Function, name & " to listen", 60)
+        WaitToListen(port, name & " to listen", 60)
         OnUi(setup, Sub()
                         setup.PortNumberBox.Value = port
                         setup.RemoteHostBox.Text = "127.0.0.1"
@@ -189,22 +197,8 @@ Public Class CopyWithTwoChatsTests
         WaitUntil(Function() chats(0).NewChatButton.Enabled, "the chat to be ready")
         Click(chats(0).NewChatButton)
         chats.Add(Join("h2", WaitForForm(Of frmSetup)()))
-        ' Mono's X11 driver keeps one text caret for a copy, which a focus move frees and every window
-        ' thread draws: a copy's windows live on one thread.
-        Dim oneThread As Boolean? = Nothing
-        OnUi(chats(0), Sub() oneThread = Not chats(1).InvokeRequired)
-        WaitUntil(Function() oneThread.HasValue, "the first chat's thread")
-        Assert.True(oneThread.Value, "the second chat runs on a thread of its own")
-        Threading.Thread.Sleep(2000) ' the hosts send their cipher settings twice after the hand-over
-
-        For i As Integer = 1 To 5
-            For c As Integer = 0 To 1
-                ClickAt(chats(c).MessageToSendBox, New Point(5, 5))
-                ChatPair.Send(chats(c), "to h" & (c + 1) & " " & i & ".")
-                Wheel(chats(1 - c).ConversationBox, 4 + i Mod 2, 3)
-                ChatPair.Shows(chats(c), "from h" & (c + 1) & " " & i & ".")
-            Next
-        Next
+        ChatPair.OnOneThread(chats(0), chats(1))
+        ChatPair.ChatInTurn(chats, {"h1", "h2"})
 
         ' Closing one chat leaves the other chatting; closing the last one ends the copy (CloseAll waits).
         Leave(chats(0))

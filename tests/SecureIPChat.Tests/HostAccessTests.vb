@@ -80,11 +80,7 @@ Public Class SetupWindowTests
         Settle(setup)
         Click(setup.OkButton)
         WaitForForm(Of frmServerOptions)()
-        WaitUntil(Function()
-                      Using probe As New TcpClient("127.0.0.1", port)
-                          Return True
-                      End Using
-                  End Function, "the host to listen on the entered port")
+        WaitToListen(port, "the host to listen on the entered port")
         With AppHost._settings ' the host path keeps the stored join values
             Assert.Equal({"host", CStr(port), "1024", "False", "stored.example", "2"}, {.NickName, CStr(.PortNumber), CStr(.RSAKeySize), CStr(.UPnP), .RemoteHostname, CStr(.SelectedConnectionMode)})
         End With

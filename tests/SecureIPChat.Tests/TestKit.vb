@@ -45,12 +45,16 @@ Friend Module TestKit
         AppHost._settings.PortNumber = FreePort()
         StartFromSetup(True)
         WaitForForm(Of frmServerOptions)()
+        WaitToListen(AppHost._settings.PortNumber, "the host to listen")
+    End Sub
+
+    ''' <summary>Waits until a host on this machine takes connections on port.</summary>
+    Public Sub WaitToListen(ByVal port As Integer, ByVal what As String, Optional ByVal seconds As Integer = 20)
         WaitUntil(Function()
-                      Using probe As New Net.Sockets.TcpClient()
-                          probe.Connect("127.0.0.1", AppHost._settings.PortNumber)
+                      Using probe As New Net.Sockets.TcpClient("127.0.0.1", port)
+                          Return True
                       End Using
-                      Return True
-                  End Function, "the host to listen")
+                  End Function, what, seconds)
     End Sub
 
     Public Function FreePort() As Integer
