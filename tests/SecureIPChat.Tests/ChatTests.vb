@@ -144,6 +144,7 @@ Public Class HostTwoChatsTests
         Shows(chats(1), "pong 2.")
         Assert.Equal("Unable to Open: ftp://nowhere", HostServicesKit.Answer("OK"))
         Send(chats(1), "stop")
+        Shows(chats(1), "done.")
 
         ' End Server, first answered No: nothing ends; then Yes: each chat closes as a user closes it.
         Click(server.EndButton)
@@ -267,8 +268,10 @@ Partial Public Class ChatPeers
                 ChatPair.Send(chat, "pong " & i & ".")
                 If chat.ConversationBox.Text.Contains("stop") Then Exit For
             Next
+            ChatPair.Send(chat, "done.") ' once the last pong has gone; the host ends once this arrives
         End If
         ChatPair.Shows(chat, "Peer has Disconnected...")
+        WaitUntil(Function() chat.MessageToSendBox.Text = String.Empty, "the last message to be sent")
         Leave(chat)
     End Sub
 
