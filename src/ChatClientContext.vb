@@ -197,7 +197,7 @@ Public NotInheritable Class ChatClientContext
 
                                                     ' Room password required
                                                     If AppHost._settings.UserPassword() = String.Empty Then
-                                                        frmGChat.Invoke(New MethodInvoker(Sub() MsgBox("The server requires a password to connect, please update the CONFIG file and supply a password.", MsgBoxStyle.Exclamation)))
+                                                        ChatUtilities.MsgBoxOn(frmGChat, "The server requires a password to connect, please update the CONFIG file and supply a password.", MsgBoxStyle.Exclamation)
                                                         Application.Exit()
                                                     End If
 
@@ -214,7 +214,7 @@ Public NotInheritable Class ChatClientContext
 
                                                     ' Room password required
                                                     If AppHost._settings.UserPassword() = String.Empty Then
-                                                        frmGChat.Invoke(New MethodInvoker(Sub() MsgBox("The server requires a migrated keypair to connect with, please use the ADMIN console to generate and import a migrated keypair into the config file.", MsgBoxStyle.Exclamation)))
+                                                        ChatUtilities.MsgBoxOn(frmGChat, "The server requires a migrated keypair to connect with, please use the ADMIN console to generate and import a migrated keypair into the config file.", MsgBoxStyle.Exclamation)
                                                         Application.Exit()
                                                     End If
 
@@ -229,7 +229,7 @@ Public NotInheritable Class ChatClientContext
                                                 Case Else
 
                                                     ' Show login failed!
-                                                    frmGChat.Invoke(New MethodInvoker(Sub() MsgBox("You supplied a incorrect login!", MsgBoxStyle.Critical)))
+                                                    ChatUtilities.MsgBoxOn(frmGChat, "You supplied a incorrect login!", MsgBoxStyle.Critical)
                                                     sendData(ChatUtilities.MessageCodes.DISCONNECTED, StringLookup.GetString(-930272727))
                                             End Select
 
@@ -248,8 +248,8 @@ Public NotInheritable Class ChatClientContext
                                                 Case StringLookup.GetString(-930270135)
 
                                                     ' This should not really happen, but we should let the user know..
-                                                    frmGChat.Invoke(New MethodInvoker(Sub() MsgBox("The server denied our permission to join rooms." & vbCrLf & vbCrLf & _
-                                                           "This connection will be dropped.", MsgBoxStyle.Exclamation)))
+                                                    ChatUtilities.MsgBoxOn(frmGChat, "The server denied our permission to join rooms." & vbCrLf & vbCrLf & _
+                                                           "This connection will be dropped.", MsgBoxStyle.Exclamation)
                                             End Select
 
 
@@ -292,20 +292,20 @@ Public NotInheritable Class ChatClientContext
                                                 Case StringLookup.GetString(-930269734)
                                                     Select Case Me.authMode
                                                         Case StringLookup.GetString(-930268576)
-                                                            frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)))
+                                                            ChatUtilities.MsgBoxOn(frmGChat, StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)
                                                             keepAlive = False
                                                             Disconnect()
                                                         Case StringLookup.GetString(-930268644)
-                                                            frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930281610), MsgBoxStyle.Exclamation)))
+                                                            ChatUtilities.MsgBoxOn(frmGChat, StringLookup.GetString(-930281610), MsgBoxStyle.Exclamation)
                                                             keepAlive = False
                                                             Disconnect()
                                                         Case String.Empty
-                                                            frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)))
+                                                            ChatUtilities.MsgBoxOn(frmGChat, StringLookup.GetString(-930281581), MsgBoxStyle.Exclamation)
                                                             keepAlive = False
                                                             Disconnect()
                                                     End Select
                                                 Case Else
-                                                    frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930283306), MsgBoxStyle.Exclamation)))
+                                                    ChatUtilities.MsgBoxOn(frmGChat, StringLookup.GetString(-930283306), MsgBoxStyle.Exclamation)
                                                     keepAlive = False
                                                     Disconnect()
                                             End Select
@@ -341,9 +341,9 @@ Public NotInheritable Class ChatClientContext
                                         Case ChatUtilities.MessageCodes.DISCONNECTED
                                             ' Display reason
                                             If iData <> String.Empty Then
-                                                frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930283490) & iData, MsgBoxStyle.Exclamation)))
+                                                ChatUtilities.MsgBoxOn(frmGChat, StringLookup.GetString(-930283490) & iData, MsgBoxStyle.Exclamation)
                                             Else
-                                                frmGChat.Invoke(New MethodInvoker(Sub() MsgBox(StringLookup.GetString(-930283475), MsgBoxStyle.Exclamation)))
+                                                ChatUtilities.MsgBoxOn(frmGChat, StringLookup.GetString(-930283475), MsgBoxStyle.Exclamation)
                                             End If
 
                                             Me.isConnected = False

@@ -45,4 +45,12 @@ Partial Friend Module ChatUtilities
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Shows a message box on the thread that made window, and waits until it is answered: a reader
+    ''' thread makes no windows of its own (all of a copy's windows share one thread under Mono).
+    ''' </summary>
+    Public Sub MsgBoxOn(ByVal window As Control, ByVal prompt As String, ByVal style As MsgBoxStyle)
+        window.Invoke(New MethodInvoker(Sub() MsgBox(prompt, style)))
+    End Sub
+
 End Module

@@ -167,7 +167,7 @@ Public NotInheritable Class ChatSession
                                             Case PublicKeyAuth
                                                 lastAskedAuth = PublicKeyAuth
                                                 If AppHost._settings.UserPassword = String.Empty Then
-                                                    frmCall.Invoke(New MethodInvoker(Sub() MsgBox("Partner requesting authentication via PublicKey, please enter password by opening ESS-Secure and considering that user as trusted friend.", MsgBoxStyle.Exclamation)))
+                                                    MsgBoxOn(frmCall, "Partner requesting authentication via PublicKey, please enter password by opening ESS-Secure and considering that user as trusted friend.", MsgBoxStyle.Exclamation)
                                                     Application.Exit()
                                                 End If
                                                 Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, partnerCheckingKey)
@@ -175,7 +175,7 @@ Public NotInheritable Class ChatSession
                                             Case PasswordAuth
                                                 lastAskedAuth = PasswordAuth
                                                 If AppHost._settings.UserPassword = String.Empty Then
-                                                    frmCall.Invoke(New MethodInvoker(Sub() MsgBox("Partner requesting authentication via Password, please enter password by clicking Settings->Global Settings->Secure Password and assign a password.", MsgBoxStyle.Exclamation)))
+                                                    MsgBoxOn(frmCall, "Partner requesting authentication via Password, please enter password by clicking Settings->Global Settings->Secure Password and assign a password.", MsgBoxStyle.Exclamation)
                                                     Application.Exit()
                                                 End If
 
@@ -184,7 +184,7 @@ Public NotInheritable Class ChatSession
                                                 Dim rms As EncryptedPayload = RsaCrypto.EncryptText(sharedAuth, partnerCheckingKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, rms.GetBase64)
                                             Case Else
-                                                frmCall.Invoke(New MethodInvoker(Sub() MsgBox("Partner is using an unknown validation method to secure communication.", MsgBoxStyle.Critical)))
+                                                MsgBoxOn(frmCall, "Partner is using an unknown validation method to secure communication.", MsgBoxStyle.Critical)
                                                 SendMessage(MessageCodes.DISCONNECTED, "Unable to establish secure communication")
                                         End Select
 
