@@ -69,7 +69,8 @@ Public NotInheritable Class ChatClientContext
                 Catch ex As Exception
                     keepAlive = False
 
-                    BackgroundWorker1.ReportProgress(-2)
+                    ' Told before the reader ends: its end closes the room window, and under Mono a box that window owns vanishes with it
+                    ChatUtilities.MsgBoxOn(frmGChat, StringLookup.GetString(-930283132) & ipAddress & StringLookup.GetString(-930283080), MsgBoxStyle.Exclamation)
                 End Try
 
                 ' If the client is connected
@@ -387,8 +388,7 @@ Public NotInheritable Class ChatClientContext
             ' Stop reading
             keepAlive = False
 
-            ' Send progress changed
-            BackgroundWorker1.ReportProgress(-2)
+            ChatUtilities.MsgBoxOn(frmGChat, StringLookup.GetString(-930283132) & ipAddress & StringLookup.GetString(-930283080), MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
@@ -398,9 +398,6 @@ Public NotInheritable Class ChatClientContext
                 frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
 
                 frmGChat.Show()
-
-            Case -2
-                MsgBox(StringLookup.GetString(-930283132) & ipAddress & StringLookup.GetString(-930283080), MsgBoxStyle.Exclamation)
 
             Case 0
                 Dim iSplit As String() = CStr(e.UserState).Split(ChatUtilities.DefaultSettingsName)

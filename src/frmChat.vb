@@ -1125,12 +1125,12 @@ ConfigWebcam:
             ' Add the received text
             ConversationBox.SelectedText = vbCrLf & "[" & Date.Now.ToShortTimeString & "] " & msg & vbCrLf
 
-            ' Move the caret down one line
-            ConversationBox.Focus()
+            ' Move the caret down one line (the focus moves only in the window that has it: a copy's windows share one)
+            If ContainsFocus Then ConversationBox.Focus()
             ConversationBox.ScrollToCaret()
 
             'Re-define the Original Selection Start, and the Length. Since we are changing the Focus.
-            MessageToSendBox.Focus()
+            If ContainsFocus Then MessageToSendBox.Focus()
             MessageToSendBox.SelectionStart = iOrigSelectionStart
             MessageToSendBox.SelectionLength = iOrigSelectionLength
         Catch ex As Exception
@@ -1160,6 +1160,9 @@ ConfigWebcam:
     End Sub
 
     Private Sub frmConversation_StatusDisconnected(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        For Each owned As Form In OwnedForms ' closed with the chat, as Mono only hides them
+            owned.Close()
+        Next
         If blnChatClientConnectionStarted Then
             Call SendToClient(MessageCodes.DISCONNECTED, "Peer has Disconnected...")
         End If

@@ -323,9 +323,8 @@ Partial Public Class ChatPeers
         Click(guest.VoiceButton)
         Assert.DoesNotContain("plain words", raw.RtbConversation.Text)
 
-        OnUi(guest, Sub() guest.ViewTransmittedDataItem.PerformClick()) ' the item closes the raw data again
-        WaitUntil(Function() Not raw.Visible, "the raw data window to close")
-        Leave(guest)
+        Leave(guest) ' with the raw data open: it closes with the chat, and the copy ends with its last window
+        WaitUntil(Function() raw.IsDisposed AndAlso Not OpenForms().Any(), "the copy to end")
     End Sub
 
 End Class

@@ -65,17 +65,21 @@ Public MustInherit Class ChatPair
     End Sub
 
     ''' <summary>
-    ''' Five rounds, as a user uses two chats at once: click into one chat, send "to [name] [round].", turn
-    ''' the wheel in the other, and wait for its peer's "from [name] [round]." answer.
+    ''' Five rounds, as a user uses two chats at once, each chat typed in in turn: click into its message box,
+    ''' type half of "to [name] [round].", a line arrives in the other chat (its peer's answer to a line sent
+    ''' there), type the rest and Enter; the peer answers "from [name] [round]."; then the wheel in the other chat.
     ''' </summary>
     Friend Shared Sub ChatInTurn(ByVal chats As IList(Of frmChat), ByVal names As String())
         For i As Integer = 1 To 5
-            For c As Integer = 0 To 1
-                ClickAt(chats(c).MessageToSendBox, New Point(5, 5))
-                Send(chats(c), "to " & names(c) & " " & i & ".")
-                Wheel(chats(1 - c).ConversationBox, 4 + i Mod 2, 3)
-                Shows(chats(c), "from " & names(c) & " " & i & ".")
-            Next
+            Dim c As Integer = i Mod 2, other As frmChat = chats(1 - c)
+            ClickAt(chats(c).MessageToSendBox, New Point(5, 5))
+            TypeKeys("to " & names(c) & " ")
+            Send(other, "to " & names(1 - c) & " " & i & ".")
+            Shows(other, "from " & names(1 - c) & " " & i & ".")
+            TypeKeys(i & ".", True)
+            Shows(chats(c), "from " & names(c) & " " & i & ".")
+            Assert.Equal(String.Empty, other.MessageToSendBox.Text)
+            Wheel(other.ConversationBox, 4 + c, 3)
         Next
     End Sub
 

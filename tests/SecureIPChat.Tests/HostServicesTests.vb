@@ -207,6 +207,44 @@ Public Class ChatRoomTests
         Shut(rooms)
     End Sub
 
+    ''' <summary>A room client pointed where no host listens tells its user, and ends once told (RoomPeers.NoHost).</summary>
+    <Fact>
+    Public Sub RoomClientFindingNoHostIsToldAndEnds()
+        PeerPassed(StartPeer("RoomPeers.NoHost", FreePort()))
+    End Sub
+
+    ''' <summary>
+    ''' The host's room view while lines arrive from the room: a selection (Ctrl+A, then a drag), a line, a
+    ''' click in the view; the host lives, and the view shows every line in order.
+    ''' </summary>
+    <Fact>
+    Public Sub RoomViewTakesClicksAfterASelectionAndANewLine()
+        GroupStore.NewChatRoom("vip", "v", "host", True)
+        Dim vip As Group = GroupStore.GetGroups().Find(Function(g) g.Name = "vip")
+        For i As Integer = 1 To 30 ' more than the view shows
+            vip.SendMessageToMembers("joe", "line " & i)
+        Next
+        Dim rooms As frmManageChatRooms = OpenRooms()
+        Pick(rooms, "vip", rooms.btnViewChat)
+        Dim view As frmGroupChat = WaitForForm(Of frmGroupChat)(Function(f) f.CurrentGroup Is vip)
+        Dim box As RichTextBox = view.ConversationBox
+        ClickAt(box, New Point(20, 20))
+        Process.Start("xdotool", "key ctrl+a").WaitForExit()
+        vip.SendMessageToMembers("amy", "line 31") ' as a client's connection posts to the room
+        WaitUntil(Function() Shows("amy: line 31", view), "the new line")
+        ClickAt(box, New Point(20, 20))
+        Process.Start("xdotool", "mousedown 1 mousemove_relative 60 40 mouseup 1").WaitForExit()
+        vip.SendMessageToMembers("joe", "line 32")
+        WaitUntil(Function() Shows("joe: line 32", view), "the next line")
+        ClickAt(box, New Point(30, 30))
+        Wheel(box, 4, 5)
+        Dim shown As String = Nothing
+        OnUi(view, Sub() shown = box.Text)
+        WaitUntil(Function() shown IsNot Nothing, "the view's text")
+        Assert.Equal(Enumerable.Range(1, 32).Select(Function(i) "line " & i), Text.RegularExpressions.Regex.Matches(shown, "line \d+").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Value))
+        Shut(rooms)
+    End Sub
+
     ''' <summary>End Server tells a room client, whose copy ends once its user has read the notice.</summary>
     <Fact>
     Public Sub EndServerTellsRoomClients()
@@ -268,6 +306,14 @@ Public Class RoomPeers
         WaitUntil(Function() ChatRoomTests.Shows("ann", ann), "the members at ann")
         Assert.Equal(StringLookup.GetString(-930283490) & "Peer has Disconnected...", HostServicesKit.Answer("OK"))
         WaitUntil(Function() ann.IsDisposed AndAlso Not client.IsAlive, "the room window and the copy to end")
+    End Sub
+
+    <PeerFact>
+    Public Sub NoHost()
+        client = StartJoiner("ann", 2)
+        Dim ok As Button = WaitForForm(Of Form)(Function(f) f.GetType().Name = "MessageBoxForm").Controls.OfType(Of Button)().First()
+        ClickAt(ok, New Point(ok.Width \ 2, ok.Height \ 2)) ' as its user does, so only a box on screen is answered
+        WaitUntil(Function() Not client.IsAlive, "the room client to end")
     End Sub
 
     <PeerFact>

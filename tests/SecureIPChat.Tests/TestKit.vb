@@ -144,6 +144,12 @@ Friend Module TestKit
         Process.Start("xdotool", String.Format("click --repeat {0} --delay 40 {1}", steps, button)).WaitForExit()
     End Sub
 
+    ''' <summary>Types text as its user does, into the window that has the keyboard (real X key events), then Enter if asked.</summary>
+    Public Sub TypeKeys(ByVal text As String, Optional ByVal enter As Boolean = False)
+        Process.Start("xdotool", "type --delay 30 """ & text & """").WaitForExit()
+        If enter Then Process.Start("xdotool", "key Return").WaitForExit()
+    End Sub
+
     ''' <summary>
     ''' Clicks into a box at a point of its own as its user does: raises its window (there is no window
     ''' manager to do it: xdotool raises the X window that Mono puts around the form's own), then points
