@@ -236,12 +236,8 @@ Public Class ChatRoomTests
         Process.Start("xdotool", "mousedown 1 mousemove_relative 60 40 mouseup 1").WaitForExit()
         vip.SendMessageToMembers("joe", "line 32")
         WaitUntil(Function() Shows("joe: line 32", view), "the next line")
-        ClickAt(box, New Point(30, 30))
         Wheel(box, 4, 5)
-        Dim shown As String = Nothing
-        OnUi(view, Sub() shown = box.Text)
-        WaitUntil(Function() shown IsNot Nothing, "the view's text")
-        Assert.Equal(Enumerable.Range(1, 32).Select(Function(i) "line " & i), Text.RegularExpressions.Regex.Matches(shown, "line \d+").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Value))
+        Assert.Equal(vip.MessageLog, box.Text) ' every line, in order
         Shut(rooms)
     End Sub
 
