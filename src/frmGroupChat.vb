@@ -76,7 +76,7 @@ Public Class frmGroupChat
 
     Private Sub ShowGroupLog()
         If _currentGroup Is Nothing Then Exit Sub
-        ConversationBox.SelectionLength = 0 ' Mono's Text setter reads a selection into the text it replaces
+        ConversationBox.Select(0, 0) ' Mono's Text setter reads a selection into the text it replaces
         ConversationBox.Text = _currentGroup.MessageLog
         ConversationBox.SelectionStart = ConversationBox.TextLength
         ConversationBox.ScrollToCaret()

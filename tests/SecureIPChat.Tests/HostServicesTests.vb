@@ -214,7 +214,7 @@ Public Class ChatRoomTests
     End Sub
 
     ''' <summary>
-    ''' The host's room view while lines arrive from the room: a selection (Ctrl+A, then a drag), a line, a
+    ''' The host's room view while lines arrive from the room: a selection (Ctrl+A, then Shift+Up), a line, a
     ''' click in the view; the host lives, and the view shows every line in order.
     ''' </summary>
     <Fact>
@@ -232,8 +232,8 @@ Public Class ChatRoomTests
         Process.Start("xdotool", "key ctrl+a").WaitForExit()
         vip.SendMessageToMembers("amy", "line 31") ' as a client's connection posts to the room
         WaitUntil(Function() Shows("amy: line 31", view), "the new line")
-        ClickAt(box, New Point(20, 20))
-        Process.Start("xdotool", "mousedown 1 mousemove_relative 60 40 mouseup 1").WaitForExit()
+        ClickAt(box, New Point(200, 250)) ' then a selection upwards, which Mono anchors at its end
+        Process.Start("xdotool", "key shift+Up shift+Up shift+Up").WaitForExit()
         vip.SendMessageToMembers("joe", "line 32")
         WaitUntil(Function() Shows("joe: line 32", view), "the next line")
         Wheel(box, 4, 5)
