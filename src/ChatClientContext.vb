@@ -200,6 +200,7 @@ Public NotInheritable Class ChatClientContext
                                                     If AppHost._settings.UserPassword() = String.Empty Then
                                                         ChatUtilities.MsgBoxOn(frmGChat, "The server requires a password to connect, please update the CONFIG file and supply a password.", MsgBoxStyle.Exclamation)
                                                         Application.Exit()
+                                                        Exit Select
                                                     End If
 
                                                     ' Encrypt password with publickey to generate AUTH
@@ -217,6 +218,7 @@ Public NotInheritable Class ChatClientContext
                                                     If AppHost._settings.UserPassword() = String.Empty Then
                                                         ChatUtilities.MsgBoxOn(frmGChat, "The server requires a migrated keypair to connect with, please use the ADMIN console to generate and import a migrated keypair into the config file.", MsgBoxStyle.Exclamation)
                                                         Application.Exit()
+                                                        Exit Select
                                                     End If
 
                                                     Dim _ChallengeChain As String = AppHost._settings.NickName() & ChatUtilities.DefaultSettingsName & AppHost._settings.UserPassword()
@@ -374,8 +376,14 @@ Public NotInheritable Class ChatClientContext
                                     iBufferOverflowMessage = iBufferOverflowMessage.Remove(0, iSpacerIndex + ChatUtilities.DefaultLogName.Length)
                                     iSpacerIndex = iBufferOverflowMessage.IndexOf(ChatUtilities.DefaultLogName)
                                 End While
+                            Else
+                                ' The server has closed the connection without a word
+                                Throw New System.IO.EndOfStreamException()
                             End If
                         Catch ex As Exception
+                            ' Told, unless the user closed the room (closeChat), before the reader ends and closes the room window
+                            If keepAlive Then ChatUtilities.MsgBoxOn(frmGChat, StringLookup.GetString(-930283475), MsgBoxStyle.Exclamation)
+
                             ' Stop reading
                             keepAlive = False
 
@@ -434,12 +442,12 @@ look:
                                 iStartFromConfig = True
                             Else
                                 ' Decline access
-                                Dim iDecline As EncryptedPayload = RsaCrypto.EncryptText(StringLookup.GetString(-930271225), keypair.Publickey)
+                                Dim iDecline As EncryptedPayload = RsaCrypto.EncryptText(StringLookup.GetString(-930271225), Me.userPublickey)
                                 sendData(ChatUtilities.MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, iDecline.GetBase64)
 
                                 ' Dont proceed, disconnect
-                                Disconnect()
                                 keepAlive = False
+                                Disconnect()
                             End If
                         End If
 
@@ -536,7 +544,7 @@ look:
 
     Public Sub Disconnect()
         Try
-            If Not IsNothing(_client) AndAlso _client.Connected Then _client.Close()
+            If Not IsNothing(_client) Then _client.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -586,8 +594,8 @@ look:
             sendData(ChatUtilities.MessageCodes.DISCONNECTED, StringLookup.GetString(-930283253))
         End If
 
-        Disconnect()
         keepAlive = False
+        Disconnect()
     End Sub
 
     Private Sub sendPrivMessage(ByVal sText As String) Handles frmGChat.SendMessage

@@ -169,6 +169,7 @@ Public NotInheritable Class ChatSession
                                                 If AppHost._settings.UserPassword = String.Empty Then
                                                     MsgBoxOn(frmCall, "Partner requesting authentication via PublicKey, please enter password by opening ESS-Secure and considering that user as trusted friend.", MsgBoxStyle.Exclamation)
                                                     Application.Exit()
+                                                    Exit Select
                                                 End If
                                                 Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, partnerCheckingKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, ams.GetBase64)
@@ -177,6 +178,7 @@ Public NotInheritable Class ChatSession
                                                 If AppHost._settings.UserPassword = String.Empty Then
                                                     MsgBoxOn(frmCall, "Partner requesting authentication via Password, please enter password by clicking Settings->Global Settings->Secure Password and assign a password.", MsgBoxStyle.Exclamation)
                                                     Application.Exit()
+                                                    Exit Select
                                                 End If
 
 
@@ -189,7 +191,7 @@ Public NotInheritable Class ChatSession
                                         End Select
 
                                     Case MessageCodes.AUDIOREQUESTRESPONSE
-                                        If ConnectionEstablished = False Then Return
+                                        If ConnectionEstablished = False Then Exit Select
                                         If content = "ACCEPT" Then
                                             Me.BackgroundWorker1.ReportProgress(8)
                                             audioAccepted = True
@@ -222,6 +224,9 @@ Public NotInheritable Class ChatSession
                                 message = message.Remove(0, index + DefaultLogName.Length)
                                 index = message.IndexOf(DefaultLogName)
                             Loop
+                        Else
+                            'the other side has closed the connection
+                            mthBool = False
                         End If
                     Catch ex As Exception
                         mthBool = False
@@ -284,7 +289,7 @@ AskForKeyFile:
                             decryptedkey = newKeyDiag.KeyTextBox.Text
                             KeyAquired = True
                         Else
-                            Dim allertMessage As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", MyKeys.Publickey)
+                            Dim allertMessage As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", partnerCheckingKey)
                             SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, allertMessage.GetBase64)
                             Disconnect()
                             mthBool = False
@@ -333,7 +338,7 @@ CryptStart:
 
     Public Sub Disconnect()
         Try
-            If Not IsNothing(Client) AndAlso Client.Connected Then
+            If Not IsNothing(Client) Then
                 Client.Close()
             End If
         Catch ex As Exception

@@ -254,11 +254,11 @@ Partial Friend Module ChatUtilities
     ''' </summary>
     ''' <param name="fName">The name of the file.</param>
     ''' <returns>An integer containing the size of the file in bytes.</returns>
-    Public Function GetFileSize(ByVal fName As String) As Integer
+    Public Function GetFileSize(ByVal fName As String) As Long
         If IO.File.Exists(fName) Then
             Dim fInfo As New IO.FileInfo(fName)
             Dim numBytes = fInfo.Length
-            Return CInt(numBytes)
+            Return numBytes
         Else
             Return 0
         End If
@@ -299,7 +299,7 @@ Partial Friend Module ChatUtilities
     ''' </summary>
     ''' <param name="FileSize">An integer containing the file size in bytes.</param>
     ''' <returns>A text string containing the file size properly formatted.</returns>
-    Public Function FormatFileSize(ByRef FileSize As Integer) As String
+    Public Function FormatFileSize(ByRef FileSize As Long) As String
         Select Case FileSize
             Case Is > 1073741824     'GB
                 Dim GB As Double = FileSize / 1024 / 1024 / 1024

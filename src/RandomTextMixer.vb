@@ -30,11 +30,12 @@ Public NotInheritable Class RandomTextMixer
             Dim dblSingle As Single = NextRandomSingle()
             Dim next16 As Int16 = -1
             ' A nonzero difficulty replaces the random value with difficulty * i / 6, so the
-            ' output repeats between calls. Difficulty 3 at i = 1 gives 0.5.
+            ' output repeats between calls. Difficulty 3 at i = 1 gives 0.5; a value above 1 reads as
+            ' 0.[its digits]. A negative index draws a random value instead.
             If Not dblDifficulty = 0 Then
                 dblSingle = dblDifficulty * i / 3 / 2
                 If dblSingle > 1 Then
-                    Dim strSingle As String = "0" & System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator & CStr(dblSingle)
+                    Dim strSingle As String = "0" & System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator & CStr(dblSingle).Replace(System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator, String.Empty)
                     Single.TryParse(strSingle, dblSingle)
                 End If
             End If
@@ -43,6 +44,7 @@ Public NotInheritable Class RandomTextMixer
             If CInt(dblSingle * 111) Mod 2 = 0 Then
                 While next16 < 0
                     next16 = Convert.ToInt16(Me.chrFirst.GetUpperBound(0) * dblSingle)
+                    If next16 < 0 Then dblSingle = NextRandomSingle()
                 End While
                 Dim nextChar As String = CStr(Me.chrFirst(next16))
                 If CInt(next16 * dblSingle * 99) Mod 2 <> 0 Then
@@ -53,6 +55,7 @@ Public NotInheritable Class RandomTextMixer
             Else
                 While next16 < 0
                     next16 = Convert.ToInt16(Me.chrSecond.GetUpperBound(0) * dblSingle)
+                    If next16 < 0 Then dblSingle = NextRandomSingle()
                 End While
                 sString.Append(Me.chrSecond(next16))
             End If

@@ -20,9 +20,10 @@ Public NotInheritable Class RsaCrypto
     Public Shared Function EncryptData(ByVal data As Byte(), ByVal publicKeyXml As String) As EncryptedPayload
         Dim result As EncryptedPayload
         Try
-            Dim rsa As New RSACryptoServiceProvider()
-            rsa.FromXmlString(publicKeyXml)
-            result = New EncryptedPayload(EncryptData(data, rsa.ExportParameters(False), False))
+            Using rsa As New RSACryptoServiceProvider()
+                rsa.FromXmlString(publicKeyXml)
+                result = New EncryptedPayload(EncryptData(data, rsa.ExportParameters(False), False))
+            End Using
         Catch ex As Exception
             Throw New Exception(StringLookup.GetString(-930252682) & ex.Message, ex)
         End Try
@@ -33,9 +34,10 @@ Public NotInheritable Class RsaCrypto
         Dim result As EncryptedPayload
         Try
             Dim payload As EncryptedPayload
-            Dim rsa As New RSACryptoServiceProvider()
-            rsa.FromXmlString(privateKeyXml)
-            payload = New EncryptedPayload(DecryptData(data, rsa.ExportParameters(True), False))
+            Using rsa As New RSACryptoServiceProvider()
+                rsa.FromXmlString(privateKeyXml)
+                payload = New EncryptedPayload(DecryptData(data, rsa.ExportParameters(True), False))
+            End Using
             result = payload
         Catch ex As Exception
             Throw New Exception(StringLookup.GetString(-930252691) & ex.Message, ex)

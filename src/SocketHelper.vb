@@ -12,7 +12,7 @@ Public NotInheritable Class SocketHelper
         Dim remoteSocket As Socket = CType(socketProperty.GetValue(tcp.GetStream(), Nothing), Socket)
         remote = remoteSocket.RemoteEndPoint
         parts = remote.ToString().Split(":"c)
-        result = New HostEndpoint(parts(0), parts(1))
+        result = New HostEndpoint(String.Join(":", parts, 0, parts.Length - 1), parts(parts.Length - 1)) ' an IPv6 address holds colons too
         Return result
     End Function
 

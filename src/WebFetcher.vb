@@ -13,8 +13,12 @@ Public NotInheritable Class WebFetcher
             Dim request As HttpWebRequest = CType(WebRequest.Create(serviceUrl & page), HttpWebRequest)
             request.CookieContainer = cookies
             webResponse = CType(request.GetResponse(), HttpWebResponse)
-            reader = New StreamReader(webResponse.GetResponseStream())
-            content = reader.ReadToEnd().Trim()
+            Using webResponse
+                reader = New StreamReader(webResponse.GetResponseStream())
+                Using reader
+                    content = reader.ReadToEnd().Trim()
+                End Using
+            End Using
             FetchPage = content
         Catch
             FetchPage = "Error: " & Err.Description & "."

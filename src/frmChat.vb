@@ -50,14 +50,14 @@ Public Class frmChat
     Private blnReceivingFile As Boolean = False
     Private strFileNameBeingReceived As String = String.Empty
     Private strFileSaveDirectory As String = String.Empty
-    Private intFileSizeInBytes As Integer = 0
+    Private intFileSizeInBytes As Long = 0
     Private strFilePathPlusName As String = String.Empty
 
     Private msFileNameBeingSent As String = String.Empty
 
     Private blnSendingFile As Boolean = False
     Private blnSendingAudio As Boolean = False
-    Private intTotalAudioBytesTransferred As Integer = 0
+    Private intTotalAudioBytesTransferred As Long = 0
 
     Private ChatNetworkInterface As SocketHelper.HostEndpoint
 
@@ -193,6 +193,12 @@ Public Class frmChat
                         End If
                         Select Case eMessageCode
 
+                            Case MessageCodes.DISCONNECTED
+                                blnContinueChatThread = False 'The other side leaves: nothing more is read.
+
+                            Case MessageCodes.SCREENSHAREBEGIN
+                                frmSrcLoaded = True 'Its first picture follows at once, before the window opens.
+
                             Case MessageCodes.DATAFILETRANSFER
                                 If blnReceivingFile Then
                                     Dim decryptedFileData() As Byte = AppHost._cipher.DecryptToBytes(strPayLoad, strLastEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
@@ -214,7 +220,7 @@ Public Class frmChat
                                 If frmSrcLoaded Then
                                     Dim decryptedFileData() As Byte = AppHost._cipher.DecryptToBytes(strPayLoad, strLastEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
                                     Dim ScreenImage As Bitmap = AppHost._registry.BytesToImage(decryptedFileData)
-                                    ChatUtilities.RunOnOwnThread(frmScr, Sub() frmScr.PictureBox1.Image = ScreenImage)
+                                    ChatUtilities.RunOnOwnThread(Me, Sub() frmScr.PictureBox1.Image = ScreenImage) 'Queued behind SCREENSHAREBEGIN, which opens frmScr.
                                     Call SendToClient(MessageCodes.SCREENSHAREDATANEXT, String.Empty)
                                 End If
 
@@ -252,6 +258,9 @@ Public Class frmChat
                         iTerminatingCharacterLocation = msChatClientInputBuffer.IndexOf(ChatUtilities.DefaultLogName)
                     End While
 
+                Else 'The other side has closed the connection without a word.
+                    blnContinueChatThread = False
+                    BackgroundWorker1.ReportProgress(-1)
                 End If
             Catch ex As Exception 'Catch Everything.
                 ChatUtilities.AppendLogEntry("ErrorLog", "Problem in BackgroundWorker1_DoWork Sub:" & ex.Message)
@@ -366,7 +375,7 @@ get4PasswordAnswer:
                                             ChallengeAnswerFilePath = NewAuthRequestFrm.KeyTextBox.Text
                                             BoolRetrievedAnswer = True
                                         Case Else
-                                            Dim EncryptedMessage As EncryptedPayload = RsaCrypto.EncryptText("DisplayServerMessageCancel", MyKeyPair.Publickey)
+                                            Dim EncryptedMessage As EncryptedPayload = RsaCrypto.EncryptText("DisplayServerMessageCancel", OtherSidePublicKey)
                                             Call SendToClient(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, EncryptedMessage.GetBase64())
                                     End Select
 
@@ -624,7 +633,7 @@ GotChallengeAnswer:
                                     Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
                                     Dim arrMyHelperFunction As String() = MyHelperFunction.GetText().Split(ChatUtilities.DefaultSettingsName)
                                     Dim strIncomingFileName As String = arrMyHelperFunction(0)
-                                    Dim intIncomingFileSize As Integer = arrMyHelperFunction(1)
+                                    Dim intIncomingFileSize As Long = arrMyHelperFunction(1)
 
                                     DisplayMessage(Color.Green, OtherSideNickName & " want's to send you a File: " & strIncomingFileName)
                                     SendFileButton.Enabled = False
@@ -639,6 +648,7 @@ GotChallengeAnswer:
                                         intFileSizeInBytes = intIncomingFileSize
                                         strFileSaveDirectory = frmIFT.strSaveDirectory
                                         strFilePathPlusName = strFileSaveDirectory & Path.GetFileName(strFileNameBeingReceived)
+                                        My.Computer.FileSystem.WriteAllBytes(strFilePathPlusName, New Byte() {}, False) 'A file of that name is replaced.
                                         Call SendToClient(MessageCodes.TRANSFERFILEREQUESTRESPONSE, "ACCEPTED")
                                         DisplayMessage(Color.Black, "Your Accepted the Transfer of File: " & strIncomingFileName)
                                         DisplayMessage(Color.Black, "Please Wait, Data Transfer in Progress...")
@@ -905,12 +915,12 @@ ConfigWebcam:
             blnSendingFile = True
             ChatUtilities.RunOnOwnThread(Me, Sub() SendFileButton.Enabled = False)
             Call DisplayMessage(Color.Black, "Please Wait, Data Transfer in Progress...")
-            Dim lastBufferIndex As Integer
+            Dim lastBufferIndex As Long
             Dim dataBuffer As List(Of Byte)
             Dim fsFile As New FileStream(strFilePathPlusName, FileMode.Open, FileAccess.Read)
             dataBuffer = New List(Of Byte)
             lastBufferIndex = 0
-            For bufferIndex As Integer = 0 To fsFile.Length - 1
+            For bufferIndex As Long = 0 To fsFile.Length - 1
                 dataBuffer.Add(fsFile.ReadByte)
 
                 'Sending the data every 8192 bytes read.
@@ -1167,7 +1177,7 @@ ConfigWebcam:
             Call SendToClient(MessageCodes.DISCONNECTED, "Peer has Disconnected...")
         End If
         Try
-            If IsNothing(cTcp) = False AndAlso cTcp.Connected = True Then cTcp.Close()
+            If IsNothing(cTcp) = False Then cTcp.Close()
         Catch ex As Exception
         End Try
     End Sub
@@ -1274,7 +1284,7 @@ ConfigWebcam:
         If ofdFileToSend.ShowDialog = Windows.Forms.DialogResult.OK Then
             strFilePathPlusName = ofdFileToSend.FileName
             Dim fiCheck As FileInfo
-            Dim iBytes As Integer
+            Dim iBytes As Long
             Dim encryptedFileObjectRequest As EncryptedPayload
             Dim sFileName As String = ofdFileToSend.SafeFileName
             strFileNameBeingReceived = sFileName

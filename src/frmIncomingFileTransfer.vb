@@ -5,7 +5,7 @@ Public Class frmIncomingFileTransfer
     ''' </summary>
     Public strSaveDirectory As String = String.Empty
 
-    Public Sub New(ByVal fileName As String, ByVal size As Integer)
+    Public Sub New(ByVal fileName As String, ByVal size As Long)
         ' This call is required by the designer.
         InitializeComponent()
 

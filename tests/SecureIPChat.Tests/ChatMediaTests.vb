@@ -20,6 +20,7 @@ Public Class ChatFileTests
     <Fact>
     Public Sub FileArrivesWholeInTheChosenFolder()
         Dim folder As String = NewFolder()
+        File.WriteAllText(Path.Combine(folder, "sample.bin"), "an older file of that name")
         Connect("SendFile")
         Dim incoming As frmIncomingFileTransfer = WaitForForm(Of frmIncomingFileTransfer)()
         Assert.Equal("[guest] is sending you a File!", incoming.GetInfoLabel.Text)
@@ -37,7 +38,9 @@ Public Class ChatFileTests
     <Fact>
     Public Sub DeclinedFileIsNotSent()
         Connect("SendUnwantedFile")
-        Click(WaitForForm(Of frmIncomingFileTransfer)().DeclineButton)
+        Dim incoming As frmIncomingFileTransfer = WaitForForm(Of frmIncomingFileTransfer)()
+        Assert.Equal("Size: 3.00 GB", incoming.FileSizeLabel.Text)
+        Click(incoming.DeclineButton)
         Shows(host, "Your Declined the Transfer of File: unwanted.txt")
         WaitUntil(Function() host.SendFileButton.Enabled, "Send File to be usable after Decline")
         Send(host, "not wanted")
@@ -84,6 +87,9 @@ Public Class ChatScreenTests
     <Fact>
     Public Sub SharedScreenArrivesAsAPicture()
         Connect("ShareScreen")
+        ' The guest shares on "share" while the host's window thread is busy: the share's notice and first picture are read together.
+        Send(host, "share")
+        OnUi(host, Sub() Thread.Sleep(3000))
         Dim picture As frmPicture = WaitForForm(Of frmPicture)()
         WaitUntil(Function() picture.PictureBox1.Image IsNot Nothing, "the shared screen")
         Assert.Equal(Screen.PrimaryScreen.Bounds.Size, picture.PictureBox1.Image.Size)
@@ -201,6 +207,9 @@ Partial Public Class ChatPeers
     Public Sub SendUnwantedFile()
         Dim source As String = Path.Combine(ChatFileTests.NewFolder(), "unwanted.txt")
         File.WriteAllText(source, "not wanted")
+        Using sparse As New FileStream(source, FileMode.Open) ' above 2 GB
+            sparse.SetLength(3L * 1024 * 1024 * 1024)
+        End Using
         Dim guest As frmChat = Join()
         SendFile(guest, source)
         ChatPair.Shows(guest, "host didn't accept the file transfer.")
@@ -248,6 +257,7 @@ Partial Public Class ChatPeers
     <PeerFact>
     Public Sub ShareScreen()
         Dim guest As frmChat = Join()
+        ChatPair.Shows(guest, "share")
         Click(guest.ShareScreenButton)
         ChatPair.Shows(guest, "seen")
         Click(guest.ShareScreenButton)

@@ -295,6 +295,38 @@ Public Class FramingTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Each kind of joiner whose host closes the connection without a word stops reading: the chat shows
+    ''' that it is disconnected, the call window closes, the room client is told and its room window closes.
+    ''' </summary>
+    <Fact>
+    Public Sub JoinersStopWhenTheHostClosesWithoutAWord()
+        Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        AppHost._settings.PortNumber = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        AppHost._settings.RemoteHostname = "127.0.0.1"
+        For mode As Integer = 0 To 2
+            AppHost._settings.SelectedConnectionMode = mode
+            StartFromSetup(False)
+            Dim joiner As TcpClient = listener.AcceptTcpClient()
+            Select Case mode
+                Case 0
+                    Dim chat As frmChat = WaitForForm(Of frmChat)()
+                    joiner.Close()
+                    WaitUntil(Function() chat.Text.EndsWith("(Disconnected)"), "the chat to show it is disconnected")
+                Case 1
+                    Dim caller As frmDirectVoiceCall = WaitForForm(Of frmDirectVoiceCall)()
+                    joiner.Close()
+                    WaitUntil(Function() caller.IsDisposed, "the call window to close")
+                Case 2
+                    joiner.Close()
+                    Assert.Equal(StringLookup.GetString(-930283475), HostServicesKit.Answer("OK"))
+                    WaitUntil(Function() Not OpenForms().OfType(Of frmGroupChat)().Any(), "the room window to close")
+            End Select
+        Next
+        listener.Stop()
+    End Sub
+
 End Class
 
 ''' <summary>The joining side of the setup, sign-in and account tests, each run in a copy of its own.</summary>

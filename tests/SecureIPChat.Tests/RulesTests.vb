@@ -49,6 +49,20 @@ Public Class RulesTests
     End Sub
 
     <Fact>
+    Public Sub MixerWithADifficultyAboveOneOrBelowZeroStillMixes()
+        Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+        Dim mixer As New RandomTextMixer()
+        mixer.SetFirstSource("abc")
+        mixer.SetSecondSource("xyz")
+        mixer.SetRepeatCount(12)
+        ' From the seventh character on, difficulty 1 scales above 1.
+        Assert.Equal("xxxxaa", mixer.Generate(1).Substring(6))
+        Dim negative As Tasks.Task(Of String) = Tasks.Task.Run(Function() mixer.Generate(-1))
+        Assert.True(negative.Wait(5000), "a negative difficulty hangs")
+        Assert.Matches("^[abcABCxyz]{12}$", negative.Result)
+    End Sub
+
+    <Fact>
     Public Sub PrivateAddressRanges()
         For Each inside As String In {"10.1.2.3", "127.0.0.1", "172.16.0.1", "172.31.255.255", "192.168.1.20"}
             Assert.True(ChatUtilities.IsPrivateAddress(inside), inside)
@@ -70,6 +84,10 @@ Public Class RulesTests
         Dim file As String = IO.Path.GetTempFileName()
         IO.File.WriteAllBytes(file, New Byte(2047) {})
         Assert.Equal("2.00 KB", ChatUtilities.FormatFileSize(file))
+        Using sparse As New IO.FileStream(file, IO.FileMode.Open) ' a file above 2 GB, as a transfer may offer
+            sparse.SetLength(3L * 1024 * 1024 * 1024)
+        End Using
+        Assert.Equal("3.00 GB", ChatUtilities.FormatFileSize(ChatUtilities.GetFileSize(file)))
         IO.File.Delete(file)
         Assert.Equal("File not found", ChatUtilities.FormatFileSize(file))
     End Sub
