@@ -82,7 +82,7 @@ Public NotInheritable Class AppDataPaths
                                    account = {user, String.Empty, String.Empty, String.Empty, String.Empty}
                                    users.Add(account)
                                End If
-                               account(1) = ChatUtilities.ComputeSha1Hex(password)
+                               If password <> String.Empty OrElse account(1) = String.Empty Then account(1) = ChatUtilities.ComputeSha1Hex(password) ' left empty, an account keeps its password
                                account(2) = useKey.ToString()
                                account(3) = Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(key))
                                Return True

@@ -217,6 +217,7 @@ Public NotInheritable Class ChatSession
                                         mthBool = False
                                     Case MessageCodes.DISCONNECTED
                                         RunOnOwnThread(frmCall, Sub() frmCall.CallStateLabel.Text = "Disconnected: " & content)
+                                        MsgBoxOn(frmCall, "Disconnected: " & content, MsgBoxStyle.Exclamation) 'told before the host closes the connection, which closes the call window
                                 End Select
 
                                 Me.BackgroundWorker1.ReportProgress(0, received)

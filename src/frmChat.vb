@@ -648,6 +648,7 @@ GotChallengeAnswer:
                                         intFileSizeInBytes = intIncomingFileSize
                                         strFileSaveDirectory = frmIFT.strSaveDirectory
                                         strFilePathPlusName = strFileSaveDirectory & Path.GetFileName(strFileNameBeingReceived)
+                                        Directory.CreateDirectory(strFileSaveDirectory) 'A folder typed in that isn't there yet is made.
                                         My.Computer.FileSystem.WriteAllBytes(strFilePathPlusName, New Byte() {}, False) 'A file of that name is replaced.
                                         Call SendToClient(MessageCodes.TRANSFERFILEREQUESTRESPONSE, "ACCEPTED")
                                         DisplayMessage(Color.Black, "Your Accepted the Transfer of File: " & strIncomingFileName)

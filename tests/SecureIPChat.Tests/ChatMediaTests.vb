@@ -32,6 +32,12 @@ Public Class ChatFileTests
         Assert.Equal(Sample(200000), File.ReadAllBytes(Path.Combine(folder, "sample.bin")))
         WaitUntil(Function() host.SendFileButton.Enabled, "Send File to be usable again")
         Send(host, "got it")
+        ' Sent again, into a folder typed in that isn't there yet.
+        incoming = WaitForForm(Of frmIncomingFileTransfer)()
+        SetText(incoming.SaveFolderTextBox, Path.Combine(folder, "new"))
+        Click(incoming.AcceptFileButton)
+        WaitUntil(Function() host.SendFileButton.Enabled AndAlso File.Exists(Path.Combine(folder, "new", "sample.bin")), "the file sent again")
+        Assert.Equal(Sample(200000), File.ReadAllBytes(Path.Combine(folder, "new", "sample.bin")))
         Shows(host, "You were Poked by: guest.")
     End Sub
 
@@ -198,6 +204,8 @@ Partial Public Class ChatPeers
         ChatPair.Shows(guest, "Transfer File: sample.bin Completed Successfully.")
         WaitUntil(Function() guest.SendFileButton.Enabled, "Send File to be usable again")
         ChatPair.Shows(guest, "got it")
+        SendFile(guest, source)
+        WaitUntil(Function() Text.RegularExpressions.Regex.Matches(guest.ConversationBox.Text, "Completed Successfully").Count = 2, "the file sent again")
         Click(guest.btnSendPage)
         ChatPair.Shows(guest, "You Poked: host.")
         Leave(guest)

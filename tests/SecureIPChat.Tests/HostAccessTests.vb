@@ -208,6 +208,12 @@ Public Class AccountTests
         Assert.Equal(key, reloaded.GetCredentialsDomain("alice", True))
         Assert.True(reloaded.SignupVerifyMatch("alice", "pw2"))
         Assert.False(reloaded.SignupVerifyMatch("alice", "pw1"))
+        dialog = Press(auth, auth.ChangePasswordButton, "alice") ' only the key flag changes: the password box is left empty
+        OnUi(dialog, Sub() dialog.UseKeyCheck.Checked = False)
+        Settle(dialog)
+        Click(dialog.OkButton)
+        WaitUntil(Function() Not reloaded.GetCredentialsAdminFlag("alice", True), "the key flag to be cleared")
+        Assert.True(reloaded.SignupVerifyMatch("alice", "pw2"))
 
         Press(auth, auth.DeleteButton, "alice")
         AnswerMessageBox("No")
@@ -296,11 +302,12 @@ Public Class FramingTests
     End Sub
 
     ''' <summary>
-    ''' Each kind of joiner whose host closes the connection without a word stops reading: the chat shows
-    ''' that it is disconnected, the call window closes, the room client is told and its room window closes.
+    ''' Each kind of joiner whose host closes the connection stops reading: the chat shows that it is
+    ''' disconnected, the caller is told the host's reason and its call window closes, the room client
+    ''' is told and its room window closes.
     ''' </summary>
     <Fact>
-    Public Sub JoinersStopWhenTheHostClosesWithoutAWord()
+    Public Sub JoinersStopWhenTheHostClosesTheConnection()
         Dim listener As New TcpListener(Net.IPAddress.Loopback, 0)
         listener.Start()
         AppHost._settings.PortNumber = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
@@ -316,7 +323,9 @@ Public Class FramingTests
                     WaitUntil(Function() chat.Text.EndsWith("(Disconnected)"), "the chat to show it is disconnected")
                 Case 1
                     Dim caller As frmDirectVoiceCall = WaitForForm(Of frmDirectVoiceCall)()
+                    Write(joiner.GetStream(), ChatUtilities.MessageCodes.DISCONNECTED.ToString() & sep & "Goodbye!" & fin)
                     joiner.Close()
+                    Assert.Equal("Disconnected: Goodbye!", HostServicesKit.Answer("OK"))
                     WaitUntil(Function() caller.IsDisposed, "the call window to close")
                 Case 2
                     joiner.Close()
