@@ -36,7 +36,7 @@ Public Class ChatFileTests
         incoming = WaitForForm(Of frmIncomingFileTransfer)()
         SetText(incoming.SaveFolderTextBox, Path.Combine(folder, "new"))
         Click(incoming.AcceptFileButton)
-        WaitUntil(Function() host.SendFileButton.Enabled AndAlso File.Exists(Path.Combine(folder, "new", "sample.bin")), "the file sent again")
+        WaitUntil(Function() Text.RegularExpressions.Regex.Matches(host.ConversationBox.Text, "Completed Successfully").Count = 2, "the file sent again")
         Assert.Equal(Sample(200000), File.ReadAllBytes(Path.Combine(folder, "new", "sample.bin")))
         Shows(host, "You were Poked by: guest.")
     End Sub
