@@ -35,7 +35,8 @@ Public NotInheritable Class RandomTextMixer
             If Not dblDifficulty = 0 Then
                 dblSingle = dblDifficulty * i / 3 / 2
                 If dblSingle > 1 Then
-                    Dim strSingle As String = "0" & System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator & CStr(dblSingle).Replace(System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator, String.Empty)
+                    Dim separator As String = System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator
+                    Dim strSingle As String = "0" & separator & CStr(dblSingle).Replace(separator, String.Empty)
                     Single.TryParse(strSingle, dblSingle)
                 End If
             End If
