@@ -106,7 +106,7 @@ Public NotInheritable Class ChatClientContext
                             If iLength > 0 Then
                                 ' Add bytes read to BufferOverflowMessage, convert to string then check buffer
                                 iBufferOverflowMessage &= Encoding.ASCII.GetString(iReceiveBuffer, 0, iLength)
-                                iSpacerIndex = iBufferOverflowMessage.IndexOf(ChatUtilities.DefaultLogName)
+                                iSpacerIndex = iBufferOverflowMessage.IndexOf(ChatUtilities.MessageTerminator)
 
                                 ' Begin processing packets, loop until spacer Is Not found (-1)
                                 While (iSpacerIndex <> -1)
@@ -114,7 +114,7 @@ Public NotInheritable Class ChatClientContext
                                     iMessage = iBufferOverflowMessage.Substring(0, iSpacerIndex)
 
                                     ' Split the packet into the message code and the data
-                                    iPacketArray = iMessage.Split(ChatUtilities.DefaultSettingsName)
+                                    iPacketArray = iMessage.Split(ChatUtilities.FieldSeparator)
                                     iPacket = iPacketArray(0)
                                     iData = iPacketArray(1)
 
@@ -137,9 +137,9 @@ Public NotInheritable Class ChatClientContext
                                                 Me.rijndaelKeySize = 44
                                             End Try
 
-                                            Dim iGreeting As String = keypair.Publickey & ChatUtilities.DefaultSettingsName & _
-                                                                    AppHost._settings.GetClientVersion() & ChatUtilities.DefaultSettingsName & _
-                                                                    65 & ChatUtilities.DefaultSettingsName & _
+                                            Dim iGreeting As String = keypair.Publickey & ChatUtilities.FieldSeparator & _
+                                                                    AppHost._settings.GetClientVersion() & ChatUtilities.FieldSeparator & _
+                                                                    65 & ChatUtilities.FieldSeparator & _
                                                                     2
 
                                             Me.sendData(ChatUtilities.MessageCodes.GREETINGRESPONSE, iGreeting)
@@ -221,7 +221,7 @@ Public NotInheritable Class ChatClientContext
                                                         Exit Select
                                                     End If
 
-                                                    Dim _ChallengeChain As String = AppHost._settings.NickName() & ChatUtilities.DefaultSettingsName & AppHost._settings.UserPassword()
+                                                    Dim _ChallengeChain As String = AppHost._settings.NickName() & ChatUtilities.FieldSeparator & AppHost._settings.UserPassword()
 
                                                     ' Encrypt password with publickey to generate AUTH
                                                     Dim iMyPassword As EncryptedPayload = RsaCrypto.EncryptText(_ChallengeChain, Me.userPublickey)
@@ -259,7 +259,7 @@ Public NotInheritable Class ChatClientContext
                                         Case ChatUtilities.MessageCodes.GROUPLISTGETRESPONSE
                                             Dim _sData As String = encData(iData)
 
-                                            Dim _RoomArray() As String = _sData.Split(ChatUtilities.DefaultSettingsName)
+                                            Dim _RoomArray() As String = _sData.Split(ChatUtilities.FieldSeparator)
 
                                             Me.groupList.Clear()
 
@@ -318,7 +318,7 @@ Public NotInheritable Class ChatClientContext
                                             Dim sData As String = encData(iData)
 
                                             ' Get names in room
-                                            Dim _NamesArray() As String = sData.Split(ChatUtilities.DefaultSettingsName)
+                                            Dim _NamesArray() As String = sData.Split(ChatUtilities.FieldSeparator)
 
                                             Dim inRoom As String = String.Empty
                                             For Each _Name As String In _NamesArray
@@ -360,8 +360,8 @@ Public NotInheritable Class ChatClientContext
                                         Case ChatUtilities.MessageCodes.GROUPCHATMESSAGE
                                             Dim _GMSGEncrypted As String = encData(iData)
 
-                                            iFrom = _GMSGEncrypted.Split(ChatUtilities.DefaultSettingsName)(0)
-                                            Dim iText As String = _GMSGEncrypted.Split(ChatUtilities.DefaultSettingsName)(1)
+                                            iFrom = _GMSGEncrypted.Split(ChatUtilities.FieldSeparator)(0)
+                                            Dim iText As String = _GMSGEncrypted.Split(ChatUtilities.FieldSeparator)(1)
 
                                             Dim iChatLine As String = iFrom & StringLookup.GetString(-930270809) & iText
 
@@ -373,8 +373,8 @@ Public NotInheritable Class ChatClientContext
                                     BackgroundWorker1.ReportProgress(0, iMessage)
 
                                     'Remove processed packet from buffer
-                                    iBufferOverflowMessage = iBufferOverflowMessage.Remove(0, iSpacerIndex + ChatUtilities.DefaultLogName.Length)
-                                    iSpacerIndex = iBufferOverflowMessage.IndexOf(ChatUtilities.DefaultLogName)
+                                    iBufferOverflowMessage = iBufferOverflowMessage.Remove(0, iSpacerIndex + ChatUtilities.MessageTerminator.Length)
+                                    iSpacerIndex = iBufferOverflowMessage.IndexOf(ChatUtilities.MessageTerminator)
                                 End While
                             Else
                                 ' The server has closed the connection without a word
@@ -408,7 +408,7 @@ Public NotInheritable Class ChatClientContext
                 frmGChat.Show()
 
             Case 0
-                Dim iSplit As String() = CStr(e.UserState).Split(ChatUtilities.DefaultSettingsName)
+                Dim iSplit As String() = CStr(e.UserState).Split(ChatUtilities.FieldSeparator)
                 Dim iCode As String = iSplit(0)
                 Dim iData As String = iSplit(1)
 
@@ -497,7 +497,7 @@ look:
             Case DialogResult.OK
                 Me.currentRoom = iRoomJoinDlgBox.GetCmbGroup.Text
 
-                Dim iJoinRoom As String = iRoomJoinDlgBox.GetCmbGroup.Text & ChatUtilities.DefaultSettingsName & iRoomJoinDlgBox.GetTxtPassword.Text
+                Dim iJoinRoom As String = iRoomJoinDlgBox.GetCmbGroup.Text & ChatUtilities.FieldSeparator & iRoomJoinDlgBox.GetTxtPassword.Text
                 Dim iEncryptJoinRoomAndPassword As EncryptedPayload = RsaCrypto.EncryptText(iJoinRoom, Me.userPublickey)
 
                 ' join room
@@ -525,7 +525,7 @@ look:
     Private Function sendData(ByVal pCode As ChatUtilities.MessageCodes, ByVal data As String) As Boolean
         Try
 
-            Dim iPacket As Byte() = Encoding.ASCII.GetBytes(pCode.ToString & ChatUtilities.DefaultSettingsName & data & ChatUtilities.DefaultLogName)
+            Dim iPacket As Byte() = Encoding.ASCII.GetBytes(pCode.ToString & ChatUtilities.FieldSeparator & data & ChatUtilities.MessageTerminator)
             _client.GetStream.BeginWrite(iPacket, 0, iPacket.Length, New AsyncCallback(AddressOf packetSendComplete), _client.GetStream)
 
             Return True

@@ -63,17 +63,17 @@ Public NotInheritable Class ChatConnectionContext
             _status = ChatUtilities.ConnectionState.Greeting
             _remoteEndpoint = SocketHelper.GetRemoteEndpoint(_client)
             _keypair = Keypair.CreateNewKeys()
-            SendData(MessageCodes.GREETING, _keypair.Publickey & ChatUtilities.DefaultSettingsName & AppHost._settings.RSAKeySize & ChatUtilities.DefaultSettingsName & 65)
+            SendData(MessageCodes.GREETING, _keypair.Publickey & ChatUtilities.FieldSeparator & AppHost._settings.RSAKeySize & ChatUtilities.FieldSeparator & 65)
             BackgroundWorker1.ReportProgress(1, tmrGreetingTimeout)
 
             While _status <> ChatUtilities.ConnectionState.Disconnected
                 count = _client.GetStream().Read(buffer, 0, buffer.Length)
                 If count = 0 Then Exit While
                 _receiveBuffer &= System.Text.Encoding.ASCII.GetString(buffer, 0, count)
-                index = _receiveBuffer.IndexOf(ChatUtilities.DefaultLogName)
+                index = _receiveBuffer.IndexOf(ChatUtilities.MessageTerminator)
                 While index <> -1
-                    parts = _receiveBuffer.Substring(0, index).Split(ChatUtilities.DefaultSettingsName)
-                    _receiveBuffer = _receiveBuffer.Remove(0, index + ChatUtilities.DefaultLogName.Length)
+                    parts = _receiveBuffer.Substring(0, index).Split(ChatUtilities.FieldSeparator)
+                    _receiveBuffer = _receiveBuffer.Remove(0, index + ChatUtilities.MessageTerminator.Length)
                     code = CType([Enum].Parse(GetType(MessageCodes), parts(0).ToUpper()), MessageCodes)
 
                     ' Handshake messages count only before authentication, all others only after it.
@@ -107,7 +107,7 @@ Public NotInheritable Class ChatConnectionContext
                                         FailAuthentication("FAILED AUTHENTICATION: " & _remoteEndpoint.ToDisplayString() & " Presented an Incorrect Challenge Phrase.")
                                     End If
                                 Else
-                                    Dim credentials() As String = answer.Split(ChatUtilities.DefaultSettingsName)
+                                    Dim credentials() As String = answer.Split(ChatUtilities.FieldSeparator)
                                     If credentials.Length < 2 OrElse Not AppHost._services.SignupVerifyMatch(credentials(0), credentials(1)) Then
                                         FailAuthentication("FAILED AUTHENTICATION: " & _remoteEndpoint.ToDisplayString() & " Presented an Incorrect Server Password: " & credentials(0))
                                     ElseIf AppHost._services.GetCredentialsAdminFlag(credentials(0), True) Then
@@ -158,10 +158,10 @@ Public NotInheritable Class ChatConnectionContext
 
                             Case MessageCodes.GROUPLISTGETREQUEST
                                 Dim rooms As IEnumerable(Of String) = AppHost._groupDirectory.GetPublicGroups().Select(Function(g) g.Name)
-                                SendData(MessageCodes.GROUPLISTGETRESPONSE, EncryptMessage(String.Join(ChatUtilities.DefaultSettingsName, rooms)))
+                                SendData(MessageCodes.GROUPLISTGETRESPONSE, EncryptMessage(String.Join(ChatUtilities.FieldSeparator, rooms)))
 
                             Case MessageCodes.GROUPJOINREQUEST
-                                Dim join() As String = RsaDecrypt(parts(1)).Split(ChatUtilities.DefaultSettingsName)
+                                Dim join() As String = RsaDecrypt(parts(1)).Split(ChatUtilities.FieldSeparator)
                                 Dim room As Group = GroupStore.GetGroups().Find(Function(g) g.Name = join(0))
                                 Dim result As Integer
                                 If room Is Nothing Then
@@ -178,7 +178,7 @@ Public NotInheritable Class ChatConnectionContext
                                 SendData(MessageCodes.GROUPJOINREQUESTRESPONSE, StringLookup.GetString(result))
 
                             Case MessageCodes.GROUPMEMBERLISTGETREQUEST
-                                SendData(MessageCodes.GROUPMEMBERLISTGETREQUESTRESPONSE, EncryptMessage(String.Join(ChatUtilities.DefaultSettingsName, _group.Members.MemberList)))
+                                SendData(MessageCodes.GROUPMEMBERLISTGETREQUESTRESPONSE, EncryptMessage(String.Join(ChatUtilities.FieldSeparator, _group.Members.MemberList)))
 
                             Case MessageCodes.GROUPCHATMESSAGESENDREQUEST
                                 _group.SendMessageToMembers(_nickname, AppHost._cipher.DecryptString(parts(1), _remoteSessionKey, _saltValue, 256, _iterations, _initVector, "SHA1"))
@@ -187,7 +187,7 @@ Public NotInheritable Class ChatConnectionContext
 
                     ' A chat window client now belongs to frmChat: read nothing more.
                     If _kind = 0 AndAlso _authenticated Then Return
-                    index = _receiveBuffer.IndexOf(ChatUtilities.DefaultLogName)
+                    index = _receiveBuffer.IndexOf(ChatUtilities.MessageTerminator)
                 End While
             End While
         Catch ex As Exception
@@ -281,7 +281,7 @@ Public NotInheritable Class ChatConnectionContext
     ''' A closed socket drops the message.
     ''' </summary>
     Public Sub SendData(ByVal code As Integer, ByVal data As String)
-        Dim bytes() As Byte = System.Text.Encoding.ASCII.GetBytes(CType(code, MessageCodes).ToString() & ChatUtilities.DefaultSettingsName & data & ChatUtilities.DefaultLogName)
+        Dim bytes() As Byte = System.Text.Encoding.ASCII.GetBytes(CType(code, MessageCodes).ToString() & ChatUtilities.FieldSeparator & data & ChatUtilities.MessageTerminator)
         Try
             SyncLock _writeLock
                 _client.GetStream().Write(bytes, 0, bytes.Length)

@@ -101,11 +101,11 @@ Public NotInheritable Class ChatSession
                         Dim byteCount As Integer = Client.GetStream.Read(buffer, 0, buffer.Length)
                         If byteCount > 0 Then
                             message += System.Text.Encoding.ASCII.GetString(buffer, 0, byteCount)
-                            Dim index As Integer = message.IndexOf(DefaultLogName)
+                            Dim index As Integer = message.IndexOf(MessageTerminator)
                             Do Until index = -1
                                 'remove each command from the message
                                 Dim received As String = message.Substring(0, index)
-                                Dim message_Split() As String = received.Split(CChar(DefaultSettingsName))
+                                Dim message_Split() As String = received.Split(CChar(FieldSeparator))
                                 Dim code As String = message_Split(0)
                                 Dim content As String = message_Split(1)
                                 Select Case CType([Enum].Parse(GetType(MessageCodes), code.ToUpper), MessageCodes)
@@ -120,7 +120,7 @@ Public NotInheritable Class ChatSession
                                         Catch ex As Exception
                                             foreignAlgorithyProtoSize = 44
                                         End Try
-                                        myMes = MyKeys.Publickey & DefaultSettingsName & AppHost._settings.PortNumber & DefaultSettingsName & 65 & DefaultSettingsName & 1
+                                        myMes = MyKeys.Publickey & FieldSeparator & AppHost._settings.PortNumber & FieldSeparator & 65 & FieldSeparator & 1
                                         SendMessage(MessageCodes.GREETINGRESPONSE, myMes)
                                     Case MessageCodes.NICKNAMESET
                                         ConnectionEstablished = True
@@ -182,7 +182,7 @@ Public NotInheritable Class ChatSession
                                                 End If
 
 
-                                                Dim sharedAuth As String = AppHost._settings.NickName & DefaultSettingsName & AppHost._settings.UserPassword
+                                                Dim sharedAuth As String = AppHost._settings.NickName & FieldSeparator & AppHost._settings.UserPassword
                                                 Dim rms As EncryptedPayload = RsaCrypto.EncryptText(sharedAuth, partnerCheckingKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, rms.GetBase64)
                                             Case Else
@@ -222,8 +222,8 @@ Public NotInheritable Class ChatSession
 
                                 Me.BackgroundWorker1.ReportProgress(0, received)
                                 'remove the command from the buffer
-                                message = message.Remove(0, index + DefaultLogName.Length)
-                                index = message.IndexOf(DefaultLogName)
+                                message = message.Remove(0, index + MessageTerminator.Length)
+                                index = message.IndexOf(MessageTerminator)
                             Loop
                         Else
                             'the other side has closed the connection
@@ -263,7 +263,7 @@ Public NotInheritable Class ChatSession
                 Dim tmpCode As String
                 Dim tmpContent As String
                 'Searching the command and the content for each auth_msg
-                aSplitReceived = tmpMessageReceived.Split(CChar(DefaultSettingsName))
+                aSplitReceived = tmpMessageReceived.Split(CChar(FieldSeparator))
                 tmpCode = aSplitReceived(0)
                 tmpContent = aSplitReceived(1)
                 'Verifying the command received from the server and react
@@ -320,7 +320,7 @@ CryptStart:
     Private Function SendMessage(ByVal command As MessageCodes, ByVal message As String) As Boolean
         Dim result As Boolean = False
         Try
-            Dim msg As Byte() = System.Text.Encoding.ASCII.GetBytes(command.ToString & DefaultSettingsName & message & DefaultLogName)
+            Dim msg As Byte() = System.Text.Encoding.ASCII.GetBytes(command.ToString & FieldSeparator & message & MessageTerminator)
             Client.GetStream().BeginWrite(msg, 0, msg.Length, AddressOf CallBack, Client.GetStream())
             result = True
         Catch ex As Exception

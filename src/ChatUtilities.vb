@@ -9,8 +9,8 @@ Partial Friend Module ChatUtilities
     ''' <summary>
     ''' Separates the fields of a message. A control character, so no Base64 payload, key or text can hold it.
     ''' </summary>
-    Public DefaultSettingsName As String = ChrW(31)
-    Public DefaultLogName As String = StringLookup.GetString(-930270825)
+    Public FieldSeparator As String = ChrW(31)
+    Public MessageTerminator As String = StringLookup.GetString(-930270825)
 
     Private ReadOnly LogLock As New Object
 

@@ -70,7 +70,7 @@ Public Class Group
   Public Sub SendMessageToMembers(ByVal FromNick As String, ByVal Message As String)
     If objGroupMembers.MemberList.Count > 0 Then
       For i As Integer = 0 To objGroupMembers.MemberList.Count - 1
-        Dim sg As String = FromNick & ChatUtilities.DefaultSettingsName & Message
+        Dim sg As String = FromNick & ChatUtilities.FieldSeparator & Message
         Dim enc_sg As String = objGroupMembers.MemberCPObject(i).EncryptMessage(sg)
         Dim sock As TcpClient = objGroupMembers.MemberCPObject(i)._client
         If IsNothing(sock) = False Then

@@ -178,13 +178,13 @@ Public Class frmChat
                 iBytesFromNetworkStream = cTcp.GetStream().Read(ChatClientInputBuffer, 0, ChatClientInputBuffer.Length)
                 If iBytesFromNetworkStream > 0 Then 'Data has been Read.
                     msChatClientInputBuffer &= System.Text.Encoding.ASCII.GetString(ChatClientInputBuffer, 0, iBytesFromNetworkStream)
-                    iTerminatingCharacterLocation = msChatClientInputBuffer.IndexOf(ChatUtilities.DefaultLogName)
+                    iTerminatingCharacterLocation = msChatClientInputBuffer.IndexOf(ChatUtilities.MessageTerminator)
 
                     'Process the networkstream into its seperate components.
                     While iTerminatingCharacterLocation <> -1
                         'Get Message from string with the terminating character removed.
                         msFirstSplitMessage = msChatClientInputBuffer.Substring(0, iTerminatingCharacterLocation)
-                        splitString = msFirstSplitMessage.Split(ChatUtilities.DefaultSettingsName)
+                        splitString = msFirstSplitMessage.Split(ChatUtilities.FieldSeparator)
                         strMessageCode = splitString(0)
                         strPayLoad = splitString(1)
                         eMessageCode = CType([Enum].Parse(GetType(MessageCodes), strMessageCode.ToUpper()), MessageCodes)
@@ -254,8 +254,8 @@ Public Class frmChat
                         Call BackgroundWorker1.ReportProgress(0, msFirstSplitMessage)
 
                         'Since the string could still be longer than one loop, resetting the string and endingCharLocation.
-                        msChatClientInputBuffer = msChatClientInputBuffer.Remove(0, iTerminatingCharacterLocation + ChatUtilities.DefaultLogName.Length)
-                        iTerminatingCharacterLocation = msChatClientInputBuffer.IndexOf(ChatUtilities.DefaultLogName)
+                        msChatClientInputBuffer = msChatClientInputBuffer.Remove(0, iTerminatingCharacterLocation + ChatUtilities.MessageTerminator.Length)
+                        iTerminatingCharacterLocation = msChatClientInputBuffer.IndexOf(ChatUtilities.MessageTerminator)
                     End While
 
                 Else 'The other side has closed the connection without a word.
@@ -292,7 +292,7 @@ Public Class frmChat
                 If Not IsNothing(e.UserState) AndAlso TypeOf e.UserState Is String Then
 
                     Dim sMsgFromBuffer As String = CStr(e.UserState)
-                    Dim arResults() As String = sMsgFromBuffer.Split(ChatUtilities.DefaultSettingsName)
+                    Dim arResults() As String = sMsgFromBuffer.Split(ChatUtilities.FieldSeparator)
                     If arResults.Length >= 2 Then
                         Dim sMessageCode As String = arResults(0)
                         Dim sMsgParameter As String = arResults(1)
@@ -317,7 +317,7 @@ Public Class frmChat
                                         OtherSideBuildNumber = 44
                                     End Try
 
-                                    Dim strResponse As String = MyKeyPair.Publickey & ChatUtilities.DefaultSettingsName & AppHost._settings.RSAKeySize & ChatUtilities.DefaultSettingsName & 65 & ChatUtilities.DefaultSettingsName & 0
+                                    Dim strResponse As String = MyKeyPair.Publickey & ChatUtilities.FieldSeparator & AppHost._settings.RSAKeySize & ChatUtilities.FieldSeparator & 65 & ChatUtilities.FieldSeparator & 0
                                     Call SendToClient(MessageCodes.GREETINGRESPONSE, strResponse)
 
                                 Case MessageCodes.GREETINGRESPONSE
@@ -519,7 +519,7 @@ GotChallengeAnswer:
                                             If AppHost._settings.UserPassword = String.Empty Then
                                                 Call DisplayMessage(Color.Red, "Notice:  Returning Empty Handed. Your not Sending an Alias!")
                                             End If
-                                            Dim tmp As String = strMyNickName & ChatUtilities.DefaultSettingsName & AppHost._settings.UserPassword
+                                            Dim tmp As String = strMyNickName & ChatUtilities.FieldSeparator & AppHost._settings.UserPassword
                                             Dim m As EncryptedPayload = RsaCrypto.EncryptText(tmp, OtherSidePublicKey)
                                             Call SendToClient(MessageCodes.AUTHRESPONSE, m.GetBase64())
 
@@ -553,7 +553,7 @@ GotChallengeAnswer:
 
                                         Case "ServerOnly"
                                             Dim SenderMessageString As String = SenderMessage.GetText()
-                                            Dim SenderMessageArray As String() = SenderMessageString.Split(ChatUtilities.DefaultSettingsName)
+                                            Dim SenderMessageArray As String() = SenderMessageString.Split(ChatUtilities.FieldSeparator)
 
                                             If SenderMessageArray.Length >= 2 Then
 
@@ -588,7 +588,7 @@ GotChallengeAnswer:
                                         Case "ServerOnly"
                                             Dim SenderMessage As Byte() = Convert.FromBase64String(sMsgParameter)
                                             Dim RecipientMessage As EncryptedPayload = RsaCrypto.DecryptData(SenderMessage, MyKeyPair.PrivateKey)
-                                            Dim PasswordRequestArray() As String = RecipientMessage.GetText().Split(ChatUtilities.DefaultSettingsName)
+                                            Dim PasswordRequestArray() As String = RecipientMessage.GetText().Split(ChatUtilities.FieldSeparator)
 
                                             Dim strOldPassword As String = PasswordRequestArray(0)
                                             Dim strNewPassword As String = PasswordRequestArray(1)
@@ -631,7 +631,7 @@ GotChallengeAnswer:
 
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
                                     Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    Dim arrMyHelperFunction As String() = MyHelperFunction.GetText().Split(ChatUtilities.DefaultSettingsName)
+                                    Dim arrMyHelperFunction As String() = MyHelperFunction.GetText().Split(ChatUtilities.FieldSeparator)
                                     Dim strIncomingFileName As String = arrMyHelperFunction(0)
                                     Dim intIncomingFileSize As Long = arrMyHelperFunction(1)
 
@@ -1000,7 +1000,7 @@ ConfigWebcam:
             If blnFormTDLoaded Then
                 frmTD.DisplayMessage("SENDING:" & messageCode.ToString & ": " & value)
             End If
-            Dim byteData() As Byte = System.Text.Encoding.ASCII.GetBytes(messageCode.ToString & ChatUtilities.DefaultSettingsName & value & ChatUtilities.DefaultLogName)
+            Dim byteData() As Byte = System.Text.Encoding.ASCII.GetBytes(messageCode.ToString & ChatUtilities.FieldSeparator & value & ChatUtilities.MessageTerminator)
             cTcp.GetStream.BeginWrite(byteData, 0, byteData.Length, AddressOf MyWriteCallBack, cTcp.GetStream).AsyncWaitHandle.WaitOne() 'Waits until written, so a notice sent before closing gets there.
 
             Return True
@@ -1215,7 +1215,7 @@ ConfigWebcam:
             Dim frmCMSP As frmChangeMyPassword = New frmChangeMyPassword()
             frmCMSP.Owner = Me
             If frmCMSP.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                Dim ot As String = strMyNickName & ChatUtilities.DefaultSettingsName & frmCMSP.txtChangeSignupPassword.Text & ChatUtilities.DefaultSettingsName & frmCMSP.txtChangeSignupEmailAddress.Text
+                Dim ot As String = strMyNickName & ChatUtilities.FieldSeparator & frmCMSP.txtChangeSignupPassword.Text & ChatUtilities.FieldSeparator & frmCMSP.txtChangeSignupEmailAddress.Text
                 Dim m As EncryptedPayload = RsaCrypto.EncryptText(ot, OtherSidePublicKey)
                 Call SendToClient(MessageCodes.PASSWORDCHANGEREQUEST, m.GetBase64())
             End If
@@ -1291,7 +1291,7 @@ ConfigWebcam:
             strFileNameBeingReceived = sFileName
             fiCheck = New FileInfo(strFilePathPlusName)
             iBytes = fiCheck.Length
-            Dim ObfuscatedMessage As String = sFileName & ChatUtilities.DefaultSettingsName & iBytes
+            Dim ObfuscatedMessage As String = sFileName & ChatUtilities.FieldSeparator & iBytes
             encryptedFileObjectRequest = RsaCrypto.EncryptText(ObfuscatedMessage, OtherSidePublicKey)
             Call SendToClient(MessageCodes.TRANSFERFILEREQUEST, encryptedFileObjectRequest.GetBase64())
             DisplayMessage(Color.Black, "You are requesting to send the File: " & sFileName)

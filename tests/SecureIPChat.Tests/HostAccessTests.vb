@@ -240,7 +240,7 @@ End Class
 Public Class FramingTests
     Implements IDisposable
 
-    Private ReadOnly sep As String = ChatUtilities.DefaultSettingsName, fin As String = ChatUtilities.DefaultLogName
+    Private ReadOnly sep As String = ChatUtilities.FieldSeparator, fin As String = ChatUtilities.MessageTerminator
     Private pending As String = String.Empty
 
     Public Sub New()
