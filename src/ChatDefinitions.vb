@@ -1,6 +1,5 @@
 ''' <summary>
-''' The second part of ChatUtilities: the log subject, connection states, authentication modes and
-''' window updates from other threads.
+''' ChatUtilities' log subject, connection states and window updates from other threads.
 ''' </summary>
 Partial Friend Module ChatUtilities
 
@@ -18,16 +17,6 @@ Partial Friend Module ChatUtilities
         Authenticating
         Connected
     End Enum
-
-    ''' <summary>
-    ''' AUTHREQUEST value asking for the password alone.
-    ''' </summary>
-    Public Const PublicKeyAuth As String = authtype.Password
-
-    ''' <summary>
-    ''' AUTHREQUEST value asking for nick and password.
-    ''' </summary>
-    Public Const PasswordAuth As String = authtype.Credentials
 
     ''' <summary>
     ''' Runs an update of a window on the thread that made it (under Mono a control may be touched only

@@ -164,8 +164,8 @@ Public NotInheritable Class ChatSession
                                     Case MessageCodes.AUTHREQUEST
                                         RunOnOwnThread(frmCall, Sub() frmCall.CallStateLabel.Text = "ESS-Secure Password Chat with ")
                                         Select Case content
-                                            Case PublicKeyAuth
-                                                lastAskedAuth = PublicKeyAuth
+                                            Case authtype.Password
+                                                lastAskedAuth = authtype.Password
                                                 If AppHost._settings.UserPassword = String.Empty Then
                                                     MsgBoxOn(frmCall, "Partner requesting authentication via PublicKey, please enter password by opening ESS-Secure and considering that user as trusted friend.", MsgBoxStyle.Exclamation)
                                                     Application.Exit()
@@ -173,8 +173,8 @@ Public NotInheritable Class ChatSession
                                                 End If
                                                 Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, partnerCheckingKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, ams.GetBase64)
-                                            Case PasswordAuth
-                                                lastAskedAuth = PasswordAuth
+                                            Case authtype.Credentials
+                                                lastAskedAuth = authtype.Credentials
                                                 If AppHost._settings.UserPassword = String.Empty Then
                                                     MsgBoxOn(frmCall, "Partner requesting authentication via Password, please enter password by clicking Settings->Global Settings->Secure Password and assign a password.", MsgBoxStyle.Exclamation)
                                                     Application.Exit()

@@ -338,12 +338,12 @@ Public Class frmChat
                                     End Try
 
                                     Select Case AppHost._settings.AuthType
-                                        Case "AllowAnyAlias"
-                                            Call SendToClient(MessageCodes.AUTHREQUEST, "AllowAnyAlias")
+                                        Case authtype.Password
+                                            Call SendToClient(MessageCodes.AUTHREQUEST, authtype.Password)
                                             AuthTimer.Interval = 20000
                                             AuthTimer.Enabled = True
-                                        Case "ServerOnly"
-                                            Call SendToClient(MessageCodes.AUTHREQUEST, "ServerOnly")
+                                        Case authtype.Credentials
+                                            Call SendToClient(MessageCodes.AUTHREQUEST, authtype.Credentials)
                                             AuthTimer.Interval = 20000
                                             AuthTimer.Enabled = True
                                         Case Else
@@ -394,7 +394,7 @@ GotChallengeAnswer:
 
                                 Case MessageCodes.NICKNAMESET
                                     If blnIncomingConnection AndAlso Not blnAuthenticated AndAlso
-                                        (AppHost._settings.AuthType = "AllowAnyAlias" OrElse AppHost._settings.AuthType = "ServerOnly") Then
+                                        (AppHost._settings.AuthType = authtype.Password OrElse AppHost._settings.AuthType = authtype.Credentials) Then
                                         Exit Select
                                     End If
 
@@ -504,8 +504,8 @@ GotChallengeAnswer:
 
                                 Case MessageCodes.AUTHREQUEST
                                     Select Case sMsgParameter
-                                        Case "AllowAnyAlias"
-                                            strMyAuthType = "AllowAnyAlias"
+                                        Case authtype.Password
+                                            strMyAuthType = authtype.Password
 
                                             If AppHost._settings.UserPassword = String.Empty Then
                                                 Call DisplayMessage(Color.Red, "Notice:  Returning Empty Handed. Your not Sending an Alias!")
@@ -513,8 +513,8 @@ GotChallengeAnswer:
                                             Dim m As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, OtherSidePublicKey)
                                             Call SendToClient(MessageCodes.AUTHRESPONSE, m.GetBase64())
 
-                                        Case "ServerOnly"
-                                            strMyAuthType = "ServerOnly"
+                                        Case authtype.Credentials
+                                            strMyAuthType = authtype.Credentials
 
                                             If AppHost._settings.UserPassword = String.Empty Then
                                                 Call DisplayMessage(Color.Red, "Notice:  Returning Empty Handed. Your not Sending an Alias!")
@@ -537,7 +537,7 @@ GotChallengeAnswer:
 
                                     Select Case AppHost._settings.AuthType
 
-                                        Case "AllowAnyAlias"
+                                        Case authtype.Password
                                             If SenderMessage.GetText() = AppHost._settings.ReplyPhrase Then
                                                 AuthTimer.Enabled = False
                                                 blnAuthenticated = True
@@ -551,7 +551,7 @@ GotChallengeAnswer:
                                                 Me.Close()
                                             End If
 
-                                        Case "ServerOnly"
+                                        Case authtype.Credentials
                                             Dim SenderMessageString As String = SenderMessage.GetText()
                                             Dim SenderMessageArray As String() = SenderMessageString.Split(ChatUtilities.FieldSeparator)
 
@@ -585,7 +585,7 @@ GotChallengeAnswer:
                                     End If
 
                                     Select Case AppHost._settings.AuthType
-                                        Case "ServerOnly"
+                                        Case authtype.Credentials
                                             Dim SenderMessage As Byte() = Convert.FromBase64String(sMsgParameter)
                                             Dim RecipientMessage As EncryptedPayload = RsaCrypto.DecryptData(SenderMessage, MyKeyPair.PrivateKey)
                                             Dim PasswordRequestArray() As String = RecipientMessage.GetText().Split(ChatUtilities.FieldSeparator)
@@ -1211,7 +1211,7 @@ ConfigWebcam:
     End Sub
 
     Private Sub ChangeMyServerPasswordToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChangePasswordItem.Click
-        If strMyAuthType = "ServerOnly" Then
+        If strMyAuthType = authtype.Credentials Then
             Dim frmCMSP As frmChangeMyPassword = New frmChangeMyPassword()
             frmCMSP.Owner = Me
             If frmCMSP.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
