@@ -75,7 +75,7 @@ Public NotInheritable Class AppDataPaths
         Return _lastError
     End Function
 
-    Public Function SetSaveCredentials(ByVal user As String, ByVal password As String, ByVal key As String, ByVal useKey As Boolean) As Boolean
+    Public Function SaveCredentials(ByVal user As String, ByVal password As String, ByVal key As String, ByVal useKey As Boolean) As Boolean
         Return ChangeUsers(Function(users)
                                Dim account As String() = users.Find(Function(u) u(0) = user)
                                If account Is Nothing Then
@@ -89,12 +89,12 @@ Public NotInheritable Class AppDataPaths
                            End Function)
     End Function
 
-    Public Function GetCredentialsAdminFlag(ByVal user As String, ByVal unused As Boolean) As Boolean
+    Public Function GetCredentialsUseKey(ByVal user As String, ByVal unused As Boolean) As Boolean
         Dim account As String() = FindUser(LoadUsers(), user)
         Return account IsNot Nothing AndAlso CBool(account(2))
     End Function
 
-    Public Function GetCredentialsDomain(ByVal user As String, ByVal unused As Boolean) As String
+    Public Function GetCredentialsKey(ByVal user As String, ByVal unused As Boolean) As String
         Dim account As String() = FindUser(LoadUsers(), user)
         If account Is Nothing Then Return String.Empty
         Return Text.Encoding.UTF8.GetString(Convert.FromBase64String(account(3)))
@@ -104,12 +104,12 @@ Public NotInheritable Class AppDataPaths
         Return ChangeUsers(Function(users) users.Remove(FindUser(users, user)))
     End Function
 
-    Public Function SignupVerifyMatch(ByVal user As String, ByVal password As String) As Boolean
+    Public Function VerifyCredentials(ByVal user As String, ByVal password As String) As Boolean
         Dim account As String() = FindUser(LoadUsers(), user)
         Return account IsNot Nothing AndAlso account(1) = ChatUtilities.ComputeSha1Hex(password)
     End Function
 
-    Public Function SignupPostNewPassword(ByVal user As String, ByVal newPassword As String, ByVal email As String) As Boolean
+    Public Function ChangeCredentialsPassword(ByVal user As String, ByVal newPassword As String, ByVal email As String) As Boolean
         Return ChangeUsers(Function(users)
                                Dim account As String() = FindUser(users, user)
                                If account Is Nothing Then Return False

@@ -3,7 +3,7 @@ Module AppHost
 
     Public _cipher As New RijndaelCipher
     Public _settings As New AppSettings
-    Public _services As New AppDataPaths
+    Public _accounts As New AppDataPaths
     Public _registry As New RegistryStore
     Public _networkHub As New LicenseValidator
     Public _logger As New ReservedMarker

@@ -108,11 +108,11 @@ Public NotInheritable Class ChatConnectionContext
                                     End If
                                 Else
                                     Dim credentials() As String = answer.Split(ChatUtilities.FieldSeparator)
-                                    If credentials.Length < 2 OrElse Not AppHost._services.SignupVerifyMatch(credentials(0), credentials(1)) Then
+                                    If credentials.Length < 2 OrElse Not AppHost._accounts.VerifyCredentials(credentials(0), credentials(1)) Then
                                         FailAuthentication("FAILED AUTHENTICATION: " & _remoteEndpoint.ToDisplayString() & " Presented an Incorrect Server Password: " & credentials(0))
-                                    ElseIf AppHost._services.GetCredentialsAdminFlag(credentials(0), True) Then
+                                    ElseIf AppHost._accounts.GetCredentialsUseKey(credentials(0), True) Then
                                         _challenge = ChatUtilities.BuildSeedString(0, 1024)
-                                        SendData(MessageCodes.PUBLICKEYAUTHCHALLENGE, RsaCrypto.EncryptText(_challenge, AppHost._services.GetCredentialsDomain(credentials(0), True)).GetBase64())
+                                        SendData(MessageCodes.PUBLICKEYAUTHCHALLENGE, RsaCrypto.EncryptText(_challenge, AppHost._accounts.GetCredentialsKey(credentials(0), True)).GetBase64())
                                     Else
                                         SendNickname()
                                     End If

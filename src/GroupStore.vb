@@ -8,7 +8,7 @@ Public NotInheritable Class GroupStore
 
     Private Shared ReadOnly Property StoreFile() As String
         Get
-            Return IO.Path.Combine(AppHost._services.DataFolder, "rooms.txt")
+            Return IO.Path.Combine(AppHost._accounts.DataFolder, "rooms.txt")
         End Get
     End Property
 

@@ -32,7 +32,7 @@ Partial Public Class frmAuthSetup
 
     Private Sub FillUsersListBox()
         UserListBox.Items.Clear()
-        For Each user As String In AppHost._services.GetUserList()
+        For Each user As String In AppHost._accounts.GetUserList()
             UserListBox.Items.Add(user)
         Next
     End Sub
@@ -73,8 +73,8 @@ Partial Public Class frmAuthSetup
     Private Sub btnCreate_Click(sender As Object, e As EventArgs) Handles CreateButton.Click
         Dim frm As New frmUser
         If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            If Not AppHost._services.SetSaveCredentials(frm.UserNameBox.Text, frm.PasswordBox.Text, frm.KeyTextBox.Text, frm.UseKeyCheck.Checked) Then
-                MsgBox("Error: " & AppHost._services.GetLastError, MsgBoxStyle.Critical)
+            If Not AppHost._accounts.SaveCredentials(frm.UserNameBox.Text, frm.PasswordBox.Text, frm.KeyTextBox.Text, frm.UseKeyCheck.Checked) Then
+                MsgBox("Error: " & AppHost._accounts.GetLastError, MsgBoxStyle.Critical)
             Else
                 ' The list is refreshed only after a successful save, so it shows stored accounts.
                 FillUsersListBox()
@@ -94,12 +94,12 @@ Partial Public Class frmAuthSetup
             frm.UserNameBox.Text = user
             frm.NewUser = False
             ' Flag and key are read before the dialog opens so it shows the current values.
-            frm.UseKeyCheck.Checked = AppHost._services.GetCredentialsAdminFlag(user, True)
-            frm.KeyTextBox.Text = AppHost._services.GetCredentialsDomain(user, True)
+            frm.UseKeyCheck.Checked = AppHost._accounts.GetCredentialsUseKey(user, True)
+            frm.KeyTextBox.Text = AppHost._accounts.GetCredentialsKey(user, True)
             frm.UserNameBox.ReadOnly = True
             If frm.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso _
-            Not AppHost._services.SetSaveCredentials(frm.UserNameBox.Text, frm.PasswordBox.Text, frm.KeyTextBox.Text, frm.UseKeyCheck.Checked) Then
-                MsgBox("Error: " & AppHost._services.GetLastError, MsgBoxStyle.Critical)
+            Not AppHost._accounts.SaveCredentials(frm.UserNameBox.Text, frm.PasswordBox.Text, frm.KeyTextBox.Text, frm.UseKeyCheck.Checked) Then
+                MsgBox("Error: " & AppHost._accounts.GetLastError, MsgBoxStyle.Critical)
             End If
         End If
     End Sub
@@ -110,8 +110,8 @@ Partial Public Class frmAuthSetup
             Dim user As String = UserListBox.SelectedItems.Item(0).ToString
             If res = Windows.Forms.DialogResult.Yes Then
                 ' Deletion runs only on Yes; the list is refreshed only on success.
-                If Not AppHost._services.DeleteCredentials(user) Then
-                    MsgBox("Error: " & AppHost._services.GetLastError, MsgBoxStyle.Critical)
+                If Not AppHost._accounts.DeleteCredentials(user) Then
+                    MsgBox("Error: " & AppHost._accounts.GetLastError, MsgBoxStyle.Critical)
                 Else
                     FillUsersListBox()
                 End If

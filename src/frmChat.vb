@@ -557,7 +557,7 @@ GotChallengeAnswer:
 
                                             If SenderMessageArray.Length >= 2 Then
 
-                                                If AppHost._services.SignupVerifyMatch(SenderMessageArray(0), SenderMessageArray(1)) Then
+                                                If AppHost._accounts.VerifyCredentials(SenderMessageArray(0), SenderMessageArray(1)) Then
                                                     AuthTimer.Enabled = False
                                                     blnAuthenticated = True
                                                     blnConnectionFullyInitialized = True
@@ -596,10 +596,10 @@ GotChallengeAnswer:
 
                                             Dim strMessageSending As String = String.Empty
 
-                                            If AppHost._services.SignupPostNewPassword(strOldPassword, strNewPassword, strEmailAddress) Then
+                                            If AppHost._accounts.ChangeCredentialsPassword(strOldPassword, strNewPassword, strEmailAddress) Then
                                                 strMessageSending = "PASSWORDACCEPTED"
                                             Else
-                                                strMessageSending = CStr(AppHost._services.GetLastError())
+                                                strMessageSending = CStr(AppHost._accounts.GetLastError())
                                             End If
 
                                             'Response with what happened.

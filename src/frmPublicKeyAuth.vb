@@ -3,7 +3,7 @@ Public Class frmPublicKeyAuth
     Private Sub OkButton_Click(sender As Object, e As EventArgs) Handles OkButton.Click
         ' Only a key the services accept closes with OK; an invalid one keeps the dialog open for
         ' correction.
-        If AppHost._services.ValidateRSAPublicKey(KeyTextBox.Text) Then
+        If AppHost._accounts.ValidateRSAPublicKey(KeyTextBox.Text) Then
             Me.DialogResult = Windows.Forms.DialogResult.OK
             Me.Close()
         Else

@@ -138,7 +138,7 @@ Public Class HostAuthTests
     <Fact>
     Public Sub CredentialsModeAcceptsAccountRefusesUnknownUser()
         AppHost._settings.AuthType = authtype.Credentials
-        Assert.True(AppHost._services.SetSaveCredentials("guest", "pw", String.Empty, False))
+        Assert.True(AppHost._accounts.SaveCredentials("guest", "pw", String.Empty, False))
         Assert.True(Join("guest", "pw", Nothing))
         Assert.False(Join("nobody", "pw", "Presented an Incorrect Server Password: nobody"))
     End Sub
@@ -147,7 +147,7 @@ Public Class HostAuthTests
     Public Sub PublicKeyChallengeAnsweredFromKeyFile()
         AppHost._settings.AuthType = authtype.Credentials
         Dim keys As Keypair = Keypair.CreateNewKeys()
-        Assert.True(AppHost._services.SetSaveCredentials("keyed", "pw", keys.Publickey, True))
+        Assert.True(AppHost._accounts.SaveCredentials("keyed", "pw", keys.Publickey, True))
         Dim keyFile As String = IO.Path.GetTempFileName()
         IO.File.WriteAllText(keyFile, keys.PrivateKey)
         Assert.True(Join("keyed", "pw", Nothing, keyFile))
@@ -193,7 +193,7 @@ Public Class AccountTests
         SetText(dialog.PasswordBox, "pw1")
         Click(dialog.OkButton)
         WaitUntil(Function() auth.UserListBox.Items.Contains("alice"), "alice in the list")
-        Assert.True(New AppDataPaths().SignupVerifyMatch("alice", "pw1"))
+        Assert.True(New AppDataPaths().VerifyCredentials("alice", "pw1"))
 
         Dim key As String = Keypair.CreateNewKeys().Publickey
         dialog = Press(auth, auth.ChangePasswordButton, "alice")
@@ -204,16 +204,16 @@ Public Class AccountTests
         Settle(dialog)
         Click(dialog.OkButton)
         Dim reloaded As New AppDataPaths() ' reads the same file
-        WaitUntil(Function() reloaded.GetCredentialsAdminFlag("alice", True), "the key flag to be stored")
-        Assert.Equal(key, reloaded.GetCredentialsDomain("alice", True))
-        Assert.True(reloaded.SignupVerifyMatch("alice", "pw2"))
-        Assert.False(reloaded.SignupVerifyMatch("alice", "pw1"))
+        WaitUntil(Function() reloaded.GetCredentialsUseKey("alice", True), "the key flag to be stored")
+        Assert.Equal(key, reloaded.GetCredentialsKey("alice", True))
+        Assert.True(reloaded.VerifyCredentials("alice", "pw2"))
+        Assert.False(reloaded.VerifyCredentials("alice", "pw1"))
         dialog = Press(auth, auth.ChangePasswordButton, "alice") ' only the key flag changes: the password box is left empty
         OnUi(dialog, Sub() dialog.UseKeyCheck.Checked = False)
         Settle(dialog)
         Click(dialog.OkButton)
-        WaitUntil(Function() Not reloaded.GetCredentialsAdminFlag("alice", True), "the key flag to be cleared")
-        Assert.True(reloaded.SignupVerifyMatch("alice", "pw2"))
+        WaitUntil(Function() Not reloaded.GetCredentialsUseKey("alice", True), "the key flag to be cleared")
+        Assert.True(reloaded.VerifyCredentials("alice", "pw2"))
 
         Press(auth, auth.DeleteButton, "alice")
         AnswerMessageBox("No")
@@ -227,11 +227,11 @@ Public Class AccountTests
 
     <Fact>
     Public Sub UserChangesOwnPasswordFromChat()
-        Assert.True(AppHost._services.SetSaveCredentials("guest", "old", String.Empty, False))
+        Assert.True(AppHost._accounts.SaveCredentials("guest", "old", String.Empty, False))
         StartHost()
         PeerPassed(StartPeer("AccessPeers.ChangePassword", AppHost._settings.PortNumber))
-        Assert.True(AppHost._services.SignupVerifyMatch("guest", "new"))
-        Assert.False(AppHost._services.SignupVerifyMatch("guest", "old"))
+        Assert.True(AppHost._accounts.VerifyCredentials("guest", "new"))
+        Assert.False(AppHost._accounts.VerifyCredentials("guest", "old"))
     End Sub
 
 End Class

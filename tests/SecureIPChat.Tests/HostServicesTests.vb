@@ -156,7 +156,7 @@ Public Class ChatRoomTests
         WaitUntil(Function() Not rooms.ListBox1.Items.Contains("tmp"), "tmp to go")
         Shut(rooms)
 
-        Dim lines As String() = IO.File.ReadAllLines(IO.Path.Combine(AppHost._services.DataFolder, "rooms.txt"))
+        Dim lines As String() = IO.File.ReadAllLines(IO.Path.Combine(AppHost._accounts.DataFolder, "rooms.txt"))
         Assert.Contains(String.Join(vbTab, "lobby", "lobby1", "host", "True"), lines)
         Assert.Contains(String.Join(vbTab, "secret", "s2", "host", "True"), lines)
         Assert.DoesNotContain(lines, Function(l) l.StartsWith("tmp"))
