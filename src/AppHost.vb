@@ -7,7 +7,7 @@ Module AppHost
     Public _registry As New RegistryStore
     Public _networkHub As New LicenseValidator
     Public _logger As New ReservedMarker
-    Public _dataCache As New UpnpGateway
+    Public _upnpGateway As New UpnpGateway
     Public _groupDirectory As New GroupDirectory
     Public _sessionTimer As New SessionTimer
 

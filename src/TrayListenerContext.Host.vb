@@ -50,15 +50,15 @@ Partial Public NotInheritable Class TrayListenerContext
     End Sub
 
     Public Sub ForwardPortsViaUPnP(ByVal showResult As Boolean)
-        AppHost._dataCache.DiscoverServices()
-        Dim mapped As Boolean = AppHost._dataCache.AddPortMapping(AppHost._settings.PortNumber, "TCP", My.Application.Info.ProductName)
+        AppHost._upnpGateway.DiscoverServices()
+        Dim mapped As Boolean = AppHost._upnpGateway.AddPortMapping(AppHost._settings.PortNumber, "TCP", My.Application.Info.ProductName)
         If mapped Then _mappedPort = AppHost._settings.PortNumber
 
         If showResult Then
             If mapped Then
                 MsgBox("Port " & AppHost._settings.PortNumber & " (TCP) was forwarded via UPnP.", MsgBoxStyle.Information)
             Else
-                MsgBox("Port forwarding via UPnP failed: " & AppHost._dataCache.GetLastError(), MsgBoxStyle.Exclamation)
+                MsgBox("Port forwarding via UPnP failed: " & AppHost._upnpGateway.GetLastError(), MsgBoxStyle.Exclamation)
             End If
         End If
     End Sub
@@ -79,7 +79,7 @@ Partial Public NotInheritable Class TrayListenerContext
         For Each connection As ChatConnectionContext In _connections.ToArray()
             connection.Disconnect()
         Next
-        If _mappedPort <> 0 AndAlso AppHost._dataCache.DeletePortMapping(_mappedPort, "TCP") Then _mappedPort = 0
+        If _mappedPort <> 0 AndAlso AppHost._upnpGateway.DeletePortMapping(_mappedPort, "TCP") Then _mappedPort = 0
         MyBase.ExitThreadCore()
     End Sub
 

@@ -22,10 +22,10 @@ Public NotInheritable Class UpnpGateway
     End Function
     Public Function GetExternalIpAddress() As String
         If upnpService Is Nothing = False Then
-            Dim DevieIP As String
-            DevieIP = String.Empty
-            upnpService.InvokeAction(UPnP_Definitions.GetDeviceIP, DevieIP)
-            Return DevieIP
+            Dim externalIP As String
+            externalIP = String.Empty
+            upnpService.InvokeAction(UPnP_Definitions.GetExternalIPAddress, externalIP)
+            Return externalIP
         End If
         Return String.Empty
     End Function
@@ -38,7 +38,7 @@ Public NotInheritable Class UpnpGateway
     Public Function AddPortMapping(ByVal PortToMap As Integer, ByVal protocol As String, ByVal Description As String) As Boolean
         If HasService() = True Then
             Try
-                upnpService.InvokeAction(UPnP_Definitions.AddNewPort,
+                upnpService.InvokeAction(UPnP_Definitions.AddPortMapping,
                                          New Object() {String.Empty,
                                                        PortToMap,
                                                        protocol, PortToMap,
@@ -76,17 +76,17 @@ Public NotInheritable Class UpnpGateway
         'OK UPnP Started, lets see us of it is able to find the device.
         Try
             success = False
-            upnpServices = Discovery.FindServices(UPnP_Definitions.WANConnectionDevice)
+            upnpServices = Discovery.FindServices(UPnP_Definitions.WANIPConnectionService)
             If upnpServices.Count >= 1 Then
                 upnpService = upnpServices(0)
                 ChatUtilities.AppendLogEntry(UPnP_Definitions.Logging, "UPnPPortMap: Found: " & upnpService.Name)
             Else
-                upnpServices = Discovery.FindServices(UPnP_Definitions.WANDeviceDevice)
+                upnpServices = Discovery.FindServices(UPnP_Definitions.WANPPPConnectionService)
                 If upnpServices.Count >= 1 Then
                     upnpService = upnpServices(0)
                     ChatUtilities.AppendLogEntry(UPnP_Definitions.Logging, "UPnPPortMap: Found: " & upnpService.Name)
                 Else
-                    upnpServices = Discovery.FindServices(UPnP_Definitions.Router2WANConnectionDevice)
+                    upnpServices = Discovery.FindServices(UPnP_Definitions.WANIPConnection2Service)
                     If upnpServices.Count >= 1 Then
                         upnpService = upnpServices(0)
                         ChatUtilities.AppendLogEntry(UPnP_Definitions.Logging, "UPnPPortMap: Found: " & upnpService.Name)

@@ -121,7 +121,7 @@ Public Class frmServerOptions
 
         ' And binds tighter than Or, so this reads: not advanced, or (no advanced UPnP and UPnP
         ' available).
-        If Not AppHost._settings.IsUsingAdvancedSettings() Or Not AppHost._dataCache.IsDiscoveryComplete() And AppHost._dataCache.HasService() Then
+        If Not AppHost._settings.IsUsingAdvancedSettings() Or Not AppHost._upnpGateway.IsDiscoveryComplete() And AppHost._upnpGateway.HasService() Then
             ForwardPortsMenuItem.Enabled = True
         Else
             ForwardPortsMenuItem.Enabled = False
