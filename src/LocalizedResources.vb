@@ -7,28 +7,23 @@ Friend Module LocalizedResources
         Return GetType(LocalizedResources).Assembly.GetManifestResourceStream("SecureIPChat." & name)
     End Function
 
-    ' Disconnected
-    Public Function GetStream1() As IO.Stream
+    Public Function DisconnectedSound() As IO.Stream
         Return GetResource("disconnected.wav")
     End Function
 
-    ' Message
-    Public Function GetStream2() As IO.Stream
+    Public Function MessageSound() As IO.Stream
         Return GetResource("message.wav")
     End Function
 
-    ' Connected
-    Public Function GetStream3() As IO.Stream
+    Public Function ConnectedSound() As IO.Stream
         Return GetResource("connected.wav")
     End Function
 
-    ' Poke
-    Public Function GetStream4() As IO.Stream
+    Public Function PokeSound() As IO.Stream
         Return GetResource("poke.wav")
     End Function
 
-    ' Webcam preview
-    Public Function GetBitmap4() As Bitmap
+    Public Function WebcamPreview() As Bitmap
         Return New Bitmap(GetResource("webcam.png"))
     End Function
 

@@ -403,7 +403,7 @@ GotChallengeAnswer:
                                     OtherSideNickName = EncryptedMessage1.GetText()
                                     Me.Text = "Chat with: " & EncryptedMessage1.GetText()
                                     DisplayMessage(Color.Red, EncryptedMessage1.GetText() & " has Connected.")
-                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.GetStream3(), AudioPlayMode.Background)
+                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.ConnectedSound(), AudioPlayMode.Background)
                                     Dim EncryptedMessage3 As EncryptedPayload = RsaCrypto.EncryptText(strMyNickName, OtherSidePublicKey)
                                     Call SendToClient(MessageCodes.NICKNAMESETRESPONSE, EncryptedMessage3.GetBase64())
                                     If AppHost._settings.MyStatus <> String.Empty Then
@@ -423,7 +423,7 @@ GotChallengeAnswer:
                                     OtherSideNickName = EncryptedMessage2.GetText()
                                     Me.Text = "Chat with: " & EncryptedMessage2.GetText()
                                     DisplayMessage(Color.Red, EncryptedMessage2.GetText() & " has Connected.")
-                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.GetStream3(), AudioPlayMode.Background)
+                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.ConnectedSound(), AudioPlayMode.Background)
                                     If AppHost._settings.MyStatus <> String.Empty Then
                                         Dim EncryptedMessage6 As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.MyStatus, OtherSidePublicKey)
                                         Call SendToClient(MessageCodes.STATUSCHANGE, EncryptedMessage6.GetBase64())
@@ -457,7 +457,7 @@ GotChallengeAnswer:
                                     End If
 
                                     Call DisplayMessage(Color.DarkGreen, DecryptMessageFromClient(sMsgParameter))
-                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.GetStream2(), AudioPlayMode.Background)
+                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.MessageSound(), AudioPlayMode.Background)
                                     If cbFlash.Checked Then Call FlashTaskBarItem(Me.Handle)
 
                                 Case MessageCodes.PAGE
@@ -465,7 +465,7 @@ GotChallengeAnswer:
                                         Exit Select
                                     End If
 
-                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.GetStream4(), AudioPlayMode.Background)
+                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.PokeSound(), AudioPlayMode.Background)
                                     If cbFlash.Checked Then Call FlashTaskBarItem(Me.Handle)
                                     Call DisplayMessage(Color.Green, "You were Poked by: " & OtherSideNickName & ".")
 
@@ -476,7 +476,7 @@ GotChallengeAnswer:
                                     Me.Text += " (Disconnected)"
                                     Call SetChatState(False)
                                     blnChatClientConnectionStarted = False
-                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.GetStream1(), AudioPlayMode.Background)
+                                    If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.DisconnectedSound(), AudioPlayMode.Background)
 
                                     If sMsgParameter = "ByeBye Incoming..." Then Me.Close()
 

@@ -54,7 +54,7 @@ Partial Class frmWebcamShare
     '
     Me.pview.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-    Me.pview.Image = LocalizedResources.GetBitmap4()
+    Me.pview.Image = LocalizedResources.WebcamPreview()
     Me.pview.Location = New System.Drawing.Point(12, 12)
     Me.pview.Name = "pview"
     Me.pview.Size = New System.Drawing.Size(153, 148)
