@@ -139,7 +139,7 @@ Public NotInheritable Class ChatClientContext
 
                                             Dim iGreeting As String = keypair.Publickey & ChatUtilities.FieldSeparator & _
                                                                     AppHost._settings.GetClientVersion() & ChatUtilities.FieldSeparator & _
-                                                                    65 & ChatUtilities.FieldSeparator & _
+                                                                    AppHost._settings.GetClientVersion() & ChatUtilities.FieldSeparator & _
                                                                     2
 
                                             Me.sendData(ChatUtilities.MessageCodes.GREETINGRESPONSE, iGreeting)

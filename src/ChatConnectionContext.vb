@@ -63,7 +63,7 @@ Public NotInheritable Class ChatConnectionContext
             _status = ChatUtilities.ConnectionState.Greeting
             _remoteEndpoint = SocketHelper.GetRemoteEndpoint(_client)
             _keypair = Keypair.CreateNewKeys()
-            SendData(MessageCodes.GREETING, _keypair.Publickey & ChatUtilities.FieldSeparator & AppHost._settings.RSAKeySize & ChatUtilities.FieldSeparator & 65)
+            SendData(MessageCodes.GREETING, _keypair.Publickey & ChatUtilities.FieldSeparator & AppHost._settings.RSAKeySize & ChatUtilities.FieldSeparator & AppHost._settings.GetClientVersion())
             BackgroundWorker1.ReportProgress(1, tmrGreetingTimeout)
 
             While _status <> ChatUtilities.ConnectionState.Disconnected
@@ -192,7 +192,7 @@ Public NotInheritable Class ChatConnectionContext
             End While
         Catch ex As Exception
             If _status <> ChatUtilities.ConnectionState.Disconnected Then
-                ChatUtilities.AppendLogEntry("ErrorLog", "Problem in ChatConnectionContext with " & _remoteEndpoint.ToDisplayString() & ": " & ex.Message)
+                ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Problem in ChatConnectionContext with " & _remoteEndpoint.ToDisplayString() & ": " & ex.Message)
             End If
         End Try
         EndConnection()
@@ -237,7 +237,7 @@ Public NotInheritable Class ChatConnectionContext
 
     Private Sub tmrGreetingTimeout_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrGreetingTimeout.Tick
         tmrGreetingTimeout.Stop()
-        ChatUtilities.AppendLogEntry("ErrorLog", "Connection from " & _remoteEndpoint.ToDisplayString() & " did not respond to the greeting in time.")
+        ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & _remoteEndpoint.ToDisplayString() & " did not respond to the greeting in time.")
         EndConnection()
     End Sub
 

@@ -120,7 +120,7 @@ Public NotInheritable Class ChatSession
                                         Catch ex As Exception
                                             foreignAlgorithyProtoSize = 44
                                         End Try
-                                        myMes = MyKeys.Publickey & FieldSeparator & AppHost._settings.PortNumber & FieldSeparator & 65 & FieldSeparator & 1
+                                        myMes = MyKeys.Publickey & FieldSeparator & AppHost._settings.PortNumber & FieldSeparator & AppHost._settings.GetClientVersion() & FieldSeparator & 1
                                         SendMessage(MessageCodes.GREETINGRESPONSE, myMes)
                                     Case MessageCodes.NICKNAMESET
                                         ConnectionEstablished = True

@@ -75,7 +75,7 @@ Public Class Group
         Dim sock As TcpClient = objGroupMembers.MemberCPObject(i)._client
         If IsNothing(sock) = False Then
           If sock.Connected = True Then
-            objGroupMembers.MemberCPObject(i).SendData(41, enc_sg)
+            objGroupMembers.MemberCPObject(i).SendData(MessageCodes.GROUPCHATMESSAGE, enc_sg)
           End If
         End If
       Next

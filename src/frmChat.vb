@@ -263,7 +263,7 @@ Public Class frmChat
                     BackgroundWorker1.ReportProgress(-1)
                 End If
             Catch ex As Exception 'Catch Everything.
-                ChatUtilities.AppendLogEntry("ErrorLog", "Problem in BackgroundWorker1_DoWork Sub:" & ex.Message)
+                ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Problem in BackgroundWorker1_DoWork Sub:" & ex.Message)
                 blnContinueChatThread = False
                 BackgroundWorker1.ReportProgress(-1)
             End Try
@@ -317,7 +317,7 @@ Public Class frmChat
                                         OtherSideBuildNumber = 44
                                     End Try
 
-                                    Dim strResponse As String = MyKeyPair.Publickey & ChatUtilities.FieldSeparator & AppHost._settings.RSAKeySize & ChatUtilities.FieldSeparator & 65 & ChatUtilities.FieldSeparator & 0
+                                    Dim strResponse As String = MyKeyPair.Publickey & ChatUtilities.FieldSeparator & AppHost._settings.RSAKeySize & ChatUtilities.FieldSeparator & AppHost._settings.GetClientVersion() & ChatUtilities.FieldSeparator & 0
                                     Call SendToClient(MessageCodes.GREETINGRESPONSE, strResponse)
 
                                 Case MessageCodes.GREETINGRESPONSE
@@ -334,7 +334,7 @@ Public Class frmChat
                                             OtherSideBuildNumber = 44
                                         End Try
                                     Catch ex As Exception
-                                        Call ChatUtilities.AppendLogEntry("ErrorLog", "Connection from " & ChatNetworkInterface.ToDisplayString() & " sent an invalid greeting response.")
+                                        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatNetworkInterface.ToDisplayString() & " sent an invalid greeting response.")
                                     End Try
 
                                     Select Case AppHost._settings.AuthType
@@ -889,7 +889,7 @@ ConfigWebcam:
 
                             End Select
                         Catch ex As Exception 'Catch Everything.
-                            ChatUtilities.AppendLogEntry("ErrorLog", "Problem in BackgroundWorker1_ProgressChanged Sub:" & ex.Message)
+                            ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Problem in BackgroundWorker1_ProgressChanged Sub:" & ex.Message)
                         End Try
                     End If
                 End If
@@ -1226,7 +1226,7 @@ ConfigWebcam:
 
     Private Sub GreetingTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles GreetingTimer.Tick
         GreetingTimer.Enabled = False
-        Call ChatUtilities.AppendLogEntry("ErrorLog", "Connection from " & ChatNetworkInterface.ToDisplayString() & " did not respond to the greeting in time.")
+        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatNetworkInterface.ToDisplayString() & " did not respond to the greeting in time.")
         Me.Close()
 
     End Sub

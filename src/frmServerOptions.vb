@@ -9,7 +9,7 @@ Public Class frmServerOptions
     Private Sub frmServerOptions_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Control.CheckForIllegalCrossThreadCalls = False
 
-        Me.Text = My.Application.Info.ProductName & vbTab & vbTab & 65
+        Me.Text = My.Application.Info.ProductName & vbTab & vbTab & AppHost._settings.GetClientVersion()
 
         CenterForm()
     End Sub

@@ -32,7 +32,7 @@ Public Class frmSetup
     End Sub
 
     Private Sub frmSetup_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
-        Me.Text = My.Application.Info.ProductName & " v" & CStr(65) & " Config"
+        Me.Text = My.Application.Info.ProductName & " v" & AppHost._settings.GetClientVersion() & " Config"
         NickNameBox.Text = AppHost._settings.NickName
         PortNumberBox.Value = CType(AppHost._settings.PortNumber, Decimal)
         RemoteHostBox.Text = AppHost._settings.RemoteHostname
