@@ -3,17 +3,17 @@ Public NotInheritable Class ChatConnectionContext
 
     Public _client As Net.Sockets.TcpClient = Nothing
     Private _remoteEndpoint As SocketHelper.HostEndpoint
-    Friend WithEvents BackgroundWorker1 As ComponentModel.BackgroundWorker = New ComponentModel.BackgroundWorker()
+    Friend WithEvents SocketReader As ComponentModel.BackgroundWorker = New ComponentModel.BackgroundWorker()
     Private _firstMessage As Boolean = True
     Private _authenticated As Boolean = False
     Private _keypair As SecureIPChat.Keypair
     Private _remotePublicKey As String = String.Empty
     Private _keySize As Integer = 2048
-    Private _keyLength As Integer = 44
+    Private _clientBuildNumber As Integer = 44
     Private _initVector As String = StringLookup.GetString(-930268462)
     Private _saltValue As String = StringLookup.GetString(-930268519)
     Private _iterations As Integer = 1000
-    Private _password As String = String.Empty
+    Private _sessionKey As String = String.Empty
     Private _nickname As String = String.Empty
     Friend WithEvents tmrAuthTimeout As Timer = New Timer()
     Friend WithEvents tmrGreetingTimeout As Timer = New Timer()
@@ -34,13 +34,13 @@ Public NotInheritable Class ChatConnectionContext
     Private _threadForm As Form
 
     Public Sub New()
-        BackgroundWorker1.WorkerReportsProgress = True
+        SocketReader.WorkerReportsProgress = True
     End Sub
 
     Public Sub New(ByVal client As Net.Sockets.TcpClient)
-        BackgroundWorker1.WorkerReportsProgress = True
+        SocketReader.WorkerReportsProgress = True
         _client = client
-        BackgroundWorker1.RunWorkerAsync()
+        SocketReader.RunWorkerAsync()
         frmCall = New SecureIPChat.frmDirectVoiceCall()
         ' EndConnection runs from any thread: this hidden form's handle is made here, on the thread of the
         ' host's windows, and CloseContext runs there through it.
@@ -53,7 +53,7 @@ Public NotInheritable Class ChatConnectionContext
     ''' room client. For a chat window client it stops right after NICKNAMESET, so frmChat's own
     ''' reader gets every byte that follows.
     ''' </summary>
-    Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
+    Private Sub SocketReader_DoWork(ByVal sender As Object, ByVal e As ComponentModel.DoWorkEventArgs) Handles SocketReader.DoWork
         Dim buffer(1024) As Byte
         Dim count As Integer
         Dim index As Integer
@@ -64,7 +64,7 @@ Public NotInheritable Class ChatConnectionContext
             _remoteEndpoint = SocketHelper.GetRemoteEndpoint(_client)
             _keypair = Keypair.CreateNewKeys()
             SendData(MessageCodes.GREETING, _keypair.Publickey & ChatUtilities.FieldSeparator & AppHost._settings.RSAKeySize & ChatUtilities.FieldSeparator & AppHost._settings.GetClientVersion())
-            BackgroundWorker1.ReportProgress(1, tmrGreetingTimeout)
+            SocketReader.ReportProgress(1, tmrGreetingTimeout)
 
             While _status <> ChatUtilities.ConnectionState.Disconnected
                 count = _client.GetStream().Read(buffer, 0, buffer.Length)
@@ -83,17 +83,17 @@ Public NotInheritable Class ChatConnectionContext
                             Case MessageCodes.GREETINGRESPONSE
                                 _remotePublicKey = parts(1)
                                 _keySize = CInt(parts(2))
-                                Integer.TryParse(parts(3), _keyLength)
+                                Integer.TryParse(parts(3), _clientBuildNumber)
                                 _kind = CInt(parts(4))
-                                BackgroundWorker1.ReportProgress(0, tmrGreetingTimeout)
+                                SocketReader.ReportProgress(0, tmrGreetingTimeout)
                                 _status = ChatUtilities.ConnectionState.Authenticating
                                 Select Case AppHost._settings.AuthType
                                     Case authtype.Password
                                         SendData(MessageCodes.AUTHREQUEST, If(_kind = 2, StringLookup.GetString(-930268576), authtype.Password))
-                                        BackgroundWorker1.ReportProgress(1, tmrAuthTimeout)
+                                        SocketReader.ReportProgress(1, tmrAuthTimeout)
                                     Case authtype.Credentials
                                         SendData(MessageCodes.AUTHREQUEST, If(_kind = 2, StringLookup.GetString(-930268644), authtype.Credentials))
-                                        BackgroundWorker1.ReportProgress(1, tmrAuthTimeout)
+                                        SocketReader.ReportProgress(1, tmrAuthTimeout)
                                     Case Else
                                         SendNickname()
                                 End Select
@@ -130,13 +130,13 @@ Public NotInheritable Class ChatConnectionContext
                                 _initVector = ChatUtilities.BuildSeedString(16, 0)
                                 _saltValue = ChatUtilities.BuildSeedString(0, _keySize)
                                 _iterations = ChatUtilities.RandomInRange(1000, 1500)
-                                _password = ChatUtilities.BuildSeedString(0, _keySize)
+                                _sessionKey = ChatUtilities.BuildSeedString(0, _keySize)
                                 SendRsa(MessageCodes.RIJNDAELINITVECTOR, _initVector)
                                 SendRsa(MessageCodes.RIJNDAELSALT, _saltValue)
                                 SendRsa(MessageCodes.RIJNDAELITERATIONS, CStr(_iterations))
-                                SendRsa(MessageCodes.LASTENCRYPTIONKEY, _password)
+                                SendRsa(MessageCodes.LASTENCRYPTIONKEY, _sessionKey)
                                 If _kind = 1 Then
-                                    BackgroundWorker1.ReportProgress(3)
+                                    SocketReader.ReportProgress(3)
                                 Else
                                     SendData(MessageCodes.GROUPCHATREQUESTRESPONSE, StringLookup.GetString(-930270117))
                                 End If
@@ -202,7 +202,7 @@ Public NotInheritable Class ChatConnectionContext
     ''' Runs on this context's UI thread: 0 stops and 1 starts the timer in UserState, 2 hands the
     ''' socket to a chat window, 3 rings for a voice call.
     ''' </summary>
-    Private Sub BackgroundWorker1_ProgressChanged(ByVal sender As Object, ByVal e As ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
+    Private Sub SocketReader_ProgressChanged(ByVal sender As Object, ByVal e As ComponentModel.ProgressChangedEventArgs) Handles SocketReader.ProgressChanged
         Select Case e.ProgressPercentage
             Case 0
                 CType(e.UserState, Timer).Stop()
@@ -214,7 +214,7 @@ Public NotInheritable Class ChatConnectionContext
                 _chatWindow.MyKeyPair = _keypair
                 _chatWindow.OtherSidePublicKey = _remotePublicKey
                 _chatWindow.OtherSidePublicKeySize = _keySize
-                _chatWindow.OtherSideBuildNumber = _keyLength
+                _chatWindow.OtherSideBuildNumber = _clientBuildNumber
                 _chatWindow.blnConnectionFullyInitialized = True
                 AddHandler _chatWindow.FormClosed, Sub() EndConnection()
                 _chatWindow.Show()
@@ -249,9 +249,9 @@ Public NotInheritable Class ChatConnectionContext
     Private Sub SendNickname()
         _authenticated = True
         _status = ChatUtilities.ConnectionState.Connected
-        BackgroundWorker1.ReportProgress(0, tmrAuthTimeout)
+        SocketReader.ReportProgress(0, tmrAuthTimeout)
         SendRsa(MessageCodes.NICKNAMESET, AppHost._settings.NickName)
-        If _kind = 0 Then BackgroundWorker1.ReportProgress(2)
+        If _kind = 0 Then SocketReader.ReportProgress(2)
     End Sub
 
     Private Sub FailAuthentication(ByVal logText As String)
@@ -273,7 +273,7 @@ Public NotInheritable Class ChatConnectionContext
     ''' has been sent.
     ''' </summary>
     Public Function EncryptMessage(ByVal text As String) As String
-        Return AppHost._cipher.Encrypt(text, _password, _saltValue, 256, _iterations, _initVector, "SHA1")
+        Return AppHost._cipher.Encrypt(text, _sessionKey, _saltValue, 256, _iterations, _initVector, "SHA1")
     End Function
 
     ''' <summary>
@@ -291,7 +291,7 @@ Public NotInheritable Class ChatConnectionContext
     End Sub
 
     Private Sub SendAudio(ByVal buffer() As Byte) Handles snd.AudioDataAvailable
-        SendData(MessageCodes.AUDIOTRANSFER, CStr(AppHost._cipher.Encrypt(buffer, _password, _saltValue, 256, _iterations, _initVector, "SHA1", True)))
+        SendData(MessageCodes.AUDIOTRANSFER, CStr(AppHost._cipher.Encrypt(buffer, _sessionKey, _saltValue, 256, _iterations, _initVector, "SHA1", True)))
     End Sub
 
     Private Sub frmCall_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles frmCall.FormClosed
