@@ -28,13 +28,13 @@ Public Class frmServerOptions
 
     Private Delegate Sub RefreshStatusCallback()
 
-    Private Sub btnConfAuth_Click(sender As System.Object, e As System.EventArgs) Handles ConfirmAuthButton.Click
+    Private Sub ConfirmAuthButton_Click(sender As System.Object, e As System.EventArgs) Handles ConfirmAuthButton.Click
         'configure client authentication
         Dim NewClassAuthSetup As New frmAuthSetup()
         NewClassAuthSetup.Owner = Me
         NewClassAuthSetup.ShowDialog()
     End Sub
-    Private Sub btnChangeServerPW_Click(sender As System.Object, e As System.EventArgs) Handles ChangePasswordButton.Click
+    Private Sub ChangePasswordButton_Click(sender As System.Object, e As System.EventArgs) Handles ChangePasswordButton.Click
         ' change server password
         Dim NewServerPW As String = InputBox("Enter new server password  ", , AppHost._settings.ReplyPhrase(), Me.Location.X, Me.Location.Y)
 
@@ -46,7 +46,7 @@ Public Class frmServerOptions
     End Sub
 
 
-    Private Sub btnEnd_Click(sender As System.Object, e As System.EventArgs) Handles EndButton.Click
+    Private Sub EndButton_Click(sender As System.Object, e As System.EventArgs) Handles EndButton.Click
         'exit the server
         On Error Resume Next
 
@@ -71,7 +71,7 @@ Public Class frmServerOptions
 
     End Sub
 
-    Private Sub btnChangeStatus_Click(sender As System.Object, e As System.EventArgs) Handles ChangeStatusButton.Click
+    Private Sub ChangeStatusButton_Click(sender As System.Object, e As System.EventArgs) Handles ChangeStatusButton.Click
         'change server status information
         Dim NewStatus As String = InputBox("Enter new server status.  ", , AppHost._settings.MyStatus(), Me.Location.X, Me.Location.Y)
 
@@ -81,7 +81,7 @@ Public Class frmServerOptions
         End If
     End Sub
 
-    Private Sub btnOptions_Click(sender As System.Object, e As System.EventArgs) Handles SetupButton.Click
+    Private Sub SetupButton_Click(sender As System.Object, e As System.EventArgs) Handles SetupButton.Click
         Dim NewSetup As New frmSetup()
         ' Once the server has started, the host option cannot be changed from setup.
         If AppHost._isStarted Then
@@ -109,11 +109,11 @@ Public Class frmServerOptions
         End If
     End Sub
 
-    Private Sub CopyIPAddressToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyIpMenuItem.Click
+    Private Sub CopyIpMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyIpMenuItem.Click
         My.Computer.Clipboard.SetText(ChatUtilities.GetLocalIPAddress())
     End Sub
 
-    Private Sub CopyPortNumberToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyPortMenuItem.Click
+    Private Sub CopyPortMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles CopyPortMenuItem.Click
         My.Computer.Clipboard.SetText(AppHost._settings.PortNumber())
     End Sub
 
@@ -129,7 +129,7 @@ Public Class frmServerOptions
 
     End Sub
 
-    Private Sub TryToForwardPortsViaUPnPToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ForwardPortsMenuItem.Click
+    Private Sub ForwardPortsMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles ForwardPortsMenuItem.Click
         ' Queues InitUpnp on the UI thread so it runs after the menu click has returned.
         Me.BeginInvoke(New RefreshStatusCallback(AddressOf InitUpnp))
     End Sub
@@ -147,7 +147,7 @@ Public Class frmServerOptions
 
     End Sub
 
-    Private Sub btnManageChatRooms(sender As Object, e As EventArgs) Handles ManageRoomsButton.Click
+    Private Sub ManageRoomsButton_Click(sender As Object, e As EventArgs) Handles ManageRoomsButton.Click
         Dim NewManageChatRoom As New frmManageChatRooms()
         NewManageChatRoom.Owner = Me
         NewManageChatRoom.ShowDialog()
