@@ -11,14 +11,14 @@ Public Class frmServerOptions
 
         Me.Text = My.Application.Info.ProductName & vbTab & vbTab & AppHost._settings.GetClientVersion()
 
-        CenterForm()
+        PlaceAtBottomRight()
     End Sub
 
     ''' <summary>
     ''' Places the form at the bottom right of the primary screen's working area with a 3 pixel
     ''' margin, e.g. a 1920x1040 area and a 400x250 form give (1517, 787).
     ''' </summary>
-    Private Sub CenterForm()
+    Private Sub PlaceAtBottomRight()
         'set the servers position to the bottom right
         Dim NewX As Integer = My.Computer.Screen.WorkingArea.Width - Me.Width - 3
         Dim NewY As Integer = My.Computer.Screen.WorkingArea.Height - Me.Height - 3
