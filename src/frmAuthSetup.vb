@@ -41,7 +41,7 @@ Partial Public Class frmAuthSetup
     ''' The dialog stays open when SaveSettings returns False, so the empty password can be
     ''' corrected.
     ''' </summary>
-    Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles OkButton.Click
+    Private Sub OkButton_Click(sender As Object, e As EventArgs) Handles OkButton.Click
         If SaveSettings() Then
             DialogResult = Windows.Forms.DialogResult.OK
             Close()
@@ -70,7 +70,7 @@ Partial Public Class frmAuthSetup
         Return True
     End Function
 
-    Private Sub btnCreate_Click(sender As Object, e As EventArgs) Handles CreateButton.Click
+    Private Sub CreateButton_Click(sender As Object, e As EventArgs) Handles CreateButton.Click
         Dim frm As New frmUser
         If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then
             If Not AppHost._accounts.SaveCredentials(frm.UserNameBox.Text, frm.PasswordBox.Text, frm.KeyTextBox.Text, frm.UseKeyCheck.Checked) Then
@@ -104,7 +104,7 @@ Partial Public Class frmAuthSetup
         End If
     End Sub
 
-    Private Sub btnDelete_Click(sender As Object, e As EventArgs) Handles DeleteButton.Click
+    Private Sub DeleteButton_Click(sender As Object, e As EventArgs) Handles DeleteButton.Click
         If UserListBox.SelectedItems.Count > 0 Then
             Dim res As DialogResult = MsgBox("Are you sure you want to delete the selected user?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo)
             Dim user As String = UserListBox.SelectedItems.Item(0).ToString
@@ -119,15 +119,15 @@ Partial Public Class frmAuthSetup
         End If
     End Sub
 
-    Private Sub rbNoAuth_CheckedChanged(sender As Object, e As EventArgs) Handles NoAuthRadio.CheckedChanged
+    Private Sub NoAuthRadio_CheckedChanged(sender As Object, e As EventArgs) Handles NoAuthRadio.CheckedChanged
         FillPanel()
     End Sub
 
-    Private Sub rbPasswordOnly_CheckedChanged(sender As Object, e As EventArgs) Handles PasswordOnlyRadio.CheckedChanged
+    Private Sub PasswordOnlyRadio_CheckedChanged(sender As Object, e As EventArgs) Handles PasswordOnlyRadio.CheckedChanged
         FillPanel()
     End Sub
 
-    Private Sub rbCredentials_CheckedChanged(sender As Object, e As EventArgs) Handles CredentialsRadio.CheckedChanged
+    Private Sub CredentialsRadio_CheckedChanged(sender As Object, e As EventArgs) Handles CredentialsRadio.CheckedChanged
         FillPanel()
     End Sub
 

@@ -8,7 +8,7 @@ Public Class frmTransmittedData
     Private ReadOnly waiting As New Queue(Of String)
     Private WithEvents ShowTimer As New Timer With {.Interval = 50}
 
-    Private Sub frmRemoteConnection_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmTransmittedData_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         CheckForIllegalCrossThreadCalls = False
         ShowTimer.Start()
     End Sub
