@@ -1,6 +1,6 @@
 Public Class frmSetup
 
-    Private ADV As Boolean = False
+    Private advancedShown As Boolean = False
 
     Private Sub OkButton_Click(sender As System.Object, e As System.EventArgs) Handles OkButton.Click
         AppHost._settings.NickName = NickNameBox.Text
@@ -115,17 +115,17 @@ Public Class frmSetup
     End Sub
 
     Private Sub AdvancedButton_Click(sender As System.Object, e As System.EventArgs) Handles AdvancedButton.Click
-        If ADV Then
-            ' Each toggle adds or removes the whole OptionsPanel height (163). ADV is True while
+        If advancedShown Then
+            ' Each toggle adds or removes the whole OptionsPanel height (163). advancedShown is True while
             ' the panel is shown.
             Me.Height = Me.Height - OptionsPanel.Height
             OptionsPanel.Visible = False
-            ADV = False
+            advancedShown = False
             AdvancedButton.Text = "Advanced"
         Else
             Me.Height = Me.Height + OptionsPanel.Height
             OptionsPanel.Visible = True
-            ADV = True
+            advancedShown = True
             AdvancedButton.Text = "Advanced <<"
         End If
     End Sub
