@@ -71,11 +71,11 @@ Public Class Group
     If objGroupMembers.MemberList.Count > 0 Then
       For i As Integer = 0 To objGroupMembers.MemberList.Count - 1
         Dim sg As String = FromNick & ChatUtilities.FieldSeparator & Message
-        Dim enc_sg As String = objGroupMembers.MemberCPObject(i).EncryptMessage(sg)
-        Dim sock As TcpClient = objGroupMembers.MemberCPObject(i)._client
+        Dim enc_sg As String = objGroupMembers.MemberConnections(i).EncryptMessage(sg)
+        Dim sock As TcpClient = objGroupMembers.MemberConnections(i)._client
         If IsNothing(sock) = False Then
           If sock.Connected = True Then
-            objGroupMembers.MemberCPObject(i).SendData(MessageCodes.GROUPCHATMESSAGE, enc_sg)
+            objGroupMembers.MemberConnections(i).SendData(MessageCodes.GROUPCHATMESSAGE, enc_sg)
           End If
         End If
       Next

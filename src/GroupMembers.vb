@@ -3,21 +3,21 @@
 ''' both must always be added to and removed from together.
 ''' </summary>
 Public Class GroupMembers
-  Public Delegate Sub MemberDisconnectedHandler(ByVal p0 As String)
-  Public Delegate Sub MemberJoinedHandler(ByVal p0 As String)
+  Public Delegate Sub MemberDisconnectedHandler(ByVal nickName As String)
+  Public Delegate Sub MemberJoinedHandler(ByVal nickName As String)
 
   Private objMemberNicks As New List(Of String)
-  Private objMemberCP As New List(Of ChatConnectionContext)
+  Private objMemberConnections As New List(Of ChatConnectionContext)
 
   Public Event MemberJoined As MemberJoinedHandler
   Public Event MemberDisconnected As MemberDisconnectedHandler
 
-  Public Function AddMember(ByVal NickName As String, ByVal cp As ChatConnectionContext) As Boolean
+  Public Function AddMember(ByVal NickName As String, ByVal connection As ChatConnectionContext) As Boolean
     'returns false if member has already been added
     If MemberExists(NickName) = False Then
       RaiseEvent MemberJoined(NickName)
       objMemberNicks.Add(NickName)
-      objMemberCP.Add(cp)
+      objMemberConnections.Add(connection)
       Return True
     End If
     Return False
@@ -30,7 +30,7 @@ Public Class GroupMembers
     If index >= 0 Then
       RaiseEvent MemberDisconnected(NickName)
       objMemberNicks.RemoveAt(index)
-      objMemberCP.RemoveAt(index)
+      objMemberConnections.RemoveAt(index)
 
       Return True
     End If
@@ -67,9 +67,9 @@ Public Class GroupMembers
     End Get
   End Property
 
-  Public ReadOnly Property MemberCPObject() As List(Of ChatConnectionContext)
+  Public ReadOnly Property MemberConnections() As List(Of ChatConnectionContext)
     Get
-      Return objMemberCP
+      Return objMemberConnections
     End Get
   End Property
 
