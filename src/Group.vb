@@ -70,12 +70,12 @@ Public Class Group
   Public Sub SendMessageToMembers(ByVal FromNick As String, ByVal Message As String)
     If objGroupMembers.MemberList.Count > 0 Then
       For i As Integer = 0 To objGroupMembers.MemberList.Count - 1
-        Dim sg As String = FromNick & ChatUtilities.FieldSeparator & Message
-        Dim enc_sg As String = objGroupMembers.MemberConnections(i).EncryptMessage(sg)
+        Dim nickAndMessage As String = FromNick & ChatUtilities.FieldSeparator & Message
+        Dim encryptedMessage As String = objGroupMembers.MemberConnections(i).EncryptMessage(nickAndMessage)
         Dim sock As TcpClient = objGroupMembers.MemberConnections(i)._client
         If IsNothing(sock) = False Then
           If sock.Connected = True Then
-            objGroupMembers.MemberConnections(i).SendData(MessageCodes.GROUPCHATMESSAGE, enc_sg)
+            objGroupMembers.MemberConnections(i).SendData(MessageCodes.GROUPCHATMESSAGE, encryptedMessage)
           End If
         End If
       Next
