@@ -1,6 +1,6 @@
 Public Class frmWebcamShare
   Public ownr As frmChat
-  Private hCam As Integer
+  Private camIndex As Integer
   Private hVideo As Integer
 
   Private Sub frmWebcamShare_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
@@ -9,13 +9,13 @@ Public Class frmWebcamShare
 
 
   ''' <summary>
-  ''' Opens the camera first, because the preview passes hCam both as the capture window's name and
+  ''' Opens the camera first, because the preview passes camIndex both as the capture window's name and
   ''' as the message argument.
   ''' </summary>
   Private Sub frmWebcamShare_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
     System.Windows.Forms.Control.CheckForIllegalCrossThreadCalls = False
 
-    hCam = AppHost._settings.WebCamIndex()
+    camIndex = AppHost._settings.WebCamIndex()
 
     WebcamStart()
   End Sub
@@ -27,13 +27,13 @@ Public Class frmWebcamShare
     l_Height = pview.Height
     l_Width = pview.Width
 
-    hVideo = CaptureApi.capCreateCaptureWindowA(CStr(hCam), &H50000000, _
+    hVideo = CaptureApi.capCreateCaptureWindowA(CStr(camIndex), &H50000000, _
                                 0, 0, 640, 480, _
                                 pview.Handle.ToInt32, 0)
 
     ' Only a nonzero reply to this first message leads to the rest of the set-up and the resize.
     ' Otherwise the capture window is destroyed and the preview box is left blank and black.
-    If CaptureApi.SendMessage(hVideo, 1034, hCam, 0) <> 0 Then
+    If CaptureApi.SendMessage(hVideo, 1034, camIndex, 0) <> 0 Then
       CaptureApi.SendMessage(hVideo, 1077, -1, 0)
       CaptureApi.SendMessage(hVideo, 1076, 66, 0)
       CaptureApi.SendMessage(hVideo, 1074, -1, 0)
@@ -57,7 +57,7 @@ Public Class frmWebcamShare
   ''' </summary>
   Private Sub WebcamStop()
     On Error Resume Next
-    CaptureApi.SendMessage(hVideo, 1035, hCam, 0)
+    CaptureApi.SendMessage(hVideo, 1035, camIndex, 0)
     CaptureApi.DestroyWindow(hVideo)
     pview.Image = Nothing
     pview.SizeMode = PictureBoxSizeMode.StretchImage
