@@ -23,9 +23,6 @@ Public Class frmWebcamShare
   Private Sub WebcamStart()
     On Error Resume Next
 
-    Dim l_Height, l_Width As Integer
-    l_Height = pview.Height
-    l_Width = pview.Width
 
     hVideo = CaptureApi.capCreateCaptureWindowA(CStr(camIndex), &H50000000, _
                                 0, 0, 640, 480, _
