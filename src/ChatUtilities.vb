@@ -24,10 +24,9 @@ Partial Friend Module ChatUtilities
             ' Windows on several threads log at once (two chats that drop together); a second
             ' writer to the same file would fail with a sharing violation.
             SyncLock LogLock
-                Dim DirLog = GetExecutablePath()
-                Dim LogFileS As String = DirLog & "Error Logs\"
-                Dim LogFileName As String = LogFileS & Subject & "-" & Now.Day & "-" & Now.Month & "-" & Now.Year & StringLookup.GetString(-930270837)
-                If IO.Directory.Exists(LogFileS) = False Then IO.Directory.CreateDirectory(LogFileS)
+                Dim LogFolder As String = GetExecutableFolder() & "Error Logs\"
+                Dim LogFileName As String = LogFolder & Subject & "-" & Now.Day & "-" & Now.Month & "-" & Now.Year & StringLookup.GetString(-930270837)
+                If IO.Directory.Exists(LogFolder) = False Then IO.Directory.CreateDirectory(LogFolder)
                 If IO.File.Exists(LogFileName) Then
                     Body = vbCrLf & "=====" & Now & vbCrLf & Body
                 Else
@@ -136,13 +135,13 @@ Partial Friend Module ChatUtilities
         If IpAddrS.StartsWith("127.") Then Return True  '127.0.0.0 to 127.255.255.255 = the "Loopback" or "Localhost" IP Address range, so this is local.
         If IpAddrS.StartsWith("172.") Then
             Dim Octets = IpAddrS.Split(".")
-            Dim IpVal16 = CInt(Octets(1))
-            If IpVal16 >= 16 And IpVal16 <= 31 Then Return True '172.16.0.0 to 172.31.255.255 are internal IP Address Ranges.
+            Dim SecondOctet = CInt(Octets(1))
+            If SecondOctet >= 16 And SecondOctet <= 31 Then Return True '172.16.0.0 to 172.31.255.255 are internal IP Address Ranges.
         End If
         If IpAddrS.StartsWith("192.") Then
             Dim Octets = IpAddrS.Split(".")
-            Dim IpVal18 = CInt(Octets(1))
-            If IpVal18 = 168 Then Return True
+            Dim SecondOctet = CInt(Octets(1))
+            If SecondOctet = 168 Then Return True
         End If
         Return False
     End Function
@@ -188,8 +187,7 @@ Partial Friend Module ChatUtilities
     ''' Returns the folder of the current application's executable, ending with a backslash.
     ''' </summary>
     ''' <returns>A string containing the full path of the current application.</returns>
-    Public Function GetExecutablePath()
-        Dim appPath As Object = Environment.CurrentDirectory
+    Public Function GetExecutableFolder()
         Dim currentFoundIndex As Integer = 0
         Dim lastFoundIndex As Integer
         Dim ExePath = System.Reflection.Assembly.GetExecutingAssembly.Location
@@ -209,7 +207,7 @@ Partial Friend Module ChatUtilities
     End Function
 
     Public Function BuildSeedString(ByVal RepeatCount As Integer, ByVal KeySize As Integer) As String
-        If RepeatCount = 0 Then RepeatCount = GetPollInterval(KeySize)
+        If RepeatCount = 0 Then RepeatCount = GetSeedLength(KeySize)
         Dim TS As New RandomTextMixer()
         Dim Res As String = String.Empty
         TS.SetFirstSource("M")
@@ -219,7 +217,7 @@ Partial Friend Module ChatUtilities
         Return Res
     End Function
 
-    Public Function GetPollInterval(ByVal KeySize As Integer) As Integer
+    Public Function GetSeedLength(ByVal KeySize As Integer) As Integer
         Select Case KeySize
             Case 1024
                 Return 50
@@ -257,8 +255,7 @@ Partial Friend Module ChatUtilities
     Public Function GetFileSize(ByVal fName As String) As Long
         If IO.File.Exists(fName) Then
             Dim fInfo As New IO.FileInfo(fName)
-            Dim numBytes = fInfo.Length
-            Return numBytes
+            Return fInfo.Length
         Else
             Return 0
         End If

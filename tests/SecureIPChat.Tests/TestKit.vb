@@ -247,7 +247,7 @@ Friend Module TestKit
 
     ''' <summary>What the program has logged under subject today (read shared, so it can go on writing).</summary>
     Public Function LogText(ByVal subject As String) As String
-        Dim path As String = ChatUtilities.GetExecutablePath() & "Error Logs\" & subject & "-" & Now.Day & "-" & Now.Month & "-" & Now.Year & StringLookup.GetString(-930270837)
+        Dim path As String = ChatUtilities.GetExecutableFolder() & "Error Logs\" & subject & "-" & Now.Day & "-" & Now.Month & "-" & Now.Year & StringLookup.GetString(-930270837)
         If Not IO.File.Exists(path) Then Return String.Empty
         Using reader As New IO.StreamReader(New IO.FileStream(path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite))
             Return reader.ReadToEnd()
