@@ -8,7 +8,6 @@ Public NotInheritable Class RijndaelCipher
     End Sub
 
     Public Function Encrypt(ByVal plainText As String, ByVal passPhrase As String, ByVal saltValue As String, ByVal keySize As Integer, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal hashAlgorithm As String) As String
-        Dim cipherText As String
         Dim cipherTextBytes As Byte()
         Dim cryptStream As CryptoStream
         Dim encryptor As ICryptoTransform
@@ -31,8 +30,7 @@ Public NotInheritable Class RijndaelCipher
         cipherTextBytes = memStream.ToArray()
         memStream.Close()
         cryptStream.Close()
-        cipherText = Convert.ToBase64String(cipherTextBytes)
-        Return cipherText
+        Return Convert.ToBase64String(cipherTextBytes)
     End Function
 
     Public Function DecryptString(ByVal cipherText As String, ByVal passPhrase As String, ByVal saltValue As String, ByVal keySize As Integer, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal hashAlgorithm As String) As String
@@ -45,7 +43,6 @@ Public NotInheritable Class RijndaelCipher
         Dim keyBytes As Byte()
         Dim memStream As MemoryStream
         Dim keyDerivation As Rfc2898DeriveBytes
-        Dim plainText As String
         Dim plainTextBytes As Byte()
         Dim saltValueBytes As Byte() = Encoding.ASCII.GetBytes(saltValue)
         cipherTextBytes = Convert.FromBase64String(cipherText)
@@ -60,15 +57,12 @@ Public NotInheritable Class RijndaelCipher
         decryptedByteCount = cryptStream.Read(plainTextBytes, 0, plainTextBytes.Length)
         memStream.Close()
         cryptStream.Close()
-        plainText = Encoding.UTF8.GetString(plainTextBytes, 0, decryptedByteCount)
-        Return plainText
+        Return Encoding.UTF8.GetString(plainTextBytes, 0, decryptedByteCount)
     End Function
 
     Public Function Encrypt(ByVal plainTextBytes As Byte(), ByVal passPhrase As String, ByVal saltValue As String, ByVal keySize As Integer, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal hashAlgorithm As String, ByVal returnBase64 As Boolean) As Object
-        Dim cipherText As String
         Dim cipherTextBytes As Byte()
         Dim cryptStream As CryptoStream
-        Dim result As Object
         Dim encryptor As ICryptoTransform
         Dim initVectorBytes As Byte() = Encoding.ASCII.GetBytes(initVector)
         Dim keyBytes As Byte()
@@ -87,13 +81,11 @@ Public NotInheritable Class RijndaelCipher
         cipherTextBytes = memStream.ToArray()
         memStream.Close()
         cryptStream.Close()
-        cipherText = Convert.ToBase64String(cipherTextBytes)
         If returnBase64 Then
-            result = cipherText
+            Return Convert.ToBase64String(cipherTextBytes)
         Else
-            result = cipherTextBytes
+            Return cipherTextBytes
         End If
-        Return result
     End Function
 
     Public Function DecryptToBytes(ByVal cipherText As String, ByVal passPhrase As String, ByVal saltValue As String, ByVal keySize As Integer, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal hashAlgorithm As String) As Byte()
@@ -106,7 +98,6 @@ Public NotInheritable Class RijndaelCipher
         Dim keyBytes As Byte()
         Dim memStream As MemoryStream
         Dim keyDerivation As Rfc2898DeriveBytes
-        Dim plainText As String
         Dim plainTextBytes As Byte()
         Dim saltValueBytes As Byte() = Encoding.ASCII.GetBytes(saltValue)
         cipherTextBytes = Convert.FromBase64String(cipherText)
@@ -121,13 +112,11 @@ Public NotInheritable Class RijndaelCipher
         decryptedByteCount = cryptStream.Read(plainTextBytes, 0, plainTextBytes.Length)
         memStream.Close()
         cryptStream.Close()
-        plainText = Encoding.UTF8.GetString(plainTextBytes, 0, decryptedByteCount)
         ReDim Preserve plainTextBytes(decryptedByteCount - 1)
         Return plainTextBytes
     End Function
 
     Public Function Decrypt(ByVal cipherBytes As Byte(), ByVal passPhrase As String, ByVal saltValue As String, ByVal keySize As Integer, ByVal passwordIterations As Integer, ByVal initVector As String, ByVal hashAlgorithm As String) As Byte()
-        Dim cipherTextBytes As Byte()
         Dim cryptStream As CryptoStream
         Dim decryptedByteCount As Integer
         Dim decryptor As ICryptoTransform
@@ -135,22 +124,19 @@ Public NotInheritable Class RijndaelCipher
         Dim keyBytes As Byte()
         Dim memStream As MemoryStream
         Dim keyDerivation As Rfc2898DeriveBytes
-        Dim plainText As String
         Dim plainTextBytes As Byte()
         Dim saltValueBytes As Byte() = Encoding.ASCII.GetBytes(saltValue)
-        cipherTextBytes = cipherBytes
         keyDerivation = New Rfc2898DeriveBytes(passPhrase, saltValueBytes, passwordIterations)
         keyBytes = keyDerivation.GetBytes(CInt(keySize / 8))
         Dim symmetricKey As New RijndaelManaged()
         symmetricKey.Mode = CipherMode.CBC
         decryptor = symmetricKey.CreateDecryptor(keyBytes, initVectorBytes)
-        memStream = New MemoryStream(cipherTextBytes)
+        memStream = New MemoryStream(cipherBytes)
         cryptStream = New CryptoStream(memStream, decryptor, CryptoStreamMode.Read)
-        plainTextBytes = New Byte(cipherTextBytes.Length) {}
+        plainTextBytes = New Byte(cipherBytes.Length) {}
         decryptedByteCount = cryptStream.Read(plainTextBytes, 0, plainTextBytes.Length)
         memStream.Close()
         cryptStream.Close()
-        plainText = Encoding.UTF8.GetString(plainTextBytes, 0, decryptedByteCount)
         ReDim Preserve plainTextBytes(decryptedByteCount - 1)
         Return plainTextBytes
     End Function
