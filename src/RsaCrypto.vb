@@ -33,12 +33,10 @@ Public NotInheritable Class RsaCrypto
     Public Shared Function DecryptData(ByVal data As Byte(), ByVal privateKeyXml As String) As EncryptedPayload
         Dim result As EncryptedPayload
         Try
-            Dim payload As EncryptedPayload
             Using rsa As New RSACryptoServiceProvider()
                 rsa.FromXmlString(privateKeyXml)
-                payload = New EncryptedPayload(DecryptData(data, rsa.ExportParameters(True), False))
+                result = New EncryptedPayload(DecryptData(data, rsa.ExportParameters(True), False))
             End Using
-            result = payload
         Catch ex As Exception
             Throw New Exception(StringLookup.GetString(-930252691) & ex.Message, ex)
         End Try
@@ -48,12 +46,10 @@ Public NotInheritable Class RsaCrypto
     Private Shared Function EncryptData(ByVal data As Byte(), ByVal key As RSAParameters, ByVal useOaep As Boolean) As Byte()
         Dim result As Byte()
         Try
-            Dim encrypted As Byte()
             Using rsa As New RSACryptoServiceProvider()
                 rsa.ImportParameters(key)
-                encrypted = rsa.Encrypt(data, useOaep)
+                result = rsa.Encrypt(data, useOaep)
             End Using
-            result = encrypted
         Catch ex As CryptographicException
             Throw New Exception(StringLookup.GetString(-930252769) & ex.Message, ex)
         End Try
@@ -63,12 +59,10 @@ Public NotInheritable Class RsaCrypto
     Private Shared Function DecryptData(ByVal data As Byte(), ByVal key As RSAParameters, ByVal useOaep As Boolean) As Byte()
         Dim result As Byte()
         Try
-            Dim decrypted As Byte()
             Using rsa As New RSACryptoServiceProvider()
                 rsa.ImportParameters(key)
-                decrypted = rsa.Decrypt(data, useOaep)
+                result = rsa.Decrypt(data, useOaep)
             End Using
-            result = decrypted
         Catch ex As CryptographicException
             Throw New Exception(StringLookup.GetString(-930252748) & ex.Message, ex)
         End Try
