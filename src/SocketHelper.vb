@@ -7,13 +7,9 @@ Public NotInheritable Class SocketHelper
     Public Shared Function GetRemoteEndpoint(ByVal tcp As TcpClient) As HostEndpoint
         Dim socketProperty As PropertyInfo = tcp.GetStream().GetType().GetProperty("Socket", BindingFlags.Instance Or BindingFlags.NonPublic)
         Dim parts() As String
-        Dim remote As EndPoint
-        Dim result As HostEndpoint
         Dim remoteSocket As Socket = CType(socketProperty.GetValue(tcp.GetStream(), Nothing), Socket)
-        remote = remoteSocket.RemoteEndPoint
-        parts = remote.ToString().Split(":"c)
-        result = New HostEndpoint(String.Join(":", parts, 0, parts.Length - 1), parts(parts.Length - 1)) ' an IPv6 address holds colons too
-        Return result
+        parts = remoteSocket.RemoteEndPoint.ToString().Split(":"c)
+        Return New HostEndpoint(String.Join(":", parts, 0, parts.Length - 1), parts(parts.Length - 1)) ' an IPv6 address holds colons too
     End Function
 
     Public NotInheritable Class HostEndpoint
