@@ -11,9 +11,7 @@ Public NotInheritable Class EncryptedPayload
 
     ' Return unicode string
     Public Function GetText() As String
-        Dim unicodeEncoder As New System.Text.UnicodeEncoding()
-
-        Return unicodeEncoder.GetString(iData)
+        Return New System.Text.UnicodeEncoding().GetString(iData)
     End Function
 
     ' Return base64 string
