@@ -8,7 +8,7 @@ Partial Public NotInheritable Class KeyMaterial
     Private Function CreateKeypair() As Boolean
         Try
             Using rsa As New RSACryptoServiceProvider()
-                rsa.FromXmlString(Caveat)
+                rsa.FromXmlString(KeyText)
                 KeyPrivate = rsa.ExportCspBlob(Not rsa.PublicOnly)
             End Using
             Return True

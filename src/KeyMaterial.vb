@@ -17,7 +17,7 @@ Partial Public NotInheritable Class KeyMaterial
     ''' <summary>
     ''' The text the keypair is created from.
     ''' </summary>
-    Private Caveat As String = String.Empty
+    Private KeyText As String = String.Empty
 
     ''' <summary>
     ''' Initiates a new instance of the KeyMaterial class.  Do not call this method directly, use the KeyMaterial(string) overload.
@@ -32,7 +32,7 @@ Partial Public NotInheritable Class KeyMaterial
     ''' <param name="TEXT">The key text.</param>
     Public Sub New(ByVal [TEXT] As String)
         Valid = False
-        Caveat = [TEXT]
+        KeyText = [TEXT]
         Valid = CreateKeypair()
     End Sub
 End Class
