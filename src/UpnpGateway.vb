@@ -1,13 +1,13 @@
 Imports ManagedUPnP
 
 Public NotInheritable Class UpnpGateway
-    Private success As Boolean
+    Private discoveryComplete As Boolean
     Private errorMessage As String
     Private upnpServices As Services
     Private upnpService As Service
 
     Public Sub New()
-        success = False
+        discoveryComplete = False
         errorMessage = String.Empty
         upnpService = Nothing
     End Sub
@@ -18,7 +18,7 @@ Public NotInheritable Class UpnpGateway
         HasService = Not upnpService Is Nothing
     End Function
     Public Function IsDiscoveryComplete() As Boolean
-        IsDiscoveryComplete = success
+        IsDiscoveryComplete = discoveryComplete
     End Function
     Public Function GetExternalIpAddress() As String
         If upnpService Is Nothing = False Then
@@ -75,7 +75,7 @@ Public NotInheritable Class UpnpGateway
     Public Sub DiscoverServices()
         'OK UPnP Started, lets see us of it is able to find the device.
         Try
-            success = False
+            discoveryComplete = False
             upnpServices = Discovery.FindServices(UPnP_Definitions.WANIPConnectionService)
             If upnpServices.Count >= 1 Then
                 upnpService = upnpServices(0)
@@ -95,11 +95,11 @@ Public NotInheritable Class UpnpGateway
                     End If
                 End If
             End If
-            success = True
+            discoveryComplete = True
         Catch ex As Exception
             ChatUtilities.AppendLogEntry(UPnP_Definitions.Logging, "UPnPPortMap: Error: " & ex.Message)
             errorMessage = ex.Message
-            success = True
+            discoveryComplete = True
         End Try
     End Sub
 End Class
