@@ -154,8 +154,7 @@ Partial Friend Module ChatUtilities
     ''' <remarks>The text string must be encoded as "YYYY-MM-DD-24H-12M-24S".</remarks>
     Public Function ParseDateTime(ByVal DateTimeS As String) As DateTime
         Dim D1 = DateTimeS.Split("-")
-        Dim FoundDate As New DateTime(CInt(D1(0)), CInt(D1(1)), CInt(D1(2)), CInt(D1(3)), CInt(D1(4)), CInt(D1(5)))
-        Return FoundDate
+        Return New DateTime(CInt(D1(0)), CInt(D1(1)), CInt(D1(2)), CInt(D1(3)), CInt(D1(4)), CInt(D1(5)))
     End Function
 
     ''' <summary>
@@ -209,12 +208,10 @@ Partial Friend Module ChatUtilities
     Public Function BuildSeedString(ByVal RepeatCount As Integer, ByVal KeySize As Integer) As String
         If RepeatCount = 0 Then RepeatCount = GetSeedLength(KeySize)
         Dim TS As New RandomTextMixer()
-        Dim Res As String = String.Empty
         TS.SetFirstSource("M")
         TS.SetSecondSource("PM")
         TS.SetRepeatCount(RepeatCount)
-        Res = TS.Generate(0)
-        Return Res
+        Return TS.Generate(0)
     End Function
 
     Public Function GetSeedLength(ByVal KeySize As Integer) As Integer
