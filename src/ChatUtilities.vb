@@ -185,7 +185,7 @@ Partial Friend Module ChatUtilities
     ''' <summary>
     ''' Returns the folder of the current application's executable, ending with a backslash.
     ''' </summary>
-    ''' <returns>A string containing the full path of the current application.</returns>
+    ''' <returns>A string containing the folder of the current application.</returns>
     Public Function GetExecutableFolder()
         Dim currentFoundIndex As Integer = 0
         Dim lastFoundIndex As Integer
