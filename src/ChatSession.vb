@@ -6,11 +6,10 @@ Imports ChatUtilities
 Public NotInheritable Class ChatSession
     Inherits ApplicationContext
 
-    Private youraddress As String = String.Empty
+    Private hostAddress As String = String.Empty
     Public Client As TcpClient = Nothing
-    Private response As SocketHelper.HostEndpoint
-    Private mthBool As Boolean = True
-    Private myBool As Boolean = True
+    Private remoteEndpoint As SocketHelper.HostEndpoint
+    Private keepReading As Boolean = True
     Private ConnectionEstablished As Boolean = False
     Dim WithEvents BackgroundWorker1 As New BackgroundWorker
     Private WithEvents snd As New AudioPlayer
@@ -69,7 +68,7 @@ Public NotInheritable Class ChatSession
         frmCall = New frmDirectVoiceCall(ip)
         frmCall.CallStateLabel.Text = "Calling"
         frmCall.Show()
-        Me.youraddress = ip
+        Me.hostAddress = ip
         Me.BackgroundWorker1.WorkerReportsProgress = True
         Me.BackgroundWorker1.RunWorkerAsync()
     End Sub
@@ -81,9 +80,9 @@ Public NotInheritable Class ChatSession
                     MyKeys = Keypair.CreateNewKeys
                     'Connecting to the desired ip and port number
                     Client = New TcpClient
-                    Client.Connect(youraddress, AppHost._settings.PortNumber)
+                    Client.Connect(hostAddress, AppHost._settings.PortNumber)
                 Catch ex As Exception
-                    mthBool = False
+                    keepReading = False
                     BackgroundWorker1.ReportProgress(-2)
                 End Try
             End If
@@ -91,12 +90,11 @@ Public NotInheritable Class ChatSession
                 Dim myMes As String
                 'Sending id password
                 BackgroundWorker1.ReportProgress(1)
-                response = SocketHelper.GetRemoteEndpoint(Client)
-                myBool = True
+                remoteEndpoint = SocketHelper.GetRemoteEndpoint(Client)
                 'Receive the response from the server
                 Dim buffer(1024) As Byte
                 Dim message As String = String.Empty
-                While mthBool
+                While keepReading
                     Try
                         Dim byteCount As Integer = Client.GetStream.Read(buffer, 0, buffer.Length)
                         If byteCount > 0 Then
@@ -214,7 +212,7 @@ Public NotInheritable Class ChatSession
                                     Case MessageCodes.AUDIOTRANSFERSTOP
                                         Me.BackgroundWorker1.ReportProgress(-5)
                                         Disconnect()
-                                        mthBool = False
+                                        keepReading = False
                                     Case MessageCodes.DISCONNECTED
                                         RunOnOwnThread(frmCall, Sub() frmCall.CallStateLabel.Text = "Disconnected: " & content)
                                         MsgBoxOn(frmCall, "Disconnected: " & content, MsgBoxStyle.Exclamation) 'told before the host closes the connection, which closes the call window
@@ -227,17 +225,17 @@ Public NotInheritable Class ChatSession
                             Loop
                         Else
                             'the other side has closed the connection
-                            mthBool = False
+                            keepReading = False
                         End If
                     Catch ex As Exception
-                        mthBool = False
+                        keepReading = False
                         AppendLogEntry(Logging, "ERROR" & ex.Message)
                         Disconnect()
                     End Try
                 End While
             End If
         Catch ex As Exception
-            mthBool = False
+            keepReading = False
             BackgroundWorker1.ReportProgress(-2)
         End Try
     End Sub
@@ -293,7 +291,7 @@ AskForKeyFile:
                             Dim allertMessage As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", partnerCheckingKey)
                             SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, allertMessage.GetBase64)
                             Disconnect()
-                            mthBool = False
+                            keepReading = False
                             frmCall.CallStateLabel.Text = "Call Refused from User"
                         End If
 CryptStart:
@@ -366,7 +364,7 @@ CryptStart:
         SendMessage(MessageCodes.AUDIOTRANSFERSTOP, String.Empty)
         SendMessage(MessageCodes.DISCONNECTED, String.Empty)
         snd.StopRecordMono()
-        mthBool = False
+        keepReading = False
         Disconnect()
     End Sub
 End Class
