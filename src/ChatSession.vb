@@ -24,14 +24,14 @@ Public NotInheritable Class ChatSession
     ''' Key used to encrypt last encryption key
     ''' </summary>
     ''' <remarks></remarks>
-    Private partnerCheckingKey As String = String.Empty
+    Private partnerPublicKey As String = String.Empty
     ''' <summary>
     ''' Length of the session encryption key string
     ''' </summary>
     ''' <remarks></remarks>
-    Private cryptedEncryptionKeyLength As Integer = 2048
+    Private partnerKeySize As Integer = 2048
 
-    Private foreignAlgorithyProtoSize As Integer = 44
+    Private foreignBuildNumber As Integer = 44
     ''' <summary>
     ''' Salt that is used to add entropy to key during generation
     ''' </summary>
@@ -108,15 +108,15 @@ Public NotInheritable Class ChatSession
                                 Dim content As String = message_Split(1)
                                 Select Case CType([Enum].Parse(GetType(MessageCodes), code.ToUpper), MessageCodes)
                                     Case MessageCodes.GREETING
-                                        Dim proto As String = message_Split(1)
-                                        Dim piper As Integer = CInt(message_Split(2))
-                                        partnerCheckingKey = proto
-                                        cryptedEncryptionKeyLength = piper
+                                        Dim publicKey As String = message_Split(1)
+                                        Dim keySize As Integer = CInt(message_Split(2))
+                                        partnerPublicKey = publicKey
+                                        partnerKeySize = keySize
                                         Try
-                                            Dim foreignAPS As String = message_Split(3)
-                                            Integer.TryParse(foreignAPS, foreignAlgorithyProtoSize)
+                                            Dim foreignBuild As String = message_Split(3)
+                                            Integer.TryParse(foreignBuild, foreignBuildNumber)
                                         Catch ex As Exception
-                                            foreignAlgorithyProtoSize = 44
+                                            foreignBuildNumber = 44
                                         End Try
                                         myMes = MyKeys.Publickey & FieldSeparator & AppHost._settings.PortNumber & FieldSeparator & AppHost._settings.GetClientVersion() & FieldSeparator & 1
                                         SendMessage(MessageCodes.GREETINGRESPONSE, myMes)
@@ -128,17 +128,17 @@ Public NotInheritable Class ChatSession
                                                                     frmCall.Text = "ESS-Secure Direct Call with " & Nickname
                                                                     frmCall.CallStateLabel.Text = "Call Accepted"
                                                                 End Sub)
-                                        Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.NickName, partnerCheckingKey)
+                                        Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.NickName, partnerPublicKey)
                                         SendMessage(MessageCodes.NICKNAMESETRESPONSE, ams.GetBase64)
                                         If AppHost._settings.myStatus <> String.Empty Then
-                                            Dim smsg As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.myStatus, partnerCheckingKey)
+                                            Dim smsg As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.myStatus, partnerPublicKey)
                                             SendMessage(MessageCodes.STATUSCHANGE, smsg.GetBase64)
                                         End If
 
                                         GenerateEncryptionKey()
                                     Case MessageCodes.PUBLICKEYSET
                                         'From the server, told me his public key
-                                        partnerCheckingKey = content
+                                        partnerPublicKey = content
 
                                     Case MessageCodes.LASTENCRYPTIONKEY
                                         Dim msg() As Byte = Convert.FromBase64String(content)
@@ -169,7 +169,7 @@ Public NotInheritable Class ChatSession
                                                     Application.Exit()
                                                     Exit Select
                                                 End If
-                                                Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, partnerCheckingKey)
+                                                Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, partnerPublicKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, ams.GetBase64)
                                             Case authtype.Credentials
                                                 lastAskedAuth = authtype.Credentials
@@ -181,7 +181,7 @@ Public NotInheritable Class ChatSession
 
 
                                                 Dim sharedAuth As String = AppHost._settings.NickName & FieldSeparator & AppHost._settings.UserPassword
-                                                Dim rms As EncryptedPayload = RsaCrypto.EncryptText(sharedAuth, partnerCheckingKey)
+                                                Dim rms As EncryptedPayload = RsaCrypto.EncryptText(sharedAuth, partnerPublicKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, rms.GetBase64)
                                             Case Else
                                                 MsgBoxOn(frmCall, "Partner is using an unknown validation method to secure communication.", MsgBoxStyle.Critical)
@@ -288,7 +288,7 @@ AskForKeyFile:
                             decryptedkey = newKeyDiag.KeyTextBox.Text
                             KeyAquired = True
                         Else
-                            Dim allertMessage As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", partnerCheckingKey)
+                            Dim allertMessage As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", partnerPublicKey)
                             SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, allertMessage.GetBase64)
                             Disconnect()
                             keepReading = False
@@ -299,7 +299,7 @@ CryptStart:
                             Try
                                 Dim cryptedRS As EncryptedPayload = RsaCrypto.DecryptData(cryptedChallenge, decryptedkey)
                                 decryptedChallenge = cryptedRS.GetText
-                                Dim cryptedAnswer As EncryptedPayload = RsaCrypto.EncryptText(decryptedChallenge, partnerCheckingKey)
+                                Dim cryptedAnswer As EncryptedPayload = RsaCrypto.EncryptText(decryptedChallenge, partnerPublicKey)
                                 SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, cryptedAnswer.GetBase64)
                             Catch ex As Exception
                                 MsgBox("message was not able to be decrypted by specified public key; please recheck the key and try again.", MsgBoxStyle.Exclamation)
@@ -345,8 +345,8 @@ CryptStart:
         End Try
     End Sub
     Public Function GenerateEncryptionKey() As String
-        Dim tmpkey As String = BuildSeedString(0, cryptedEncryptionKeyLength)
-        Dim am As EncryptedPayload = RsaCrypto.EncryptText(tmpkey, partnerCheckingKey)
+        Dim tmpkey As String = BuildSeedString(0, partnerKeySize)
+        Dim am As EncryptedPayload = RsaCrypto.EncryptText(tmpkey, partnerPublicKey)
         SendMessage(MessageCodes.LASTENCRYPTIONKEY, am.GetBase64)
         System.Threading.Thread.Sleep(150)
         myLastSFCryptingKey = tmpkey
