@@ -272,11 +272,11 @@ Public NotInheritable Class ChatSession
                         'Determine Key according to account_information
                         Dim cryptedChallenge() As Byte = Convert.FromBase64String(aSplitReceived(1))
                         Dim decryptedChallenge As String = String.Empty
-                        Dim decryptedkey As String = String.Empty
+                        Dim privateKey As String = String.Empty
                         Dim KeyAquired As Boolean = False
                         If AppHost._settings.PrivateKeyFilePath <> String.Empty Then
                             If IO.File.Exists(AppHost._settings.PrivateKeyFilePath) Then
-                                decryptedkey = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
+                                privateKey = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
                                 KeyAquired = True
                                 GoTo CryptStart
                             End If
@@ -285,11 +285,11 @@ AskForKeyFile:
                         Dim newKeyDiag As New frmPublicKeyAuth
                         newKeyDiag.Owner = frmCall
                         If newKeyDiag.ShowDialog = Windows.Forms.DialogResult.OK Then
-                            decryptedkey = newKeyDiag.KeyTextBox.Text
+                            privateKey = newKeyDiag.KeyTextBox.Text
                             KeyAquired = True
                         Else
-                            Dim allertMessage As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", partnerPublicKey)
-                            SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, allertMessage.GetBase64)
+                            Dim refusal As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", partnerPublicKey)
+                            SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, refusal.GetBase64)
                             Disconnect()
                             keepReading = False
                             frmCall.CallStateLabel.Text = "Call Refused from User"
@@ -297,7 +297,7 @@ AskForKeyFile:
 CryptStart:
                         If KeyAquired Then
                             Try
-                                Dim cryptedRS As EncryptedPayload = RsaCrypto.DecryptData(cryptedChallenge, decryptedkey)
+                                Dim cryptedRS As EncryptedPayload = RsaCrypto.DecryptData(cryptedChallenge, privateKey)
                                 decryptedChallenge = cryptedRS.GetText
                                 Dim cryptedAnswer As EncryptedPayload = RsaCrypto.EncryptText(decryptedChallenge, partnerPublicKey)
                                 SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, cryptedAnswer.GetBase64)
@@ -352,10 +352,10 @@ CryptStart:
         myLastSFCryptingKey = tmpkey
         Return tmpkey
     End Function
-    Private Sub sendFileData(ByVal msg As Byte()) Handles snd.AudioDataAvailable
+    Private Sub snd_AudioDataAvailable(ByVal msg As Byte()) Handles snd.AudioDataAvailable
         Try
-            Dim EncryptedQuoteString As String = CStr(AppHost._cipher.Encrypt(msg, myLastSFCryptingKey, foreignRijndaelEncryptionSalt, 256, foreignRijndaelIterations, foreignRijndaelInitVector, "Private Call It worked", True))
-            SendMessage(MessageCodes.AUDIOTRANSFER, EncryptedQuoteString)
+            Dim encryptedAudio As String = CStr(AppHost._cipher.Encrypt(msg, myLastSFCryptingKey, foreignRijndaelEncryptionSalt, 256, foreignRijndaelIterations, foreignRijndaelInitVector, "Private Call It worked", True))
+            SendMessage(MessageCodes.AUDIOTRANSFER, encryptedAudio)
         Catch ex As Exception
             AppendLogEntry(Logging, "ERROR could not encrypt" & ex.Message)
         End Try
