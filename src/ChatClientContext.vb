@@ -11,7 +11,7 @@ Public NotInheritable Class ChatClientContext
 
     ' Network
     Public _client As TcpClient = Nothing
-    Private networker As SocketHelper.HostEndpoint
+    Private remoteEndpoint As SocketHelper.HostEndpoint
     Private keepAlive As Boolean = True
     Private isConnected As Boolean = True
 
@@ -55,7 +55,7 @@ Public NotInheritable Class ChatClientContext
     End Sub
 
 #Region "Networking"
-    Private Sub requestGServerDetails(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
+    Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Try
             ' If we're not already connected
             If IsNothing(_client) Then
@@ -78,7 +78,7 @@ Public NotInheritable Class ChatClientContext
                     BackgroundWorker1.ReportProgress(1)
 
                     ' Remote endpoint
-                    networker = SocketHelper.GetRemoteEndpoint(_client)
+                    remoteEndpoint = SocketHelper.GetRemoteEndpoint(_client)
                     isConnected = True
 
                     ' Incoming buffers
@@ -351,7 +351,7 @@ Public NotInheritable Class ChatClientContext
 
                                             Me.isConnected = False
 
-                                            ' We are being disconnected: the reader stops, and the chat window closes (onGServerClosed),
+                                            ' We are being disconnected: the reader stops, and the chat window closes (BackgroundWorker1_RunWorkerCompleted),
                                             ' shown or not
                                             keepAlive = False
                                             Disconnect()
@@ -400,7 +400,7 @@ Public NotInheritable Class ChatClientContext
         End Try
     End Sub
 
-    Private Sub onGServerDetailsReceived(ByVal Sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
+    Private Sub BackgroundWorker1_ProgressChanged(ByVal Sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
         Select Case e.ProgressPercentage
             Case 8
                 frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
@@ -472,7 +472,7 @@ look:
     ''' The reader has stopped: a refusal or the connection has ended, so the room window closes (shown
     ''' or not), and with it the copy if it was the last window.
     ''' </summary>
-    Private Sub onGServerClosed(ByVal Sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
+    Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal Sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         frmGChat.Close()
         frmGChat.Dispose()
     End Sub
@@ -598,7 +598,7 @@ look:
         Disconnect()
     End Sub
 
-    Private Sub sendPrivMessage(ByVal sText As String) Handles frmGChat.SendMessage
+    Private Sub frmGChat_SendMessage(ByVal sText As String) Handles frmGChat.SendMessage
         ' Encrypt and send the message
         frmGChat.SendButton.Enabled = False
         Dim iPacket As String = EncryptGroupMessage(sText)
