@@ -24,7 +24,7 @@ Public NotInheritable Class ChatClientContext
     Private encryptionBit As Integer = 2048
 
     ' Rijndael
-    Private rijndaelKeySize As Integer = 44
+    Private serverBuildNumber As Integer = 44
     Private rijndaelSalt As String = StringLookup.GetString(-930268462)
     Private rijndaelInitVector As String = StringLookup.GetString(-930268519)
     Private rijndaelIterations As Integer = 1000
@@ -122,19 +122,19 @@ Public NotInheritable Class ChatClientContext
                                     iMessageCode = CType([Enum].Parse(GetType(ChatUtilities.MessageCodes), iPacket.ToUpper), ChatUtilities.MessageCodes)
                                     Select Case iMessageCode
                                         Case ChatUtilities.MessageCodes.GREETING
-                                            Dim _From As String = iPacketArray(1)
-                                            Dim _EncryptionBitMax As Integer = CInt(iPacketArray(2))
+                                            Dim iPublicKey As String = iPacketArray(1)
+                                            Dim iKeySize As Integer = CInt(iPacketArray(2))
 
                                             ' Store their public key
-                                            Me.userPublickey = _From
-                                            Me.encryptionBit = _EncryptionBitMax
+                                            Me.userPublickey = iPublicKey
+                                            Me.encryptionBit = iKeySize
 
-                                            ' Store the key size
+                                            ' Store the build number
                                             Try
-                                                Dim _MaxConcurrentUsers As String = iPacketArray(3)
-                                                Int32.TryParse(_MaxConcurrentUsers, Me.rijndaelKeySize)
+                                                Dim iBuild As String = iPacketArray(3)
+                                                Int32.TryParse(iBuild, Me.serverBuildNumber)
                                             Catch ex As Exception
-                                                Me.rijndaelKeySize = 44
+                                                Me.serverBuildNumber = 44
                                             End Try
 
                                             Dim iGreeting As String = keypair.Publickey & ChatUtilities.FieldSeparator & _
@@ -146,9 +146,9 @@ Public NotInheritable Class ChatClientContext
 
 
                                         Case ChatUtilities.MessageCodes.NICKNAMESET
-                                            Dim iEncryptedNickname As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
+                                            Dim iDecryptedNickname As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
 
-                                            Me._nickname = iEncryptedNickname.GetText()
+                                            Me._nickname = iDecryptedNickname.GetText()
 
                                             Dim iNicknameSet As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.NickName(), Me.userPublickey)
                                             Me.sendData(ChatUtilities.MessageCodes.NICKNAMESETRESPONSE, iNicknameSet.GetBase64())
@@ -257,7 +257,7 @@ Public NotInheritable Class ChatClientContext
 
 
                                         Case ChatUtilities.MessageCodes.GROUPLISTGETRESPONSE
-                                            Dim _sData As String = encData(iData)
+                                            Dim _sData As String = decryptData(iData)
 
                                             Dim _RoomArray() As String = _sData.Split(ChatUtilities.FieldSeparator)
 
@@ -315,7 +315,7 @@ Public NotInheritable Class ChatClientContext
 
 
                                         Case ChatUtilities.MessageCodes.GROUPMEMBERLISTGETREQUESTRESPONSE
-                                            Dim sData As String = encData(iData)
+                                            Dim sData As String = decryptData(iData)
 
                                             ' Get names in room
                                             Dim _NamesArray() As String = sData.Split(ChatUtilities.FieldSeparator)
@@ -358,10 +358,10 @@ Public NotInheritable Class ChatClientContext
 
 
                                         Case ChatUtilities.MessageCodes.GROUPCHATMESSAGE
-                                            Dim _GMSGEncrypted As String = encData(iData)
+                                            Dim iGroupMessage As String = decryptData(iData)
 
-                                            iFrom = _GMSGEncrypted.Split(ChatUtilities.FieldSeparator)(0)
-                                            Dim iText As String = _GMSGEncrypted.Split(ChatUtilities.FieldSeparator)(1)
+                                            iFrom = iGroupMessage.Split(ChatUtilities.FieldSeparator)(0)
+                                            Dim iText As String = iGroupMessage.Split(ChatUtilities.FieldSeparator)(1)
 
                                             Dim iChatLine As String = iFrom & StringLookup.GetString(-930270809) & iText
 
@@ -513,7 +513,7 @@ look:
     End Sub
 
     ' Decrypts data received from the server
-    Private Function encData(ByVal sResponseFromServer As String) As String
+    Private Function decryptData(ByVal sResponseFromServer As String) As String
         ' Decrypt the incoming message
         Return AppHost._cipher.DecryptString(sResponseFromServer, Me.lastEncryptionKey, Me.rijndaelSalt, _
                                                                         256, _
