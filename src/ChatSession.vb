@@ -273,11 +273,11 @@ Public NotInheritable Class ChatSession
                         Dim cryptedChallenge() As Byte = Convert.FromBase64String(aSplitReceived(1))
                         Dim decryptedChallenge As String = String.Empty
                         Dim privateKey As String = String.Empty
-                        Dim KeyAquired As Boolean = False
+                        Dim keyAcquired As Boolean = False
                         If AppHost._settings.PrivateKeyFilePath <> String.Empty Then
                             If IO.File.Exists(AppHost._settings.PrivateKeyFilePath) Then
                                 privateKey = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
-                                KeyAquired = True
+                                keyAcquired = True
                                 GoTo CryptStart
                             End If
                         End If
@@ -286,7 +286,7 @@ AskForKeyFile:
                         newKeyDiag.Owner = frmCall
                         If newKeyDiag.ShowDialog = Windows.Forms.DialogResult.OK Then
                             privateKey = newKeyDiag.KeyTextBox.Text
-                            KeyAquired = True
+                            keyAcquired = True
                         Else
                             Dim refusal As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", partnerPublicKey)
                             SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, refusal.GetBase64)
@@ -295,7 +295,7 @@ AskForKeyFile:
                             frmCall.CallStateLabel.Text = "Call Refused from User"
                         End If
 CryptStart:
-                        If KeyAquired Then
+                        If keyAcquired Then
                             Try
                                 Dim cryptedRS As EncryptedPayload = RsaCrypto.DecryptData(cryptedChallenge, privateKey)
                                 decryptedChallenge = cryptedRS.GetText
@@ -303,7 +303,7 @@ CryptStart:
                                 SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, cryptedAnswer.GetBase64)
                             Catch ex As Exception
                                 MsgBox("message was not able to be decrypted by specified public key; please recheck the key and try again.", MsgBoxStyle.Exclamation)
-                                KeyAquired = False
+                                keyAcquired = False
                                 GoTo AskForKeyFile
                             End Try
                         End If
