@@ -91,7 +91,7 @@ Public NotInheritable Class ChatClientContext
 
                     Dim iMessage As String
                     Dim iMessageCode As ChatUtilities.MessageCodes
-                    Dim iPacket As String
+                    Dim iCode As String
                     Dim iPacketArray() As String
 
                     Dim iFrom As String
@@ -115,11 +115,11 @@ Public NotInheritable Class ChatClientContext
 
                                     ' Split the packet into the message code and the data
                                     iPacketArray = iMessage.Split(ChatUtilities.FieldSeparator)
-                                    iPacket = iPacketArray(0)
+                                    iCode = iPacketArray(0)
                                     iData = iPacketArray(1)
 
                                     ' Determine message type (shorter to read below)
-                                    iMessageCode = CType([Enum].Parse(GetType(ChatUtilities.MessageCodes), iPacket.ToUpper), ChatUtilities.MessageCodes)
+                                    iMessageCode = CType([Enum].Parse(GetType(ChatUtilities.MessageCodes), iCode.ToUpper), ChatUtilities.MessageCodes)
                                     Select Case iMessageCode
                                         Case ChatUtilities.MessageCodes.GREETING
                                             Dim iPublicKey As String = iPacketArray(1)
@@ -422,24 +422,24 @@ Public NotInheritable Class ChatClientContext
                         Dim iBase64BufferEncrypted As Byte() = Convert.FromBase64String(iSplit(1))
                         Dim iBase64DecryptedString As String = String.Empty
                         Dim iCurrentPrivateKey As String = String.Empty
-                        Dim iStartFromConfig As Boolean = False
+                        Dim iKeyAcquired As Boolean = False
 
                         ' Grab private key if stored in Config
                         If AppHost._settings.PrivateKeyFilePath() <> String.Empty AndAlso System.IO.File.Exists(AppHost._settings.PrivateKeyFilePath()) Then
                             iCurrentPrivateKey = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath())
-                            iStartFromConfig = True
+                            iKeyAcquired = True
                         End If
 
 look:
                         ' If we need the private key from the user
-                        If Not iStartFromConfig Then
+                        If Not iKeyAcquired Then
                             Dim iPKISelector As New frmPublicKeyAuth()
                             iPKISelector.StartPosition = FormStartPosition.CenterScreen
 
                             If iPKISelector.ShowDialog() = DialogResult.OK Then
                                 ' Get the private key
                                 iCurrentPrivateKey = iPKISelector.KeyTextBox.Text
-                                iStartFromConfig = True
+                                iKeyAcquired = True
                             Else
                                 ' Decline access
                                 Dim iDecline As EncryptedPayload = RsaCrypto.EncryptText(StringLookup.GetString(-930271225), Me.userPublickey)
@@ -451,7 +451,7 @@ look:
                             End If
                         End If
 
-                        If iStartFromConfig Then
+                        If iKeyAcquired Then
                             Try
                                 Dim iDecrypter As EncryptedPayload = RsaCrypto.DecryptData(iBase64BufferEncrypted, iCurrentPrivateKey)
                                 iBase64DecryptedString = iDecrypter.GetText
@@ -460,7 +460,7 @@ look:
                                 sendData(ChatUtilities.MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, iEncrypter.GetBase64)
                             Catch ex As Exception
                                 MsgBox(StringLookup.GetString(-930272613), MsgBoxStyle.Exclamation)
-                                iStartFromConfig = False
+                                iKeyAcquired = False
                                 GoTo look
                             End Try
                         End If
