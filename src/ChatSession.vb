@@ -297,8 +297,8 @@ AskForKeyFile:
 CryptStart:
                         If keyAcquired Then
                             Try
-                                Dim cryptedRS As EncryptedPayload = RsaCrypto.DecryptData(cryptedChallenge, privateKey)
-                                decryptedChallenge = cryptedRS.GetText
+                                Dim decryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(cryptedChallenge, privateKey)
+                                decryptedChallenge = decryptedPayload.GetText
                                 Dim cryptedAnswer As EncryptedPayload = RsaCrypto.EncryptText(decryptedChallenge, partnerPublicKey)
                                 SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, cryptedAnswer.GetBase64)
                             Catch ex As Exception
