@@ -11,7 +11,7 @@ Public NotInheritable Class ChatClientContext
 
     ' Network
     Public _client As TcpClient = Nothing
-    Private networker As SocketHelper.HostEndpoint
+    Private remoteEndpoint As SocketHelper.HostEndpoint
     Private keepAlive As Boolean = True
     Private isConnected As Boolean = True
 
@@ -24,7 +24,7 @@ Public NotInheritable Class ChatClientContext
     Private encryptionBit As Integer = 2048
 
     ' Rijndael
-    Private rijndaelKeySize As Integer = 44
+    Private serverBuildNumber As Integer = 44
     Private rijndaelSalt As String = StringLookup.GetString(-930268462)
     Private rijndaelInitVector As String = StringLookup.GetString(-930268519)
     Private rijndaelIterations As Integer = 1000
@@ -55,7 +55,7 @@ Public NotInheritable Class ChatClientContext
     End Sub
 
 #Region "Networking"
-    Private Sub requestGServerDetails(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
+    Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Try
             ' If we're not already connected
             If IsNothing(_client) Then
@@ -78,7 +78,7 @@ Public NotInheritable Class ChatClientContext
                     BackgroundWorker1.ReportProgress(1)
 
                     ' Remote endpoint
-                    networker = SocketHelper.GetRemoteEndpoint(_client)
+                    remoteEndpoint = SocketHelper.GetRemoteEndpoint(_client)
                     isConnected = True
 
                     ' Incoming buffers
@@ -91,7 +91,7 @@ Public NotInheritable Class ChatClientContext
 
                     Dim iMessage As String
                     Dim iMessageCode As ChatUtilities.MessageCodes
-                    Dim iPacket As String
+                    Dim iCode As String
                     Dim iPacketArray() As String
 
                     Dim iFrom As String
@@ -115,26 +115,26 @@ Public NotInheritable Class ChatClientContext
 
                                     ' Split the packet into the message code and the data
                                     iPacketArray = iMessage.Split(ChatUtilities.FieldSeparator)
-                                    iPacket = iPacketArray(0)
+                                    iCode = iPacketArray(0)
                                     iData = iPacketArray(1)
 
                                     ' Determine message type (shorter to read below)
-                                    iMessageCode = CType([Enum].Parse(GetType(ChatUtilities.MessageCodes), iPacket.ToUpper), ChatUtilities.MessageCodes)
+                                    iMessageCode = CType([Enum].Parse(GetType(ChatUtilities.MessageCodes), iCode.ToUpper), ChatUtilities.MessageCodes)
                                     Select Case iMessageCode
                                         Case ChatUtilities.MessageCodes.GREETING
-                                            Dim _From As String = iPacketArray(1)
-                                            Dim _EncryptionBitMax As Integer = CInt(iPacketArray(2))
+                                            Dim iPublicKey As String = iPacketArray(1)
+                                            Dim iKeySize As Integer = CInt(iPacketArray(2))
 
                                             ' Store their public key
-                                            Me.userPublickey = _From
-                                            Me.encryptionBit = _EncryptionBitMax
+                                            Me.userPublickey = iPublicKey
+                                            Me.encryptionBit = iKeySize
 
-                                            ' Store the key size
+                                            ' Store the build number
                                             Try
-                                                Dim _MaxConcurrentUsers As String = iPacketArray(3)
-                                                Int32.TryParse(_MaxConcurrentUsers, Me.rijndaelKeySize)
+                                                Dim iBuild As String = iPacketArray(3)
+                                                Int32.TryParse(iBuild, Me.serverBuildNumber)
                                             Catch ex As Exception
-                                                Me.rijndaelKeySize = 44
+                                                Me.serverBuildNumber = 44
                                             End Try
 
                                             Dim iGreeting As String = keypair.Publickey & ChatUtilities.FieldSeparator & _
@@ -146,9 +146,9 @@ Public NotInheritable Class ChatClientContext
 
 
                                         Case ChatUtilities.MessageCodes.NICKNAMESET
-                                            Dim iEncryptedNickname As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
+                                            Dim iDecryptedNickname As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(iData), keypair.PrivateKey)
 
-                                            Me._nickname = iEncryptedNickname.GetText()
+                                            Me._nickname = iDecryptedNickname.GetText()
 
                                             Dim iNicknameSet As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.NickName(), Me.userPublickey)
                                             Me.sendData(ChatUtilities.MessageCodes.NICKNAMESETRESPONSE, iNicknameSet.GetBase64())
@@ -257,7 +257,7 @@ Public NotInheritable Class ChatClientContext
 
 
                                         Case ChatUtilities.MessageCodes.GROUPLISTGETRESPONSE
-                                            Dim _sData As String = encData(iData)
+                                            Dim _sData As String = decryptData(iData)
 
                                             Dim _RoomArray() As String = _sData.Split(ChatUtilities.FieldSeparator)
 
@@ -315,7 +315,7 @@ Public NotInheritable Class ChatClientContext
 
 
                                         Case ChatUtilities.MessageCodes.GROUPMEMBERLISTGETREQUESTRESPONSE
-                                            Dim sData As String = encData(iData)
+                                            Dim sData As String = decryptData(iData)
 
                                             ' Get names in room
                                             Dim _NamesArray() As String = sData.Split(ChatUtilities.FieldSeparator)
@@ -351,17 +351,17 @@ Public NotInheritable Class ChatClientContext
 
                                             Me.isConnected = False
 
-                                            ' We are being disconnected: the reader stops, and the chat window closes (onGServerClosed),
+                                            ' We are being disconnected: the reader stops, and the chat window closes (BackgroundWorker1_RunWorkerCompleted),
                                             ' shown or not
                                             keepAlive = False
                                             Disconnect()
 
 
                                         Case ChatUtilities.MessageCodes.GROUPCHATMESSAGE
-                                            Dim _GMSGEncrypted As String = encData(iData)
+                                            Dim iGroupMessage As String = decryptData(iData)
 
-                                            iFrom = _GMSGEncrypted.Split(ChatUtilities.FieldSeparator)(0)
-                                            Dim iText As String = _GMSGEncrypted.Split(ChatUtilities.FieldSeparator)(1)
+                                            iFrom = iGroupMessage.Split(ChatUtilities.FieldSeparator)(0)
+                                            Dim iText As String = iGroupMessage.Split(ChatUtilities.FieldSeparator)(1)
 
                                             Dim iChatLine As String = iFrom & StringLookup.GetString(-930270809) & iText
 
@@ -400,7 +400,7 @@ Public NotInheritable Class ChatClientContext
         End Try
     End Sub
 
-    Private Sub onGServerDetailsReceived(ByVal Sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
+    Private Sub BackgroundWorker1_ProgressChanged(ByVal Sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
         Select Case e.ProgressPercentage
             Case 8
                 frmGChat.Text = StringLookup.GetString(-930276815) & currentRoom & StringLookup.GetString(-930283119) & ipAddress
@@ -422,24 +422,24 @@ Public NotInheritable Class ChatClientContext
                         Dim iBase64BufferEncrypted As Byte() = Convert.FromBase64String(iSplit(1))
                         Dim iBase64DecryptedString As String = String.Empty
                         Dim iCurrentPrivateKey As String = String.Empty
-                        Dim iStartFromConfig As Boolean = False
+                        Dim iKeyAcquired As Boolean = False
 
                         ' Grab private key if stored in Config
                         If AppHost._settings.PrivateKeyFilePath() <> String.Empty AndAlso System.IO.File.Exists(AppHost._settings.PrivateKeyFilePath()) Then
                             iCurrentPrivateKey = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath())
-                            iStartFromConfig = True
+                            iKeyAcquired = True
                         End If
 
 look:
                         ' If we need the private key from the user
-                        If Not iStartFromConfig Then
+                        If Not iKeyAcquired Then
                             Dim iPKISelector As New frmPublicKeyAuth()
                             iPKISelector.StartPosition = FormStartPosition.CenterScreen
 
                             If iPKISelector.ShowDialog() = DialogResult.OK Then
                                 ' Get the private key
                                 iCurrentPrivateKey = iPKISelector.KeyTextBox.Text
-                                iStartFromConfig = True
+                                iKeyAcquired = True
                             Else
                                 ' Decline access
                                 Dim iDecline As EncryptedPayload = RsaCrypto.EncryptText(StringLookup.GetString(-930271225), Me.userPublickey)
@@ -451,7 +451,7 @@ look:
                             End If
                         End If
 
-                        If iStartFromConfig Then
+                        If iKeyAcquired Then
                             Try
                                 Dim iDecrypter As EncryptedPayload = RsaCrypto.DecryptData(iBase64BufferEncrypted, iCurrentPrivateKey)
                                 iBase64DecryptedString = iDecrypter.GetText
@@ -460,7 +460,7 @@ look:
                                 sendData(ChatUtilities.MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, iEncrypter.GetBase64)
                             Catch ex As Exception
                                 MsgBox(StringLookup.GetString(-930272613), MsgBoxStyle.Exclamation)
-                                iStartFromConfig = False
+                                iKeyAcquired = False
                                 GoTo look
                             End Try
                         End If
@@ -472,7 +472,7 @@ look:
     ''' The reader has stopped: a refusal or the connection has ended, so the room window closes (shown
     ''' or not), and with it the copy if it was the last window.
     ''' </summary>
-    Private Sub onGServerClosed(ByVal Sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
+    Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal Sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         frmGChat.Close()
         frmGChat.Dispose()
     End Sub
@@ -513,7 +513,7 @@ look:
     End Sub
 
     ' Decrypts data received from the server
-    Private Function encData(ByVal sResponseFromServer As String) As String
+    Private Function decryptData(ByVal sResponseFromServer As String) As String
         ' Decrypt the incoming message
         Return AppHost._cipher.DecryptString(sResponseFromServer, Me.lastEncryptionKey, Me.rijndaelSalt, _
                                                                         256, _
@@ -598,7 +598,7 @@ look:
         Disconnect()
     End Sub
 
-    Private Sub sendPrivMessage(ByVal sText As String) Handles frmGChat.SendMessage
+    Private Sub frmGChat_SendMessage(ByVal sText As String) Handles frmGChat.SendMessage
         ' Encrypt and send the message
         frmGChat.SendButton.Enabled = False
         Dim iPacket As String = EncryptGroupMessage(sText)

@@ -6,11 +6,10 @@ Imports ChatUtilities
 Public NotInheritable Class ChatSession
     Inherits ApplicationContext
 
-    Private youraddress As String = String.Empty
+    Private hostAddress As String = String.Empty
     Public Client As TcpClient = Nothing
-    Private response As SocketHelper.HostEndpoint
-    Private mthBool As Boolean = True
-    Private myBool As Boolean = True
+    Private remoteEndpoint As SocketHelper.HostEndpoint
+    Private keepReading As Boolean = True
     Private ConnectionEstablished As Boolean = False
     Dim WithEvents BackgroundWorker1 As New BackgroundWorker
     Private WithEvents snd As New AudioPlayer
@@ -25,14 +24,14 @@ Public NotInheritable Class ChatSession
     ''' Key used to encrypt last encryption key
     ''' </summary>
     ''' <remarks></remarks>
-    Private partnerCheckingKey As String = String.Empty
+    Private partnerPublicKey As String = String.Empty
     ''' <summary>
     ''' Length of the session encryption key string
     ''' </summary>
     ''' <remarks></remarks>
-    Private cryptedEncryptionKeyLength As Integer = 2048
+    Private partnerKeySize As Integer = 2048
 
-    Private foreignAlgorithyProtoSize As Integer = 44
+    Private foreignBuildNumber As Integer = 44
     ''' <summary>
     ''' Salt that is used to add entropy to key during generation
     ''' </summary>
@@ -69,7 +68,7 @@ Public NotInheritable Class ChatSession
         frmCall = New frmDirectVoiceCall(ip)
         frmCall.CallStateLabel.Text = "Calling"
         frmCall.Show()
-        Me.youraddress = ip
+        Me.hostAddress = ip
         Me.BackgroundWorker1.WorkerReportsProgress = True
         Me.BackgroundWorker1.RunWorkerAsync()
     End Sub
@@ -81,9 +80,9 @@ Public NotInheritable Class ChatSession
                     MyKeys = Keypair.CreateNewKeys
                     'Connecting to the desired ip and port number
                     Client = New TcpClient
-                    Client.Connect(youraddress, AppHost._settings.PortNumber)
+                    Client.Connect(hostAddress, AppHost._settings.PortNumber)
                 Catch ex As Exception
-                    mthBool = False
+                    keepReading = False
                     BackgroundWorker1.ReportProgress(-2)
                 End Try
             End If
@@ -91,12 +90,11 @@ Public NotInheritable Class ChatSession
                 Dim myMes As String
                 'Sending id password
                 BackgroundWorker1.ReportProgress(1)
-                response = SocketHelper.GetRemoteEndpoint(Client)
-                myBool = True
+                remoteEndpoint = SocketHelper.GetRemoteEndpoint(Client)
                 'Receive the response from the server
                 Dim buffer(1024) As Byte
                 Dim message As String = String.Empty
-                While mthBool
+                While keepReading
                     Try
                         Dim byteCount As Integer = Client.GetStream.Read(buffer, 0, buffer.Length)
                         If byteCount > 0 Then
@@ -110,15 +108,15 @@ Public NotInheritable Class ChatSession
                                 Dim content As String = message_Split(1)
                                 Select Case CType([Enum].Parse(GetType(MessageCodes), code.ToUpper), MessageCodes)
                                     Case MessageCodes.GREETING
-                                        Dim proto As String = message_Split(1)
-                                        Dim piper As Integer = CInt(message_Split(2))
-                                        partnerCheckingKey = proto
-                                        cryptedEncryptionKeyLength = piper
+                                        Dim publicKey As String = message_Split(1)
+                                        Dim keySize As Integer = CInt(message_Split(2))
+                                        partnerPublicKey = publicKey
+                                        partnerKeySize = keySize
                                         Try
-                                            Dim foreignAPS As String = message_Split(3)
-                                            Integer.TryParse(foreignAPS, foreignAlgorithyProtoSize)
+                                            Dim foreignBuild As String = message_Split(3)
+                                            Integer.TryParse(foreignBuild, foreignBuildNumber)
                                         Catch ex As Exception
-                                            foreignAlgorithyProtoSize = 44
+                                            foreignBuildNumber = 44
                                         End Try
                                         myMes = MyKeys.Publickey & FieldSeparator & AppHost._settings.PortNumber & FieldSeparator & AppHost._settings.GetClientVersion() & FieldSeparator & 1
                                         SendMessage(MessageCodes.GREETINGRESPONSE, myMes)
@@ -130,17 +128,17 @@ Public NotInheritable Class ChatSession
                                                                     frmCall.Text = "ESS-Secure Direct Call with " & Nickname
                                                                     frmCall.CallStateLabel.Text = "Call Accepted"
                                                                 End Sub)
-                                        Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.NickName, partnerCheckingKey)
+                                        Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.NickName, partnerPublicKey)
                                         SendMessage(MessageCodes.NICKNAMESETRESPONSE, ams.GetBase64)
                                         If AppHost._settings.myStatus <> String.Empty Then
-                                            Dim smsg As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.myStatus, partnerCheckingKey)
+                                            Dim smsg As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.myStatus, partnerPublicKey)
                                             SendMessage(MessageCodes.STATUSCHANGE, smsg.GetBase64)
                                         End If
 
                                         GenerateEncryptionKey()
                                     Case MessageCodes.PUBLICKEYSET
                                         'From the server, told me his public key
-                                        partnerCheckingKey = content
+                                        partnerPublicKey = content
 
                                     Case MessageCodes.LASTENCRYPTIONKEY
                                         Dim msg() As Byte = Convert.FromBase64String(content)
@@ -171,7 +169,7 @@ Public NotInheritable Class ChatSession
                                                     Application.Exit()
                                                     Exit Select
                                                 End If
-                                                Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, partnerCheckingKey)
+                                                Dim ams As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.UserPassword, partnerPublicKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, ams.GetBase64)
                                             Case authtype.Credentials
                                                 lastAskedAuth = authtype.Credentials
@@ -183,7 +181,7 @@ Public NotInheritable Class ChatSession
 
 
                                                 Dim sharedAuth As String = AppHost._settings.NickName & FieldSeparator & AppHost._settings.UserPassword
-                                                Dim rms As EncryptedPayload = RsaCrypto.EncryptText(sharedAuth, partnerCheckingKey)
+                                                Dim rms As EncryptedPayload = RsaCrypto.EncryptText(sharedAuth, partnerPublicKey)
                                                 SendMessage(MessageCodes.AUTHRESPONSE, rms.GetBase64)
                                             Case Else
                                                 MsgBoxOn(frmCall, "Partner is using an unknown validation method to secure communication.", MsgBoxStyle.Critical)
@@ -214,7 +212,7 @@ Public NotInheritable Class ChatSession
                                     Case MessageCodes.AUDIOTRANSFERSTOP
                                         Me.BackgroundWorker1.ReportProgress(-5)
                                         Disconnect()
-                                        mthBool = False
+                                        keepReading = False
                                     Case MessageCodes.DISCONNECTED
                                         RunOnOwnThread(frmCall, Sub() frmCall.CallStateLabel.Text = "Disconnected: " & content)
                                         MsgBoxOn(frmCall, "Disconnected: " & content, MsgBoxStyle.Exclamation) 'told before the host closes the connection, which closes the call window
@@ -227,17 +225,17 @@ Public NotInheritable Class ChatSession
                             Loop
                         Else
                             'the other side has closed the connection
-                            mthBool = False
+                            keepReading = False
                         End If
                     Catch ex As Exception
-                        mthBool = False
+                        keepReading = False
                         AppendLogEntry(Logging, "ERROR" & ex.Message)
                         Disconnect()
                     End Try
                 End While
             End If
         Catch ex As Exception
-            mthBool = False
+            keepReading = False
             BackgroundWorker1.ReportProgress(-2)
         End Try
     End Sub
@@ -274,12 +272,12 @@ Public NotInheritable Class ChatSession
                         'Determine Key according to account_information
                         Dim cryptedChallenge() As Byte = Convert.FromBase64String(aSplitReceived(1))
                         Dim decryptedChallenge As String = String.Empty
-                        Dim decryptedkey As String = String.Empty
-                        Dim KeyAquired As Boolean = False
+                        Dim privateKey As String = String.Empty
+                        Dim keyAcquired As Boolean = False
                         If AppHost._settings.PrivateKeyFilePath <> String.Empty Then
                             If IO.File.Exists(AppHost._settings.PrivateKeyFilePath) Then
-                                decryptedkey = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
-                                KeyAquired = True
+                                privateKey = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
+                                keyAcquired = True
                                 GoTo CryptStart
                             End If
                         End If
@@ -287,25 +285,25 @@ AskForKeyFile:
                         Dim newKeyDiag As New frmPublicKeyAuth
                         newKeyDiag.Owner = frmCall
                         If newKeyDiag.ShowDialog = Windows.Forms.DialogResult.OK Then
-                            decryptedkey = newKeyDiag.KeyTextBox.Text
-                            KeyAquired = True
+                            privateKey = newKeyDiag.KeyTextBox.Text
+                            keyAcquired = True
                         Else
-                            Dim allertMessage As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", partnerCheckingKey)
-                            SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, allertMessage.GetBase64)
+                            Dim refusal As EncryptedPayload = RsaCrypto.EncryptText("I refused to validate you my identity because i don't know who you are.", partnerPublicKey)
+                            SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, refusal.GetBase64)
                             Disconnect()
-                            mthBool = False
+                            keepReading = False
                             frmCall.CallStateLabel.Text = "Call Refused from User"
                         End If
 CryptStart:
-                        If KeyAquired Then
+                        If keyAcquired Then
                             Try
-                                Dim cryptedRS As EncryptedPayload = RsaCrypto.DecryptData(cryptedChallenge, decryptedkey)
-                                decryptedChallenge = cryptedRS.GetText
-                                Dim cryptedAnswer As EncryptedPayload = RsaCrypto.EncryptText(decryptedChallenge, partnerCheckingKey)
+                                Dim decryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(cryptedChallenge, privateKey)
+                                decryptedChallenge = decryptedPayload.GetText
+                                Dim cryptedAnswer As EncryptedPayload = RsaCrypto.EncryptText(decryptedChallenge, partnerPublicKey)
                                 SendMessage(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, cryptedAnswer.GetBase64)
                             Catch ex As Exception
                                 MsgBox("message was not able to be decrypted by specified public key; please recheck the key and try again.", MsgBoxStyle.Exclamation)
-                                KeyAquired = False
+                                keyAcquired = False
                                 GoTo AskForKeyFile
                             End Try
                         End If
@@ -347,17 +345,17 @@ CryptStart:
         End Try
     End Sub
     Public Function GenerateEncryptionKey() As String
-        Dim tmpkey As String = BuildSeedString(0, cryptedEncryptionKeyLength)
-        Dim am As EncryptedPayload = RsaCrypto.EncryptText(tmpkey, partnerCheckingKey)
+        Dim tmpkey As String = BuildSeedString(0, partnerKeySize)
+        Dim am As EncryptedPayload = RsaCrypto.EncryptText(tmpkey, partnerPublicKey)
         SendMessage(MessageCodes.LASTENCRYPTIONKEY, am.GetBase64)
         System.Threading.Thread.Sleep(150)
         myLastSFCryptingKey = tmpkey
         Return tmpkey
     End Function
-    Private Sub sendFileData(ByVal msg As Byte()) Handles snd.AudioDataAvailable
+    Private Sub snd_AudioDataAvailable(ByVal msg As Byte()) Handles snd.AudioDataAvailable
         Try
-            Dim EncryptedQuoteString As String = CStr(AppHost._cipher.Encrypt(msg, myLastSFCryptingKey, foreignRijndaelEncryptionSalt, 256, foreignRijndaelIterations, foreignRijndaelInitVector, "Private Call It worked", True))
-            SendMessage(MessageCodes.AUDIOTRANSFER, EncryptedQuoteString)
+            Dim encryptedAudio As String = CStr(AppHost._cipher.Encrypt(msg, myLastSFCryptingKey, foreignRijndaelEncryptionSalt, 256, foreignRijndaelIterations, foreignRijndaelInitVector, "Private Call It worked", True))
+            SendMessage(MessageCodes.AUDIOTRANSFER, encryptedAudio)
         Catch ex As Exception
             AppendLogEntry(Logging, "ERROR could not encrypt" & ex.Message)
         End Try
@@ -366,7 +364,7 @@ CryptStart:
         SendMessage(MessageCodes.AUDIOTRANSFERSTOP, String.Empty)
         SendMessage(MessageCodes.DISCONNECTED, String.Empty)
         snd.StopRecordMono()
-        mthBool = False
+        keepReading = False
         Disconnect()
     End Sub
 End Class
