@@ -226,16 +226,16 @@ Public Class frmChat
 
                             Case MessageCodes.SCREENSHAREDATANEXT
                                 If blnConnectionFullyInitialized And frmSrcLoaded Then
-                                    Dim ChatClientInputBuffer1 As New System.Threading.Thread(AddressOf SendNewCamShot)
-                                    ChatClientInputBuffer1.TrySetApartmentState(ApartmentState.STA)
-                                    ChatClientInputBuffer1.Start()
+                                    Dim ScreenShotThread As New System.Threading.Thread(AddressOf SendNewScreenShot)
+                                    ScreenShotThread.TrySetApartmentState(ApartmentState.STA)
+                                    ScreenShotThread.Start()
                                 End If
 
                             Case MessageCodes.VIDEODATANEXT
                                 If blnFormWbcLoaded Then
-                                    Dim ChatClientInputBuffer1 As New System.Threading.Thread(AddressOf GetVideoData)
-                                    ChatClientInputBuffer1.TrySetApartmentState(ApartmentState.STA)
-                                    ChatClientInputBuffer1.Start()
+                                    Dim VideoDataThread As New System.Threading.Thread(AddressOf GetVideoData)
+                                    VideoDataThread.TrySetApartmentState(ApartmentState.STA)
+                                    VideoDataThread.Start()
                                 End If
 
                             Case MessageCodes.VIDEODATA
@@ -796,9 +796,9 @@ ConfigWebcam:
                                             VideoButton.Text = "Stop"
 
                                             'Collect Webcam Data Again.
-                                            Dim ChatClientInputBuffer3 As New System.Threading.Thread(AddressOf GetVideoData)
-                                            ChatClientInputBuffer3.TrySetApartmentState(ApartmentState.STA)
-                                            ChatClientInputBuffer3.Start()
+                                            Dim VideoDataThread As New System.Threading.Thread(AddressOf GetVideoData)
+                                            VideoDataThread.TrySetApartmentState(ApartmentState.STA)
+                                            VideoDataThread.Start()
 
                                         Else
                                             Dim frmWC As New frmWebcamConfig()
@@ -838,9 +838,9 @@ ConfigWebcam:
                                         frmWbc.Text = "Web Camming with: " & OtherSideNickName
                                         frmWbc.Show()
 
-                                        Dim ChatClientInputBuffer3 As New System.Threading.Thread(AddressOf GetVideoData)
-                                        ChatClientInputBuffer3.TrySetApartmentState(ApartmentState.STA)
-                                        ChatClientInputBuffer3.Start()
+                                        Dim VideoDataThread As New System.Threading.Thread(AddressOf GetVideoData)
+                                        VideoDataThread.TrySetApartmentState(ApartmentState.STA)
+                                        VideoDataThread.Start()
 
                                     ElseIf sMsgParameter = "ERROR" Then
                                         DisplayMessage(Color.Orange, "(Video Call Transfer Not Initiated, Your Webcam is Unusable!)")
@@ -1339,7 +1339,7 @@ ConfigWebcam:
     Private Sub btnShareScreen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShareScreenButton.Click
         If ShareScreenButton.Text = "StartScreenShare" Then
             Call SendToClient(MessageCodes.SCREENSHAREBEGIN, String.Empty)
-            Call SendNewCamShot()
+            Call SendNewScreenShot()
             frmSrcLoaded = True
             ShareScreenButton.Text = "Stop"
         Else
@@ -1350,7 +1350,7 @@ ConfigWebcam:
         End If
     End Sub
 
-    Private Sub SendNewCamShot()
+    Private Sub SendNewScreenShot()
 
         Try
             Dim ti As Bitmap = AppHost._registry.CaptureScreen()
