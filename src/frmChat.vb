@@ -355,13 +355,13 @@ Public Class frmChat
                                 Case MessageCodes.PUBLICKEYAUTHCHALLENGE
                                     Dim ChallengeQuestion As Byte() = Convert.FromBase64String(arResults(1))
                                     Dim ChallengeAnswerString As String = String.Empty
-                                    Dim ChallengeAnswerFilePath As String = String.Empty
+                                    Dim PrivateKeyText As String = String.Empty
                                     Dim BoolRetrievedAnswer As Boolean = False
 
                                     'Check if there is a PrivateKey's File Path here
                                     'Use that to Build the Answer.
                                     If AppHost._settings.PrivateKeyFilePath <> String.Empty AndAlso System.IO.File.Exists(AppHost._settings.PrivateKeyFilePath) Then
-                                        ChallengeAnswerFilePath = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
+                                        PrivateKeyText = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
                                         BoolRetrievedAnswer = True
                                         GoTo GotChallengeAnswer
                                     End If
@@ -372,7 +372,7 @@ get4PasswordAnswer:
 
                                     Select Case NewAuthRequestFrm.ShowDialog()
                                         Case System.Windows.Forms.DialogResult.OK
-                                            ChallengeAnswerFilePath = NewAuthRequestFrm.KeyTextBox.Text
+                                            PrivateKeyText = NewAuthRequestFrm.KeyTextBox.Text
                                             BoolRetrievedAnswer = True
                                         Case Else
                                             Dim EncryptedMessage As EncryptedPayload = RsaCrypto.EncryptText("DisplayServerMessageCancel", OtherSidePublicKey)
@@ -382,8 +382,8 @@ get4PasswordAnswer:
 GotChallengeAnswer:
                                     If Not BoolRetrievedAnswer Then Exit Select
                                     Try
-                                        Dim PrivateKeyPassword As EncryptedPayload = RsaCrypto.DecryptData(ChallengeQuestion, ChallengeAnswerFilePath)
-                                        ChallengeAnswerString = PrivateKeyPassword.GetText()
+                                        Dim DecryptedChallenge As EncryptedPayload = RsaCrypto.DecryptData(ChallengeQuestion, PrivateKeyText)
+                                        ChallengeAnswerString = DecryptedChallenge.GetText()
                                         Dim AuthenticationKeyPhrase As EncryptedPayload = RsaCrypto.EncryptText(ChallengeAnswerString, OtherSidePublicKey)
                                         Call SendToClient(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, AuthenticationKeyPhrase.GetBase64())
                                     Catch ex As Exception
