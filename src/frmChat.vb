@@ -399,10 +399,10 @@ GotChallengeAnswer:
                                     End If
 
                                     blnConnectionFullyInitialized = True
-                                    Dim EncryptedMessage1 As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(sMsgParameter), MyKeyPair.PrivateKey)
-                                    OtherSideNickName = EncryptedMessage1.GetText()
-                                    Me.Text = "Chat with: " & EncryptedMessage1.GetText()
-                                    DisplayMessage(Color.Red, EncryptedMessage1.GetText() & " has Connected.")
+                                    Dim DecryptedNickName As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(sMsgParameter), MyKeyPair.PrivateKey)
+                                    OtherSideNickName = DecryptedNickName.GetText()
+                                    Me.Text = "Chat with: " & DecryptedNickName.GetText()
+                                    DisplayMessage(Color.Red, DecryptedNickName.GetText() & " has Connected.")
                                     If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.ConnectedSound(), AudioPlayMode.Background)
                                     Dim EncryptedMessage3 As EncryptedPayload = RsaCrypto.EncryptText(strMyNickName, OtherSidePublicKey)
                                     Call SendToClient(MessageCodes.NICKNAMESETRESPONSE, EncryptedMessage3.GetBase64())
@@ -419,10 +419,10 @@ GotChallengeAnswer:
                                         Exit Select
                                     End If
 
-                                    Dim EncryptedMessage2 As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(sMsgParameter), MyKeyPair.PrivateKey)
-                                    OtherSideNickName = EncryptedMessage2.GetText()
-                                    Me.Text = "Chat with: " & EncryptedMessage2.GetText()
-                                    DisplayMessage(Color.Red, EncryptedMessage2.GetText() & " has Connected.")
+                                    Dim DecryptedNickName As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(sMsgParameter), MyKeyPair.PrivateKey)
+                                    OtherSideNickName = DecryptedNickName.GetText()
+                                    Me.Text = "Chat with: " & DecryptedNickName.GetText()
+                                    DisplayMessage(Color.Red, DecryptedNickName.GetText() & " has Connected.")
                                     If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.ConnectedSound(), AudioPlayMode.Background)
                                     If AppHost._settings.MyStatus <> String.Empty Then
                                         Dim EncryptedMessage6 As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.MyStatus, OtherSidePublicKey)
@@ -482,25 +482,25 @@ GotChallengeAnswer:
 
                                 Case MessageCodes.LASTENCRYPTIONKEY
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    strLastEncryptionPassword = MyHelperFunction.GetText()
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    strLastEncryptionPassword = DecryptedPayload.GetText()
 
                                 Case MessageCodes.RIJNDAELINITVECTOR
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    strRijndaelInitVector = MyHelperFunction.GetText()
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    strRijndaelInitVector = DecryptedPayload.GetText()
 
                                 Case MessageCodes.RIJNDAELSALT
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim helper As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    strRijndaelSalt = helper.GetText()
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    strRijndaelSalt = DecryptedPayload.GetText()
                                     Call SetChatState(True)
 
                                 Case MessageCodes.RIJNDAELITERATIONS
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim helper As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    If Integer.TryParse(helper.GetText().Split(";"c)(0), intRijndaelIterations) Then Exit Select
-                                    Integer.TryParse(helper.GetText(), intRijndaelIterations)
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    If Integer.TryParse(DecryptedPayload.GetText().Split(";"c)(0), intRijndaelIterations) Then Exit Select
+                                    Integer.TryParse(DecryptedPayload.GetText(), intRijndaelIterations)
 
                                 Case MessageCodes.AUTHREQUEST
                                     Select Case sMsgParameter
@@ -621,8 +621,8 @@ GotChallengeAnswer:
                                     End If
 
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    DisplayMessage(Color.Green, OtherSideNickName & " has Changed Their Status to: " & MyHelperFunction.GetText())
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    DisplayMessage(Color.Green, OtherSideNickName & " has Changed Their Status to: " & DecryptedPayload.GetText())
 
                                 Case MessageCodes.TRANSFERFILEREQUEST
                                     If Not blnConnectionFullyInitialized Then
@@ -630,10 +630,10 @@ GotChallengeAnswer:
                                     End If
 
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    Dim arrMyHelperFunction As String() = MyHelperFunction.GetText().Split(ChatUtilities.FieldSeparator)
-                                    Dim strIncomingFileName As String = arrMyHelperFunction(0)
-                                    Dim intIncomingFileSize As Long = arrMyHelperFunction(1)
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    Dim arrFileRequest As String() = DecryptedPayload.GetText().Split(ChatUtilities.FieldSeparator)
+                                    Dim strIncomingFileName As String = arrFileRequest(0)
+                                    Dim intIncomingFileSize As Long = arrFileRequest(1)
 
                                     DisplayMessage(Color.Green, OtherSideNickName & " want's to send you a File: " & strIncomingFileName)
                                     SendFileButton.Enabled = False
