@@ -590,13 +590,13 @@ GotChallengeAnswer:
                                             Dim RecipientMessage As EncryptedPayload = RsaCrypto.DecryptData(SenderMessage, MyKeyPair.PrivateKey)
                                             Dim PasswordRequestArray() As String = RecipientMessage.GetText().Split(ChatUtilities.FieldSeparator)
 
-                                            Dim strOldPassword As String = PasswordRequestArray(0)
+                                            Dim strNickName As String = PasswordRequestArray(0)
                                             Dim strNewPassword As String = PasswordRequestArray(1)
                                             Dim strEmailAddress As String = PasswordRequestArray(2)
 
                                             Dim strMessageSending As String = String.Empty
 
-                                            If AppHost._accounts.ChangeCredentialsPassword(strOldPassword, strNewPassword, strEmailAddress) Then
+                                            If AppHost._accounts.ChangeCredentialsPassword(strNickName, strNewPassword, strEmailAddress) Then
                                                 strMessageSending = "PASSWORDACCEPTED"
                                             Else
                                                 strMessageSending = CStr(AppHost._accounts.GetLastError())
