@@ -100,7 +100,7 @@ Public Class frmChat
         SetChatState(True)
     End Sub
 
-    Private Sub frmChat_Load(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub frmChat_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         AckTimer.Interval = CInt(TimeSpan.FromSeconds(60).TotalMilliseconds)
 
@@ -1036,7 +1036,7 @@ ConfigWebcam:
         End If
     End Sub
 
-    Private Sub btnSendMessage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendMessageButton.Click
+    Private Sub SendMessageButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendMessageButton.Click
         Dim EnterThread As New System.Threading.Thread(AddressOf OnEnter)
         EnterThread.TrySetApartmentState(ApartmentState.STA)
         EnterThread.Start()
@@ -1170,7 +1170,7 @@ ConfigWebcam:
         Call DisplayMessage(Color.Black, "You Poked: " & OtherSideNickName & ".")
     End Sub
 
-    Private Sub frmConversation_StatusDisconnected(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmChat_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         For Each owned As Form In OwnedForms ' closed with the chat, as Mono only hides them
             owned.Close()
         Next
@@ -1204,13 +1204,13 @@ ConfigWebcam:
 
     End Sub
 
-    Private Sub btnEndTimer_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AuthTimer.Tick
+    Private Sub AuthTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles AuthTimer.Tick
         AuthTimer.Enabled = False
         Call ChatUtilities.AppendLogEntry("AuthenticationLog", "Connection from " & ChatNetworkInterface.ToDisplayString() & " did not authenticate in time.")
         Me.Close()
     End Sub
 
-    Private Sub ChangeMyServerPasswordToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChangePasswordItem.Click
+    Private Sub ChangePasswordItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChangePasswordItem.Click
         If strMyAuthType = authtype.Credentials Then
             Dim frmCMSP As frmChangeMyPassword = New frmChangeMyPassword()
             frmCMSP.Owner = Me
@@ -1231,7 +1231,7 @@ ConfigWebcam:
 
     End Sub
 
-    Private Sub mnuSetup_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NewChatButton.Click
+    Private Sub NewChatButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NewChatButton.Click
 
         Dim frmSetupForm As New frmSetup
         If AppHost._isStarted Then
@@ -1241,7 +1241,7 @@ ConfigWebcam:
 
     End Sub
 
-    Private Sub btnSetStatus_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SetStatusButton.Click
+    Private Sub SetStatusButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SetStatusButton.Click
 
         Dim myResponseFromChild As String = InputBox("Please Enter the New Status in Which You Will Display To the Other Side!", String.Empty, AppHost._settings.MyStatus, Location.X, Location.Y)
         If myResponseFromChild <> String.Empty Then
@@ -1267,7 +1267,7 @@ ConfigWebcam:
         AppHost._settings.MuteSounds = cbMute.Checked
     End Sub
 
-    Private Sub btnSendFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendFileButton.Click
+    Private Sub SendFileButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendFileButton.Click
         Dim SendFileThread As New System.Threading.Thread(AddressOf SendFileXThread)
         SendFileThread.TrySetApartmentState(ApartmentState.STA)
         SendFileThread.Start()
@@ -1312,7 +1312,7 @@ ConfigWebcam:
 
     End Sub
 
-    Private Sub btnVoice_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VoiceButton.Click
+    Private Sub VoiceButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VoiceButton.Click
         If VoiceButton.Text = "StartVoice" Then
 
             VoiceButton.Text = "Stop"
@@ -1336,7 +1336,7 @@ ConfigWebcam:
 
     End Sub
 
-    Private Sub btnShareScreen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShareScreenButton.Click
+    Private Sub ShareScreenButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShareScreenButton.Click
         If ShareScreenButton.Text = "StartScreenShare" Then
             Call SendToClient(MessageCodes.SCREENSHAREBEGIN, String.Empty)
             Call SendNewScreenShot()
@@ -1371,7 +1371,7 @@ ConfigWebcam:
         ShareScreenButton.Text = "StartScreenShare"
     End Sub
 
-    Private Sub btnVideoChat_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VideoButton.Click
+    Private Sub VideoButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VideoButton.Click
 
         If VideoButton.Text = "StartCamming" Then
 
@@ -1405,13 +1405,13 @@ ConfigWebcam:
         blnFormWbcLoaded = False
     End Sub
 
-    Private Sub mnuRegenEnc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RegenerateEncryptionItem.Click
+    Private Sub RegenerateEncryptionItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RegenerateEncryptionItem.Click
         Dim RegenerateThread As New System.Threading.Thread(AddressOf RegenerateKeys)
         RegenerateThread.TrySetApartmentState(ApartmentState.STA)
         RegenerateThread.Start()
     End Sub
 
-    Private Sub ViewTransmittedDataToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ViewTransmittedDataItem.Click
+    Private Sub ViewTransmittedDataItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ViewTransmittedDataItem.Click
 
         If blnFormTDLoaded Then
             frmTD.Close()
@@ -1433,7 +1433,7 @@ ConfigWebcam:
         blnFormTDLoaded = False
     End Sub
 
-    Private Sub cbNoTyping_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles NoTypingCheckBox.CheckedChanged
+    Private Sub NoTypingCheckBox_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles NoTypingCheckBox.CheckedChanged
         AppHost._settings.NoTyping = NoTypingCheckBox.Checked
     End Sub
 End Class
