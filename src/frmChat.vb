@@ -599,7 +599,7 @@ GotChallengeAnswer:
                                             If AppHost._accounts.ChangeCredentialsPassword(strNickName, strNewPassword, strEmailAddress) Then
                                                 strMessageSending = "PASSWORDACCEPTED"
                                             Else
-                                                strMessageSending = CStr(AppHost._accounts.GetLastError())
+                                                strMessageSending = AppHost._accounts.GetLastError()
                                             End If
 
                                             'Response with what happened.
@@ -903,9 +903,8 @@ ConfigWebcam:
             Dim encryptedBitMapObj As String = AppHost._cipher.Encrypt(BitMapObj, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
             Call SendToClient(MessageCodes.VIDEODATA, encryptedBitMapObj)
         Else
-            Dim _bob(0) As Byte
-            _bob(0) = 0
-            Dim encryptedBitMapObj As String = AppHost._cipher.Encrypt(_bob, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
+            Dim noImage(0) As Byte
+            Dim encryptedBitMapObj As String = AppHost._cipher.Encrypt(noImage, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
             Call SendToClient(MessageCodes.VIDEODATA, encryptedBitMapObj)
         End If
     End Sub
@@ -1011,8 +1010,7 @@ ConfigWebcam:
     End Function
 
     Public Function PublicSendMessage(ByVal Code As Integer, ByVal Value As String) As Boolean
-        Dim c As MessageCodes = CType(Code, MessageCodes)
-        Return SendToClient(c, Value)
+        Return SendToClient(CType(Code, MessageCodes), Value)
     End Function
 
     Public Sub MyWriteCallBack(ByVal ar As IAsyncResult)
@@ -1089,11 +1087,9 @@ ConfigWebcam:
             Call Threading.Thread.Sleep(150) 'Need to let the Client process their data.
         End If
 
-        Dim encryptedMessage As String
         Dim encryptionPassword As String = SendNewRandomEncryptionPassword(False)
 
-        encryptedMessage = AppHost._cipher.Encrypt(message, encryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
-        Return encryptedMessage
+        Return AppHost._cipher.Encrypt(message, encryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
     End Function
 
     Public Function SendNewRandomEncryptionPassword(Optional ByVal Forced As Boolean = False) As String
@@ -1304,8 +1300,7 @@ ConfigWebcam:
     Private Sub SendAudio(ByVal buffer() As Byte) Handles snd.AudioDataAvailable
 
         Try
-            Dim ofdFileToSend As String = AppHost._cipher.Encrypt(buffer, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
-            Call SendToClient(MessageCodes.AUDIOTRANSFER, ofdFileToSend)
+            Call SendToClient(MessageCodes.AUDIOTRANSFER, AppHost._cipher.Encrypt(buffer, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True))
         Catch ex As Exception
             ChatUtilities.AppendLogEntry("TrafficLog", "Audio Data Couldn't be Sent: " & ex.Message)
         End Try
