@@ -774,11 +774,11 @@ GotChallengeAnswer:
                                     End If
 
                                     DisplayMessage(Color.Green, "(Video Call Transfer Requested.)")
-                                    Dim frmIncomingAudioCall As frmIncomingCall = New frmIncomingCall(OtherSideNickName, True)
-                                    frmIncomingAudioCall.Owner = Me
+                                    Dim frmIncomingVideoCall As frmIncomingCall = New frmIncomingCall(OtherSideNickName, True)
+                                    frmIncomingVideoCall.Owner = Me
                                     If cbFlash.Checked Then Call FlashTaskBarItem(Me.Handle)
 
-                                    Dim ConnectionStatus As DialogResult = frmIncomingAudioCall.ShowDialog()
+                                    Dim ConnectionStatus As DialogResult = frmIncomingVideoCall.ShowDialog()
                                     If ConnectionStatus = System.Windows.Forms.DialogResult.OK Then
 
 ConfigWebcam:
@@ -897,9 +897,9 @@ ConfigWebcam:
     End Sub
 
     Private Sub GetVideoData()
-        Dim ob As Image = frmWbc.GetWebcamImage()
-        If ob IsNot Nothing Then
-            Dim BitMapObj As Byte() = AppHost._registry.ImageToBytes(ob)
+        Dim CamImage As Image = frmWbc.GetWebcamImage()
+        If CamImage IsNot Nothing Then
+            Dim BitMapObj As Byte() = AppHost._registry.ImageToBytes(CamImage)
             Dim encryptedBitMapObj As String = AppHost._cipher.Encrypt(BitMapObj, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
             Call SendToClient(MessageCodes.VIDEODATA, encryptedBitMapObj)
         Else
@@ -1239,9 +1239,9 @@ ConfigWebcam:
 
     Private Sub SetStatusButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SetStatusButton.Click
 
-        Dim myResponseFromChild As String = InputBox("Please Enter the New Status in Which You Will Display To the Other Side!", String.Empty, AppHost._settings.MyStatus, Location.X, Location.Y)
-        If myResponseFromChild <> String.Empty Then
-            AppHost._settings.MyStatus = myResponseFromChild
+        Dim strNewStatus As String = InputBox("Please Enter the New Status in Which You Will Display To the Other Side!", String.Empty, AppHost._settings.MyStatus, Location.X, Location.Y)
+        If strNewStatus <> String.Empty Then
+            AppHost._settings.MyStatus = strNewStatus
             AppHost.CloseOpenForms()
         End If
 
@@ -1287,8 +1287,8 @@ ConfigWebcam:
             strFileNameBeingReceived = sFileName
             fiCheck = New FileInfo(strFilePathPlusName)
             iBytes = fiCheck.Length
-            Dim ObfuscatedMessage As String = sFileName & ChatUtilities.FieldSeparator & iBytes
-            encryptedFileObjectRequest = RsaCrypto.EncryptText(ObfuscatedMessage, OtherSidePublicKey)
+            Dim strFileRequest As String = sFileName & ChatUtilities.FieldSeparator & iBytes
+            encryptedFileObjectRequest = RsaCrypto.EncryptText(strFileRequest, OtherSidePublicKey)
             Call SendToClient(MessageCodes.TRANSFERFILEREQUEST, encryptedFileObjectRequest.GetBase64())
             DisplayMessage(Color.Black, "You are requesting to send the File: " & sFileName)
         Else
@@ -1348,11 +1348,11 @@ ConfigWebcam:
     Private Sub SendNewScreenShot()
 
         Try
-            Dim ti As Bitmap = AppHost._registry.CaptureScreen()
-            Dim f As Byte() = AppHost._registry.ImageToBytes(ti)
-            Dim ofdFileToSend As String = AppHost._cipher.Encrypt(f, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
+            Dim ScreenImage As Bitmap = AppHost._registry.CaptureScreen()
+            Dim ScreenBytes As Byte() = AppHost._registry.ImageToBytes(ScreenImage)
+            Dim encryptedScreenBytes As String = AppHost._cipher.Encrypt(ScreenBytes, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
 
-            Call SendToClient(MessageCodes.SCREENSHAREDATA, ofdFileToSend)
+            Call SendToClient(MessageCodes.SCREENSHAREDATA, encryptedScreenBytes)
 
         Catch ex As Exception
 
