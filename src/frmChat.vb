@@ -1035,12 +1035,12 @@ ConfigWebcam:
     End Sub
 
     Private Sub SendMessageButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendMessageButton.Click
-        Dim EnterThread As New System.Threading.Thread(AddressOf OnEnter)
+        Dim EnterThread As New System.Threading.Thread(AddressOf SendTypedMessage)
         EnterThread.TrySetApartmentState(ApartmentState.STA)
         EnterThread.Start()
     End Sub
 
-    Private Sub OnEnter()
+    Private Sub SendTypedMessage()
         ChatUtilities.RunOnOwnThread(Me, Sub() Me.SendMessageButton.Enabled = False)
         If MessageToSendBox.Text.Trim <> String.Empty Then
             Dim msg As String = GetEncryptedMessage(String.Empty)
