@@ -59,7 +59,7 @@ Public Class frmChat
     Private blnSendingAudio As Boolean = False
     Private intTotalAudioBytesTransferred As Long = 0
 
-    Private ChatNetworkInterface As SocketHelper.HostEndpoint
+    Private ChatRemoteEndpoint As SocketHelper.HostEndpoint
 
     Private WithEvents AuthTimer As New System.Windows.Forms.Timer
     Private WithEvents GreetingTimer As New System.Windows.Forms.Timer
@@ -159,7 +159,7 @@ Public Class frmChat
         'When successfull connected and updated display with this update
         BackgroundWorker1.ReportProgress(1)
 
-        ChatNetworkInterface = SocketHelper.GetRemoteEndpoint(cTcp)
+        ChatRemoteEndpoint = SocketHelper.GetRemoteEndpoint(cTcp)
 
         blnChatClientConnectionStarted = True
 
@@ -334,7 +334,7 @@ Public Class frmChat
                                             OtherSideBuildNumber = 44
                                         End Try
                                     Catch ex As Exception
-                                        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatNetworkInterface.ToDisplayString() & " sent an invalid greeting response.")
+                                        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatRemoteEndpoint.ToDisplayString() & " sent an invalid greeting response.")
                                     End Try
 
                                     Select Case AppHost._settings.AuthType
@@ -545,7 +545,7 @@ GotChallengeAnswer:
                                                 Dim EncryptedMessage2 As EncryptedPayload = RsaCrypto.EncryptText(strMyNickName, OtherSidePublicKey)
                                                 Call SendToClient(MessageCodes.NICKNAMESET, EncryptedMessage2.GetBase64())
                                             Else
-                                                Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatNetworkInterface.ToDisplayString() & " Presented an Incorrect Challenge Phrase.")
+                                                Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatRemoteEndpoint.ToDisplayString() & " Presented an Incorrect Challenge Phrase.")
                                                 Call SendToClient(MessageCodes.DISCONNECTED, "Out-of-Band Traffic was Prevented to Avoid Brute Force... Goodbye!")
                                                 blnChatClientConnectionStarted = False
                                                 Me.Close()
@@ -564,14 +564,14 @@ GotChallengeAnswer:
                                                     Dim EncryptedMessage2 As EncryptedPayload = RsaCrypto.EncryptText(strMyNickName, OtherSidePublicKey)
                                                     Call SendToClient(MessageCodes.NICKNAMESET, EncryptedMessage2.GetBase64())
                                                 Else
-                                                    Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatNetworkInterface.ToDisplayString() & " Presented an Incorrect Server Password: " & SenderMessageArray(0))
+                                                    Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatRemoteEndpoint.ToDisplayString() & " Presented an Incorrect Server Password: " & SenderMessageArray(0))
                                                     Call SendToClient(MessageCodes.DISCONNECTED, "Out-of-Band Traffic was Prevented to Avoid Brute Force... Goodbye!")
                                                     blnChatClientConnectionStarted = False
                                                     Me.Close()
                                                 End If
 
                                             Else
-                                                Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatNetworkInterface.ToDisplayString() & " Didn't Present a Password.")
+                                                Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatRemoteEndpoint.ToDisplayString() & " Didn't Present a Password.")
                                                 Call SendToClient(MessageCodes.DISCONNECTED, "Out-of-Band Traffic was Prevented to Avoid Brute Force... Goodbye!")
                                                 blnChatClientConnectionStarted = False
                                                 Me.Close()
@@ -1202,7 +1202,7 @@ ConfigWebcam:
 
     Private Sub AuthTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles AuthTimer.Tick
         AuthTimer.Enabled = False
-        Call ChatUtilities.AppendLogEntry("AuthenticationLog", "Connection from " & ChatNetworkInterface.ToDisplayString() & " did not authenticate in time.")
+        Call ChatUtilities.AppendLogEntry("AuthenticationLog", "Connection from " & ChatRemoteEndpoint.ToDisplayString() & " did not authenticate in time.")
         Me.Close()
     End Sub
 
@@ -1222,7 +1222,7 @@ ConfigWebcam:
 
     Private Sub GreetingTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles GreetingTimer.Tick
         GreetingTimer.Enabled = False
-        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatNetworkInterface.ToDisplayString() & " did not respond to the greeting in time.")
+        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatRemoteEndpoint.ToDisplayString() & " did not respond to the greeting in time.")
         Me.Close()
 
     End Sub
