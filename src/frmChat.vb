@@ -59,7 +59,7 @@ Public Class frmChat
     Private blnSendingAudio As Boolean = False
     Private intTotalAudioBytesTransferred As Long = 0
 
-    Private ChatNetworkInterface As SocketHelper.HostEndpoint
+    Private ChatRemoteEndpoint As SocketHelper.HostEndpoint
 
     Private WithEvents AuthTimer As New System.Windows.Forms.Timer
     Private WithEvents GreetingTimer As New System.Windows.Forms.Timer
@@ -100,7 +100,7 @@ Public Class frmChat
         SetChatState(True)
     End Sub
 
-    Private Sub frmChat_Load(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub frmChat_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         AckTimer.Interval = CInt(TimeSpan.FromSeconds(60).TotalMilliseconds)
 
@@ -159,7 +159,7 @@ Public Class frmChat
         'When successfull connected and updated display with this update
         BackgroundWorker1.ReportProgress(1)
 
-        ChatNetworkInterface = SocketHelper.GetRemoteEndpoint(cTcp)
+        ChatRemoteEndpoint = SocketHelper.GetRemoteEndpoint(cTcp)
 
         blnChatClientConnectionStarted = True
 
@@ -226,16 +226,16 @@ Public Class frmChat
 
                             Case MessageCodes.SCREENSHAREDATANEXT
                                 If blnConnectionFullyInitialized And frmSrcLoaded Then
-                                    Dim ChatClientInputBuffer1 As New System.Threading.Thread(AddressOf SendNewCamShot)
-                                    ChatClientInputBuffer1.TrySetApartmentState(ApartmentState.STA)
-                                    ChatClientInputBuffer1.Start()
+                                    Dim ScreenShotThread As New System.Threading.Thread(AddressOf SendNewScreenShot)
+                                    ScreenShotThread.TrySetApartmentState(ApartmentState.STA)
+                                    ScreenShotThread.Start()
                                 End If
 
                             Case MessageCodes.VIDEODATANEXT
                                 If blnFormWbcLoaded Then
-                                    Dim ChatClientInputBuffer1 As New System.Threading.Thread(AddressOf GetVideoData)
-                                    ChatClientInputBuffer1.TrySetApartmentState(ApartmentState.STA)
-                                    ChatClientInputBuffer1.Start()
+                                    Dim VideoDataThread As New System.Threading.Thread(AddressOf GetVideoData)
+                                    VideoDataThread.TrySetApartmentState(ApartmentState.STA)
+                                    VideoDataThread.Start()
                                 End If
 
                             Case MessageCodes.VIDEODATA
@@ -334,7 +334,7 @@ Public Class frmChat
                                             OtherSideBuildNumber = 44
                                         End Try
                                     Catch ex As Exception
-                                        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatNetworkInterface.ToDisplayString() & " sent an invalid greeting response.")
+                                        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatRemoteEndpoint.ToDisplayString() & " sent an invalid greeting response.")
                                     End Try
 
                                     Select Case AppHost._settings.AuthType
@@ -355,13 +355,13 @@ Public Class frmChat
                                 Case MessageCodes.PUBLICKEYAUTHCHALLENGE
                                     Dim ChallengeQuestion As Byte() = Convert.FromBase64String(arResults(1))
                                     Dim ChallengeAnswerString As String = String.Empty
-                                    Dim ChallengeAnswerFilePath As String = String.Empty
+                                    Dim PrivateKeyText As String = String.Empty
                                     Dim BoolRetrievedAnswer As Boolean = False
 
                                     'Check if there is a PrivateKey's File Path here
                                     'Use that to Build the Answer.
                                     If AppHost._settings.PrivateKeyFilePath <> String.Empty AndAlso System.IO.File.Exists(AppHost._settings.PrivateKeyFilePath) Then
-                                        ChallengeAnswerFilePath = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
+                                        PrivateKeyText = My.Computer.FileSystem.ReadAllText(AppHost._settings.PrivateKeyFilePath)
                                         BoolRetrievedAnswer = True
                                         GoTo GotChallengeAnswer
                                     End If
@@ -372,7 +372,7 @@ get4PasswordAnswer:
 
                                     Select Case NewAuthRequestFrm.ShowDialog()
                                         Case System.Windows.Forms.DialogResult.OK
-                                            ChallengeAnswerFilePath = NewAuthRequestFrm.KeyTextBox.Text
+                                            PrivateKeyText = NewAuthRequestFrm.KeyTextBox.Text
                                             BoolRetrievedAnswer = True
                                         Case Else
                                             Dim EncryptedMessage As EncryptedPayload = RsaCrypto.EncryptText("DisplayServerMessageCancel", OtherSidePublicKey)
@@ -382,8 +382,8 @@ get4PasswordAnswer:
 GotChallengeAnswer:
                                     If Not BoolRetrievedAnswer Then Exit Select
                                     Try
-                                        Dim PrivateKeyPassword As EncryptedPayload = RsaCrypto.DecryptData(ChallengeQuestion, ChallengeAnswerFilePath)
-                                        ChallengeAnswerString = PrivateKeyPassword.GetText()
+                                        Dim DecryptedChallenge As EncryptedPayload = RsaCrypto.DecryptData(ChallengeQuestion, PrivateKeyText)
+                                        ChallengeAnswerString = DecryptedChallenge.GetText()
                                         Dim AuthenticationKeyPhrase As EncryptedPayload = RsaCrypto.EncryptText(ChallengeAnswerString, OtherSidePublicKey)
                                         Call SendToClient(MessageCodes.PUBLICKEYAUTHCHALLENGERESPONSE, AuthenticationKeyPhrase.GetBase64())
                                     Catch ex As Exception
@@ -399,10 +399,10 @@ GotChallengeAnswer:
                                     End If
 
                                     blnConnectionFullyInitialized = True
-                                    Dim EncryptedMessage1 As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(sMsgParameter), MyKeyPair.PrivateKey)
-                                    OtherSideNickName = EncryptedMessage1.GetText()
-                                    Me.Text = "Chat with: " & EncryptedMessage1.GetText()
-                                    DisplayMessage(Color.Red, EncryptedMessage1.GetText() & " has Connected.")
+                                    Dim DecryptedNickName As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(sMsgParameter), MyKeyPair.PrivateKey)
+                                    OtherSideNickName = DecryptedNickName.GetText()
+                                    Me.Text = "Chat with: " & DecryptedNickName.GetText()
+                                    DisplayMessage(Color.Red, DecryptedNickName.GetText() & " has Connected.")
                                     If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.ConnectedSound(), AudioPlayMode.Background)
                                     Dim EncryptedMessage3 As EncryptedPayload = RsaCrypto.EncryptText(strMyNickName, OtherSidePublicKey)
                                     Call SendToClient(MessageCodes.NICKNAMESETRESPONSE, EncryptedMessage3.GetBase64())
@@ -419,10 +419,10 @@ GotChallengeAnswer:
                                         Exit Select
                                     End If
 
-                                    Dim EncryptedMessage2 As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(sMsgParameter), MyKeyPair.PrivateKey)
-                                    OtherSideNickName = EncryptedMessage2.GetText()
-                                    Me.Text = "Chat with: " & EncryptedMessage2.GetText()
-                                    DisplayMessage(Color.Red, EncryptedMessage2.GetText() & " has Connected.")
+                                    Dim DecryptedNickName As EncryptedPayload = RsaCrypto.DecryptData(Convert.FromBase64String(sMsgParameter), MyKeyPair.PrivateKey)
+                                    OtherSideNickName = DecryptedNickName.GetText()
+                                    Me.Text = "Chat with: " & DecryptedNickName.GetText()
+                                    DisplayMessage(Color.Red, DecryptedNickName.GetText() & " has Connected.")
                                     If Not cbMute.Checked Then My.Computer.Audio.Play(LocalizedResources.ConnectedSound(), AudioPlayMode.Background)
                                     If AppHost._settings.MyStatus <> String.Empty Then
                                         Dim EncryptedMessage6 As EncryptedPayload = RsaCrypto.EncryptText(AppHost._settings.MyStatus, OtherSidePublicKey)
@@ -482,25 +482,25 @@ GotChallengeAnswer:
 
                                 Case MessageCodes.LASTENCRYPTIONKEY
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    strLastEncryptionPassword = MyHelperFunction.GetText()
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    strLastEncryptionPassword = DecryptedPayload.GetText()
 
                                 Case MessageCodes.RIJNDAELINITVECTOR
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    strRijndaelInitVector = MyHelperFunction.GetText()
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    strRijndaelInitVector = DecryptedPayload.GetText()
 
                                 Case MessageCodes.RIJNDAELSALT
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim helper As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    strRijndaelSalt = helper.GetText()
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    strRijndaelSalt = DecryptedPayload.GetText()
                                     Call SetChatState(True)
 
                                 Case MessageCodes.RIJNDAELITERATIONS
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim helper As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    If Integer.TryParse(helper.GetText().Split(";"c)(0), intRijndaelIterations) Then Exit Select
-                                    Integer.TryParse(helper.GetText(), intRijndaelIterations)
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    If Integer.TryParse(DecryptedPayload.GetText().Split(";"c)(0), intRijndaelIterations) Then Exit Select
+                                    Integer.TryParse(DecryptedPayload.GetText(), intRijndaelIterations)
 
                                 Case MessageCodes.AUTHREQUEST
                                     Select Case sMsgParameter
@@ -545,7 +545,7 @@ GotChallengeAnswer:
                                                 Dim EncryptedMessage2 As EncryptedPayload = RsaCrypto.EncryptText(strMyNickName, OtherSidePublicKey)
                                                 Call SendToClient(MessageCodes.NICKNAMESET, EncryptedMessage2.GetBase64())
                                             Else
-                                                Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatNetworkInterface.ToDisplayString() & " Presented an Incorrect Challenge Phrase.")
+                                                Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatRemoteEndpoint.ToDisplayString() & " Presented an Incorrect Challenge Phrase.")
                                                 Call SendToClient(MessageCodes.DISCONNECTED, "Out-of-Band Traffic was Prevented to Avoid Brute Force... Goodbye!")
                                                 blnChatClientConnectionStarted = False
                                                 Me.Close()
@@ -564,14 +564,14 @@ GotChallengeAnswer:
                                                     Dim EncryptedMessage2 As EncryptedPayload = RsaCrypto.EncryptText(strMyNickName, OtherSidePublicKey)
                                                     Call SendToClient(MessageCodes.NICKNAMESET, EncryptedMessage2.GetBase64())
                                                 Else
-                                                    Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatNetworkInterface.ToDisplayString() & " Presented an Incorrect Server Password: " & SenderMessageArray(0))
+                                                    Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatRemoteEndpoint.ToDisplayString() & " Presented an Incorrect Server Password: " & SenderMessageArray(0))
                                                     Call SendToClient(MessageCodes.DISCONNECTED, "Out-of-Band Traffic was Prevented to Avoid Brute Force... Goodbye!")
                                                     blnChatClientConnectionStarted = False
                                                     Me.Close()
                                                 End If
 
                                             Else
-                                                Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatNetworkInterface.ToDisplayString() & " Didn't Present a Password.")
+                                                Call ChatUtilities.AppendLogEntry("AuthenticationLog", "FAILED AUTHENTICATION: " & ChatRemoteEndpoint.ToDisplayString() & " Didn't Present a Password.")
                                                 Call SendToClient(MessageCodes.DISCONNECTED, "Out-of-Band Traffic was Prevented to Avoid Brute Force... Goodbye!")
                                                 blnChatClientConnectionStarted = False
                                                 Me.Close()
@@ -590,16 +590,16 @@ GotChallengeAnswer:
                                             Dim RecipientMessage As EncryptedPayload = RsaCrypto.DecryptData(SenderMessage, MyKeyPair.PrivateKey)
                                             Dim PasswordRequestArray() As String = RecipientMessage.GetText().Split(ChatUtilities.FieldSeparator)
 
-                                            Dim strOldPassword As String = PasswordRequestArray(0)
+                                            Dim strNickName As String = PasswordRequestArray(0)
                                             Dim strNewPassword As String = PasswordRequestArray(1)
                                             Dim strEmailAddress As String = PasswordRequestArray(2)
 
                                             Dim strMessageSending As String = String.Empty
 
-                                            If AppHost._accounts.ChangeCredentialsPassword(strOldPassword, strNewPassword, strEmailAddress) Then
+                                            If AppHost._accounts.ChangeCredentialsPassword(strNickName, strNewPassword, strEmailAddress) Then
                                                 strMessageSending = "PASSWORDACCEPTED"
                                             Else
-                                                strMessageSending = CStr(AppHost._accounts.GetLastError())
+                                                strMessageSending = AppHost._accounts.GetLastError()
                                             End If
 
                                             'Response with what happened.
@@ -621,8 +621,8 @@ GotChallengeAnswer:
                                     End If
 
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    DisplayMessage(Color.Green, OtherSideNickName & " has Changed Their Status to: " & MyHelperFunction.GetText())
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    DisplayMessage(Color.Green, OtherSideNickName & " has Changed Their Status to: " & DecryptedPayload.GetText())
 
                                 Case MessageCodes.TRANSFERFILEREQUEST
                                     If Not blnConnectionFullyInitialized Then
@@ -630,10 +630,10 @@ GotChallengeAnswer:
                                     End If
 
                                     Dim Portion As Byte() = Convert.FromBase64String(sMsgParameter)
-                                    Dim MyHelperFunction As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
-                                    Dim arrMyHelperFunction As String() = MyHelperFunction.GetText().Split(ChatUtilities.FieldSeparator)
-                                    Dim strIncomingFileName As String = arrMyHelperFunction(0)
-                                    Dim intIncomingFileSize As Long = arrMyHelperFunction(1)
+                                    Dim DecryptedPayload As EncryptedPayload = RsaCrypto.DecryptData(Portion, MyKeyPair.PrivateKey)
+                                    Dim arrFileRequest As String() = DecryptedPayload.GetText().Split(ChatUtilities.FieldSeparator)
+                                    Dim strIncomingFileName As String = arrFileRequest(0)
+                                    Dim intIncomingFileSize As Long = arrFileRequest(1)
 
                                     DisplayMessage(Color.Green, OtherSideNickName & " want's to send you a File: " & strIncomingFileName)
                                     SendFileButton.Enabled = False
@@ -774,11 +774,11 @@ GotChallengeAnswer:
                                     End If
 
                                     DisplayMessage(Color.Green, "(Video Call Transfer Requested.)")
-                                    Dim frmIncomingAudioCall As frmIncomingCall = New frmIncomingCall(OtherSideNickName, True)
-                                    frmIncomingAudioCall.Owner = Me
+                                    Dim frmIncomingVideoCall As frmIncomingCall = New frmIncomingCall(OtherSideNickName, True)
+                                    frmIncomingVideoCall.Owner = Me
                                     If cbFlash.Checked Then Call FlashTaskBarItem(Me.Handle)
 
-                                    Dim ConnectionStatus As DialogResult = frmIncomingAudioCall.ShowDialog()
+                                    Dim ConnectionStatus As DialogResult = frmIncomingVideoCall.ShowDialog()
                                     If ConnectionStatus = System.Windows.Forms.DialogResult.OK Then
 
 ConfigWebcam:
@@ -796,9 +796,9 @@ ConfigWebcam:
                                             VideoButton.Text = "Stop"
 
                                             'Collect Webcam Data Again.
-                                            Dim ChatClientInputBuffer3 As New System.Threading.Thread(AddressOf GetVideoData)
-                                            ChatClientInputBuffer3.TrySetApartmentState(ApartmentState.STA)
-                                            ChatClientInputBuffer3.Start()
+                                            Dim VideoDataThread As New System.Threading.Thread(AddressOf GetVideoData)
+                                            VideoDataThread.TrySetApartmentState(ApartmentState.STA)
+                                            VideoDataThread.Start()
 
                                         Else
                                             Dim frmWC As New frmWebcamConfig()
@@ -838,9 +838,9 @@ ConfigWebcam:
                                         frmWbc.Text = "Web Camming with: " & OtherSideNickName
                                         frmWbc.Show()
 
-                                        Dim ChatClientInputBuffer3 As New System.Threading.Thread(AddressOf GetVideoData)
-                                        ChatClientInputBuffer3.TrySetApartmentState(ApartmentState.STA)
-                                        ChatClientInputBuffer3.Start()
+                                        Dim VideoDataThread As New System.Threading.Thread(AddressOf GetVideoData)
+                                        VideoDataThread.TrySetApartmentState(ApartmentState.STA)
+                                        VideoDataThread.Start()
 
                                     ElseIf sMsgParameter = "ERROR" Then
                                         DisplayMessage(Color.Orange, "(Video Call Transfer Not Initiated, Your Webcam is Unusable!)")
@@ -897,15 +897,14 @@ ConfigWebcam:
     End Sub
 
     Private Sub GetVideoData()
-        Dim ob As Image = frmWbc.GetWebcamImage()
-        If ob IsNot Nothing Then
-            Dim BitMapObj As Byte() = AppHost._registry.ImageToBytes(ob)
+        Dim CamImage As Image = frmWbc.GetWebcamImage()
+        If CamImage IsNot Nothing Then
+            Dim BitMapObj As Byte() = AppHost._registry.ImageToBytes(CamImage)
             Dim encryptedBitMapObj As String = AppHost._cipher.Encrypt(BitMapObj, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
             Call SendToClient(MessageCodes.VIDEODATA, encryptedBitMapObj)
         Else
-            Dim _bob(0) As Byte
-            _bob(0) = 0
-            Dim encryptedBitMapObj As String = AppHost._cipher.Encrypt(_bob, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
+            Dim noImage(0) As Byte
+            Dim encryptedBitMapObj As String = AppHost._cipher.Encrypt(noImage, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
             Call SendToClient(MessageCodes.VIDEODATA, encryptedBitMapObj)
         End If
     End Sub
@@ -1011,8 +1010,7 @@ ConfigWebcam:
     End Function
 
     Public Function PublicSendMessage(ByVal Code As Integer, ByVal Value As String) As Boolean
-        Dim c As MessageCodes = CType(Code, MessageCodes)
-        Return SendToClient(c, Value)
+        Return SendToClient(CType(Code, MessageCodes), Value)
     End Function
 
     Public Sub MyWriteCallBack(ByVal ar As IAsyncResult)
@@ -1036,13 +1034,13 @@ ConfigWebcam:
         End If
     End Sub
 
-    Private Sub btnSendMessage_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendMessageButton.Click
-        Dim EnterThread As New System.Threading.Thread(AddressOf OnEnter)
+    Private Sub SendMessageButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendMessageButton.Click
+        Dim EnterThread As New System.Threading.Thread(AddressOf SendTypedMessage)
         EnterThread.TrySetApartmentState(ApartmentState.STA)
         EnterThread.Start()
     End Sub
 
-    Private Sub OnEnter()
+    Private Sub SendTypedMessage()
         ChatUtilities.RunOnOwnThread(Me, Sub() Me.SendMessageButton.Enabled = False)
         If MessageToSendBox.Text.Trim <> String.Empty Then
             Dim msg As String = GetEncryptedMessage(String.Empty)
@@ -1089,11 +1087,9 @@ ConfigWebcam:
             Call Threading.Thread.Sleep(150) 'Need to let the Client process their data.
         End If
 
-        Dim encryptedMessage As String
         Dim encryptionPassword As String = SendNewRandomEncryptionPassword(False)
 
-        encryptedMessage = AppHost._cipher.Encrypt(message, encryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
-        Return encryptedMessage
+        Return AppHost._cipher.Encrypt(message, encryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1")
     End Function
 
     Public Function SendNewRandomEncryptionPassword(Optional ByVal Forced As Boolean = False) As String
@@ -1170,7 +1166,7 @@ ConfigWebcam:
         Call DisplayMessage(Color.Black, "You Poked: " & OtherSideNickName & ".")
     End Sub
 
-    Private Sub frmConversation_StatusDisconnected(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmChat_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         For Each owned As Form In OwnedForms ' closed with the chat, as Mono only hides them
             owned.Close()
         Next
@@ -1204,13 +1200,13 @@ ConfigWebcam:
 
     End Sub
 
-    Private Sub btnEndTimer_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AuthTimer.Tick
+    Private Sub AuthTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles AuthTimer.Tick
         AuthTimer.Enabled = False
-        Call ChatUtilities.AppendLogEntry("AuthenticationLog", "Connection from " & ChatNetworkInterface.ToDisplayString() & " did not authenticate in time.")
+        Call ChatUtilities.AppendLogEntry("AuthenticationLog", "Connection from " & ChatRemoteEndpoint.ToDisplayString() & " did not authenticate in time.")
         Me.Close()
     End Sub
 
-    Private Sub ChangeMyServerPasswordToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChangePasswordItem.Click
+    Private Sub ChangePasswordItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ChangePasswordItem.Click
         If strMyAuthType = authtype.Credentials Then
             Dim frmCMSP As frmChangeMyPassword = New frmChangeMyPassword()
             frmCMSP.Owner = Me
@@ -1226,12 +1222,12 @@ ConfigWebcam:
 
     Private Sub GreetingTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles GreetingTimer.Tick
         GreetingTimer.Enabled = False
-        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatNetworkInterface.ToDisplayString() & " did not respond to the greeting in time.")
+        Call ChatUtilities.AppendLogEntry(ChatUtilities.Logging, "Connection from " & ChatRemoteEndpoint.ToDisplayString() & " did not respond to the greeting in time.")
         Me.Close()
 
     End Sub
 
-    Private Sub mnuSetup_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NewChatButton.Click
+    Private Sub NewChatButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NewChatButton.Click
 
         Dim frmSetupForm As New frmSetup
         If AppHost._isStarted Then
@@ -1241,11 +1237,11 @@ ConfigWebcam:
 
     End Sub
 
-    Private Sub btnSetStatus_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SetStatusButton.Click
+    Private Sub SetStatusButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SetStatusButton.Click
 
-        Dim myResponseFromChild As String = InputBox("Please Enter the New Status in Which You Will Display To the Other Side!", String.Empty, AppHost._settings.MyStatus, Location.X, Location.Y)
-        If myResponseFromChild <> String.Empty Then
-            AppHost._settings.MyStatus = myResponseFromChild
+        Dim strNewStatus As String = InputBox("Please Enter the New Status in Which You Will Display To the Other Side!", String.Empty, AppHost._settings.MyStatus, Location.X, Location.Y)
+        If strNewStatus <> String.Empty Then
+            AppHost._settings.MyStatus = strNewStatus
             AppHost.CloseOpenForms()
         End If
 
@@ -1267,7 +1263,7 @@ ConfigWebcam:
         AppHost._settings.MuteSounds = cbMute.Checked
     End Sub
 
-    Private Sub btnSendFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendFileButton.Click
+    Private Sub SendFileButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SendFileButton.Click
         Dim SendFileThread As New System.Threading.Thread(AddressOf SendFileXThread)
         SendFileThread.TrySetApartmentState(ApartmentState.STA)
         SendFileThread.Start()
@@ -1291,8 +1287,8 @@ ConfigWebcam:
             strFileNameBeingReceived = sFileName
             fiCheck = New FileInfo(strFilePathPlusName)
             iBytes = fiCheck.Length
-            Dim ObfuscatedMessage As String = sFileName & ChatUtilities.FieldSeparator & iBytes
-            encryptedFileObjectRequest = RsaCrypto.EncryptText(ObfuscatedMessage, OtherSidePublicKey)
+            Dim strFileRequest As String = sFileName & ChatUtilities.FieldSeparator & iBytes
+            encryptedFileObjectRequest = RsaCrypto.EncryptText(strFileRequest, OtherSidePublicKey)
             Call SendToClient(MessageCodes.TRANSFERFILEREQUEST, encryptedFileObjectRequest.GetBase64())
             DisplayMessage(Color.Black, "You are requesting to send the File: " & sFileName)
         Else
@@ -1304,15 +1300,14 @@ ConfigWebcam:
     Private Sub SendAudio(ByVal buffer() As Byte) Handles snd.AudioDataAvailable
 
         Try
-            Dim ofdFileToSend As String = AppHost._cipher.Encrypt(buffer, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
-            Call SendToClient(MessageCodes.AUDIOTRANSFER, ofdFileToSend)
+            Call SendToClient(MessageCodes.AUDIOTRANSFER, AppHost._cipher.Encrypt(buffer, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True))
         Catch ex As Exception
             ChatUtilities.AppendLogEntry("TrafficLog", "Audio Data Couldn't be Sent: " & ex.Message)
         End Try
 
     End Sub
 
-    Private Sub btnVoice_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VoiceButton.Click
+    Private Sub VoiceButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VoiceButton.Click
         If VoiceButton.Text = "StartVoice" Then
 
             VoiceButton.Text = "Stop"
@@ -1336,10 +1331,10 @@ ConfigWebcam:
 
     End Sub
 
-    Private Sub btnShareScreen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShareScreenButton.Click
+    Private Sub ShareScreenButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ShareScreenButton.Click
         If ShareScreenButton.Text = "StartScreenShare" Then
             Call SendToClient(MessageCodes.SCREENSHAREBEGIN, String.Empty)
-            Call SendNewCamShot()
+            Call SendNewScreenShot()
             frmSrcLoaded = True
             ShareScreenButton.Text = "Stop"
         Else
@@ -1350,14 +1345,14 @@ ConfigWebcam:
         End If
     End Sub
 
-    Private Sub SendNewCamShot()
+    Private Sub SendNewScreenShot()
 
         Try
-            Dim ti As Bitmap = AppHost._registry.CaptureScreen()
-            Dim f As Byte() = AppHost._registry.ImageToBytes(ti)
-            Dim ofdFileToSend As String = AppHost._cipher.Encrypt(f, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
+            Dim ScreenImage As Bitmap = AppHost._registry.CaptureScreen()
+            Dim ScreenBytes As Byte() = AppHost._registry.ImageToBytes(ScreenImage)
+            Dim encryptedScreenBytes As String = AppHost._cipher.Encrypt(ScreenBytes, strMyEncryptionPassword, strRijndaelSalt, 256, intRijndaelIterations, strRijndaelInitVector, "SHA1", True)
 
-            Call SendToClient(MessageCodes.SCREENSHAREDATA, ofdFileToSend)
+            Call SendToClient(MessageCodes.SCREENSHAREDATA, encryptedScreenBytes)
 
         Catch ex As Exception
 
@@ -1371,7 +1366,7 @@ ConfigWebcam:
         ShareScreenButton.Text = "StartScreenShare"
     End Sub
 
-    Private Sub btnVideoChat_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VideoButton.Click
+    Private Sub VideoButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles VideoButton.Click
 
         If VideoButton.Text = "StartCamming" Then
 
@@ -1405,13 +1400,13 @@ ConfigWebcam:
         blnFormWbcLoaded = False
     End Sub
 
-    Private Sub mnuRegenEnc_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RegenerateEncryptionItem.Click
+    Private Sub RegenerateEncryptionItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RegenerateEncryptionItem.Click
         Dim RegenerateThread As New System.Threading.Thread(AddressOf RegenerateKeys)
         RegenerateThread.TrySetApartmentState(ApartmentState.STA)
         RegenerateThread.Start()
     End Sub
 
-    Private Sub ViewTransmittedDataToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ViewTransmittedDataItem.Click
+    Private Sub ViewTransmittedDataItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ViewTransmittedDataItem.Click
 
         If blnFormTDLoaded Then
             frmTD.Close()
@@ -1433,7 +1428,7 @@ ConfigWebcam:
         blnFormTDLoaded = False
     End Sub
 
-    Private Sub cbNoTyping_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles NoTypingCheckBox.CheckedChanged
+    Private Sub NoTypingCheckBox_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles NoTypingCheckBox.CheckedChanged
         AppHost._settings.NoTyping = NoTypingCheckBox.Checked
     End Sub
 End Class
