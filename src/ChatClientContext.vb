@@ -488,16 +488,16 @@ look:
         End If
 
         ' add public rooms to the list
-        iRoomJoinDlgBox.GetCmbGroup.Items.AddRange(groupList.ToArray())
+        iRoomJoinDlgBox.RoomComboBox.Items.AddRange(groupList.ToArray())
         iRoomJoinDlgBox.Text = StringLookup.GetString(-930283245) & ipAddress
 
         Dim iDlgBoxResult As DialogResult = iRoomJoinDlgBox.ShowDialog()
 
         Select Case iDlgBoxResult
             Case DialogResult.OK
-                Me.currentRoom = iRoomJoinDlgBox.GetCmbGroup.Text
+                Me.currentRoom = iRoomJoinDlgBox.RoomComboBox.Text
 
-                Dim iJoinRoom As String = iRoomJoinDlgBox.GetCmbGroup.Text & ChatUtilities.FieldSeparator & iRoomJoinDlgBox.GetTxtPassword.Text
+                Dim iJoinRoom As String = iRoomJoinDlgBox.RoomComboBox.Text & ChatUtilities.FieldSeparator & iRoomJoinDlgBox.PasswordTextBox.Text
                 Dim iEncryptJoinRoomAndPassword As EncryptedPayload = RsaCrypto.EncryptText(iJoinRoom, Me.userPublickey)
 
                 ' join room

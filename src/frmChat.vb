@@ -641,7 +641,7 @@ GotChallengeAnswer:
 
                                     Dim frmIFT As frmIncomingFileTransfer = New frmIncomingFileTransfer(strIncomingFileName, intIncomingFileSize)
                                     frmIFT.Owner = Me
-                                    frmIFT.GetInfoLabel.Text = "[" & OtherSideNickName & "] is sending you a File!"
+                                    frmIFT.InfoLabel.Text = "[" & OtherSideNickName & "] is sending you a File!"
                                     If frmIFT.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                                         blnReceivingFile = True
                                         strFileNameBeingReceived = strIncomingFileName
@@ -789,7 +789,7 @@ ConfigWebcam:
                                             Call SendToClient(MessageCodes.VIDEOREQUESTRESPONSE, "ACCEPTED")
 
                                             frmWbc = New frmWebcamShare()
-                                            frmWbc.ownr = Me
+                                            frmWbc.ChatWindow = Me
                                             frmWbc.Owner = Me
                                             frmWbc.Text = "Web Camming with: " & OtherSideNickName
                                             frmWbc.Show()
@@ -833,7 +833,7 @@ ConfigWebcam:
                                         DisplayMessage(Color.Green, "(Video Call Transfer Accepted. Connection Being Established.)")
                                         DisplayMessage(Color.Black, "Please Wait, Data Transfer in Progress...")
                                         frmWbc = New frmWebcamShare()
-                                        frmWbc.ownr = Me
+                                        frmWbc.ChatWindow = Me
                                         frmWbc.Owner = Me
                                         frmWbc.Text = "Web Camming with: " & OtherSideNickName
                                         frmWbc.Show()

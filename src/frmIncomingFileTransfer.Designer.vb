@@ -22,7 +22,7 @@ Partial Class frmIncomingFileTransfer
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.GetInfoLabel = New System.Windows.Forms.Label()
+        Me.InfoLabel = New System.Windows.Forms.Label()
         Me.FileNameLabel = New System.Windows.Forms.Label()
         Me.FileSizeLabel = New System.Windows.Forms.Label()
         Me.SaveFolderLabel = New System.Windows.Forms.Label()
@@ -32,14 +32,14 @@ Partial Class frmIncomingFileTransfer
         Me.DeclineButton = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
-        'GetInfoLabel
+        'InfoLabel
         '
-        Me.GetInfoLabel.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.GetInfoLabel.Location = New System.Drawing.Point(12, 9)
-        Me.GetInfoLabel.Name = "GetInfoLabel"
-        Me.GetInfoLabel.Size = New System.Drawing.Size(360, 20)
-        Me.GetInfoLabel.TabIndex = 0
-        Me.GetInfoLabel.Text = "Someone is sending you a File!"
+        Me.InfoLabel.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.InfoLabel.Location = New System.Drawing.Point(12, 9)
+        Me.InfoLabel.Name = "InfoLabel"
+        Me.InfoLabel.Size = New System.Drawing.Size(360, 20)
+        Me.InfoLabel.TabIndex = 0
+        Me.InfoLabel.Text = "Someone is sending you a File!"
         '
         'FileNameLabel
         '
@@ -116,7 +116,7 @@ Partial Class frmIncomingFileTransfer
         Me.Controls.Add(Me.SaveFolderLabel)
         Me.Controls.Add(Me.FileSizeLabel)
         Me.Controls.Add(Me.FileNameLabel)
-        Me.Controls.Add(Me.GetInfoLabel)
+        Me.Controls.Add(Me.InfoLabel)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
@@ -128,7 +128,7 @@ Partial Class frmIncomingFileTransfer
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents GetInfoLabel As System.Windows.Forms.Label
+    Friend WithEvents InfoLabel As System.Windows.Forms.Label
     Friend WithEvents FileNameLabel As System.Windows.Forms.Label
     Friend WithEvents FileSizeLabel As System.Windows.Forms.Label
     Friend WithEvents SaveFolderLabel As System.Windows.Forms.Label

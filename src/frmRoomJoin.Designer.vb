@@ -24,9 +24,9 @@ Partial Class frmRoomJoin
     Private Sub InitializeComponent()
         Me.tbServerDisplay = New System.Windows.Forms.TextBox()
         Me.RoomLabel = New System.Windows.Forms.Label()
-        Me.GetCmbGroup = New System.Windows.Forms.ComboBox()
+        Me.RoomComboBox = New System.Windows.Forms.ComboBox()
         Me.PasswordLabel = New System.Windows.Forms.Label()
-        Me.GetTxtPassword = New System.Windows.Forms.TextBox()
+        Me.PasswordTextBox = New System.Windows.Forms.TextBox()
         Me.OkButton = New System.Windows.Forms.Button()
         Me.CancelButton = New System.Windows.Forms.Button()
         Me.SuspendLayout()
@@ -53,14 +53,14 @@ Partial Class frmRoomJoin
         Me.RoomLabel.TabIndex = 4
         Me.RoomLabel.Text = "Chat room:"
         '
-        'GetCmbGroup
+        'RoomComboBox
         '
-        Me.GetCmbGroup.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDown
-        Me.GetCmbGroup.FormattingEnabled = True
-        Me.GetCmbGroup.Location = New System.Drawing.Point(90, 12)
-        Me.GetCmbGroup.Name = "GetCmbGroup"
-        Me.GetCmbGroup.Size = New System.Drawing.Size(200, 21)
-        Me.GetCmbGroup.TabIndex = 0
+        Me.RoomComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDown
+        Me.RoomComboBox.FormattingEnabled = True
+        Me.RoomComboBox.Location = New System.Drawing.Point(90, 12)
+        Me.RoomComboBox.Name = "RoomComboBox"
+        Me.RoomComboBox.Size = New System.Drawing.Size(200, 21)
+        Me.RoomComboBox.TabIndex = 0
         '
         'PasswordLabel
         '
@@ -71,13 +71,13 @@ Partial Class frmRoomJoin
         Me.PasswordLabel.TabIndex = 5
         Me.PasswordLabel.Text = "Password:"
         '
-        'GetTxtPassword
+        'PasswordTextBox
         '
-        Me.GetTxtPassword.Location = New System.Drawing.Point(90, 39)
-        Me.GetTxtPassword.Name = "GetTxtPassword"
-        Me.GetTxtPassword.Size = New System.Drawing.Size(200, 20)
-        Me.GetTxtPassword.TabIndex = 1
-        Me.GetTxtPassword.UseSystemPasswordChar = True
+        Me.PasswordTextBox.Location = New System.Drawing.Point(90, 39)
+        Me.PasswordTextBox.Name = "PasswordTextBox"
+        Me.PasswordTextBox.Size = New System.Drawing.Size(200, 20)
+        Me.PasswordTextBox.TabIndex = 1
+        Me.PasswordTextBox.UseSystemPasswordChar = True
         '
         'OkButton
         '
@@ -108,9 +108,9 @@ Partial Class frmRoomJoin
         Me.ClientSize = New System.Drawing.Size(302, 104)
         Me.Controls.Add(Me.CancelButton)
         Me.Controls.Add(Me.OkButton)
-        Me.Controls.Add(Me.GetTxtPassword)
+        Me.Controls.Add(Me.PasswordTextBox)
         Me.Controls.Add(Me.PasswordLabel)
-        Me.Controls.Add(Me.GetCmbGroup)
+        Me.Controls.Add(Me.RoomComboBox)
         Me.Controls.Add(Me.RoomLabel)
         Me.Controls.Add(Me.tbServerDisplay)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
@@ -125,9 +125,9 @@ Partial Class frmRoomJoin
     End Sub
     Friend WithEvents tbServerDisplay As System.Windows.Forms.TextBox
     Friend WithEvents RoomLabel As System.Windows.Forms.Label
-    Friend WithEvents GetCmbGroup As System.Windows.Forms.ComboBox
+    Friend WithEvents RoomComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents PasswordLabel As System.Windows.Forms.Label
-    Friend WithEvents GetTxtPassword As System.Windows.Forms.TextBox
+    Friend WithEvents PasswordTextBox As System.Windows.Forms.TextBox
     Friend WithEvents OkButton As System.Windows.Forms.Button
     Friend Shadows WithEvents CancelButton As System.Windows.Forms.Button
 End Class

@@ -13,8 +13,8 @@ Public Class frmRoomJoin
             Next
             tbServerDisplay.Visible = True
         End If
-        If GetCmbGroup.Items.Count > 0 AndAlso GetCmbGroup.Text = String.Empty Then GetCmbGroup.SelectedIndex = 0
-        GetCmbGroup.Select()
+        If RoomComboBox.Items.Count > 0 AndAlso RoomComboBox.Text = String.Empty Then RoomComboBox.SelectedIndex = 0
+        RoomComboBox.Select()
     End Sub
 
 End Class

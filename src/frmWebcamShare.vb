@@ -1,5 +1,5 @@
 Public Class frmWebcamShare
-  Public ownr As frmChat
+  Public ChatWindow As frmChat
   Private camIndex As Integer
   Private hVideo As Integer
 

@@ -23,7 +23,7 @@ Public Class ChatFileTests
         File.WriteAllText(Path.Combine(folder, "sample.bin"), "an older file of that name")
         Connect("SendFile")
         Dim incoming As frmIncomingFileTransfer = WaitForForm(Of frmIncomingFileTransfer)()
-        Assert.Equal("[guest] is sending you a File!", incoming.GetInfoLabel.Text)
+        Assert.Equal("[guest] is sending you a File!", incoming.InfoLabel.Text)
         Assert.Equal("Size: 195.31 KB", incoming.FileSizeLabel.Text)
         SetText(incoming.SaveFolderTextBox, folder)
         Click(incoming.AcceptFileButton)

@@ -267,8 +267,8 @@ Public Class RoomPeers
     End Function
 
     Private Shared Function Join(ByVal dialog As frmRoomJoin, ByVal password As String, Optional ByVal joins As Boolean = True) As frmGroupChat
-        SetText(dialog.GetCmbGroup, "hall")
-        SetText(dialog.GetTxtPassword, password)
+        SetText(dialog.RoomComboBox, "hall")
+        SetText(dialog.PasswordTextBox, password)
         Click(dialog.OkButton)
         WaitUntil(Function() Not dialog.Visible, "the dialog to close")
         If Not joins Then Return Nothing
@@ -284,7 +284,7 @@ Public Class RoomPeers
     <PeerFact>
     Public Sub Ann()
         Dim dialog As frmRoomJoin = StartClient("ann")
-        Assert.True(dialog.GetCmbGroup.Items.Contains("hall") AndAlso Not dialog.GetCmbGroup.Items.Contains("vault"))
+        Assert.True(dialog.RoomComboBox.Items.Contains("hall") AndAlso Not dialog.RoomComboBox.Items.Contains("vault"))
         Join(dialog, "wrong", False)
         Dim again As frmRoomJoin = WaitForForm(Of frmRoomJoin)(Function(f) f IsNot dialog)
         WaitUntil(Function() again.tbServerDisplay.Visible AndAlso again.tbServerDisplay.Text = StringLookup.GetString(-930281488), "the refusal")
