@@ -23,7 +23,6 @@ Public Class frmWebcamShare
   Private Sub WebcamStart()
     On Error Resume Next
 
-
     hVideo = CaptureApi.capCreateCaptureWindowA(CStr(camIndex), &H50000000, _
                                 0, 0, 640, 480, _
                                 pview.Handle.ToInt32, 0)
